@@ -1,0 +1,80 @@
+Imports System.Runtime.InteropServices
+
+Namespace dalnoNex.Library.File
+    <ClassInterface(ClassInterfaceType.AutoDual)> _
+    Public Class CFileVersion
+        ''' <summary>
+        ''' Fills the four parts of the file version. On any failure, such as a missing file, all
+        ''' four are set to zero, so zeros mean either no version or version 0.0.0.0.
+        ''' </summary>
+        Private Sub FileVersion(ByVal pvsSourceFileName As String, _
+         ByRef Major As Short, ByRef Minor As Short, ByRef Build As Short, ByRef PrivatePart As Short)
+            Try
+                Dim acVersionInfo As System.Diagnostics.FileVersionInfo
+                acVersionInfo = _
+                System.Diagnostics.FileVersionInfo.GetVersionInfo(pvsSourceFileName)
+                ' Each part is 16 bits, and a value above 32767 overflows Short, which sends every
+                ' part to zero through the catch.
+                Major = CShort(acVersionInfo.FileMajorPart)
+                Minor = CShort(acVersionInfo.FileMinorPart)
+                Build = CShort(acVersionInfo.FileBuildPart)
+                PrivatePart = CShort(acVersionInfo.FilePrivatePart)
+
+            Catch ex As Exception
+                Major = 0
+                Minor = 0
+                Build = 0
+                PrivatePart = 0
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' COM entry point. FileVersion handles its own errors, so callers receive zeros rather
+        ''' than an error.
+        ''' </summary>
+        Public Sub FileVersionCOM(ByVal pvsSourceFileName As String, _
+         ByRef Major As Short, ByRef Minor As Short, ByRef Build As Short, ByRef PrivatePart As Short)
+            Try
+                FileVersion(pvsSourceFileName, Major, Minor, Build, PrivatePart)
+            Catch ex As Exception
+
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' Same rules as FileVersion but for the product version, which may differ from the file
+        ''' version.
+        ''' </summary>
+        Private Sub ProductVersion(ByVal pvsSourceFileName As String, _
+         ByRef Major As Short, ByRef Minor As Short, ByRef Build As Short, ByRef PrivatePart As Short)
+            Try
+                Dim acVersionInfo As System.Diagnostics.FileVersionInfo
+                acVersionInfo = _
+                System.Diagnostics.FileVersionInfo.GetVersionInfo(pvsSourceFileName)
+                Major = CShort(acVersionInfo.ProductMajorPart)
+                Minor = CShort(acVersionInfo.ProductMinorPart)
+                Build = CShort(acVersionInfo.ProductBuildPart)
+                PrivatePart = CShort(acVersionInfo.ProductPrivatePart)
+
+            Catch ex As Exception
+                Major = 0
+                Minor = 0
+                Build = 0
+                PrivatePart = 0
+            End Try
+        End Sub
+
+        ''' <summary>
+        ''' COM entry point for ProductVersion, with the same zero-on-failure result.
+        ''' </summary>
+        Public Sub ProductVersionCOM(ByVal pvsSourceFileName As String, _
+         ByRef Major As Short, ByRef Minor As Short, ByRef Build As Short, ByRef PrivatePart As Short)
+            Try
+                ProductVersion(pvsSourceFileName, Major, Minor, Build, PrivatePart)
+            Catch ex As Exception
+
+            End Try
+        End Sub
+
+    End Class
+End Namespace

@@ -1,0 +1,9 @@
+namespace Bentley.ECOM.SharePointPlugin
+{
+	enum FSObjectType
+		{
+		DOCUMENT,
+		FOLDER,
+		ANY
+		}
+}

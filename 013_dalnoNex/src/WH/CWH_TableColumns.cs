@@ -1,0 +1,19 @@
+using System;
+
+using dalnoNex.IDAL;
+
+namespace dalnoNex.WH
+{
+    class CWH_TableColumns
+    {
+        public static void TableDelete(IRALProvider proProvider, string pvsTableName)
+        {
+            try
+            {
+                string qry = "DELETE FROM WH_TableColumns WHERE TableName = '" + (pvsTableName ?? "").Replace("'", "''") + "'";
+                proProvider.Execute(qry);
+            }
+            catch { }            
+        }
+    }
+}

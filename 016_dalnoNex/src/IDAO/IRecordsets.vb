@@ -1,0 +1,23 @@
+Imports System.Xml.Serialization
+
+
+Namespace IDAO
+''' <summary>
+''' Collection of Recordset objects
+''' </summary>
+<XmlRoot("recordsets")> Public Interface IRecordsets
+
+    ''' <summary>
+    ''' The recordset is passed ByRef, so an implementation may replace the caller's recordset
+    ''' variable.
+    ''' </summary>
+    Sub Append(ByRef pvoRecordset As IRecordset)
+
+    ReadOnly Property Count() As Integer
+
+    Function Exists(ByVal pvsName As String) As Boolean
+
+    Function GetEnumerator() As IEnumerator
+
+End Interface
+End Namespace
