@@ -43,7 +43,7 @@ namespace Bentley.WSSRPC
         {
             XmlDocument xmlDoc = new XmlDocument();
             xmlDoc.XmlResolver = null;
-            Stream streamDoc    = SendURLRequest(siteUrl + OWSSVR_URL + "Cmd=GetProjSchema");
+            using (Stream streamDoc = SendURLRequest(siteUrl + OWSSVR_URL + "Cmd=GetProjSchema"))
             if (streamDoc != null)
                 xmlDoc.Load(streamDoc);
 
@@ -54,7 +54,7 @@ namespace Bentley.WSSRPC
         {
             XmlDocument xmlDoc = new XmlDocument();
             xmlDoc.XmlResolver = null;
-            Stream streamDoc = SendURLRequest(siteUrl + OWSSVR_URL + "Cmd=GetProjSchema&SiteTemplate=docicon");
+            using (Stream streamDoc = SendURLRequest(siteUrl + OWSSVR_URL + "Cmd=GetProjSchema&SiteTemplate=docicon"))
             if (streamDoc != null)
                 xmlDoc.Load(streamDoc);
             
