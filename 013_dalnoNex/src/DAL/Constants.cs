@@ -24,6 +24,9 @@ namespace dalnoNex.DAL
             Oracle10    = 64,
             ODP         = 128,
             ADODB       = 256,
+            Ddtek       = 512,
+            Natives     = 1024,
+            iNullProvider = -1,
         }
 
         public enum DataTypeEnum : short
@@ -36,6 +39,7 @@ namespace dalnoNex.DAL
             dbChar          = 18,
             dbCurrency      = 5,
             dbDate          = 8,
+            dbDateTime      = 8,
             dbDecimal       = 20,
             dbDouble        = 7,
             dbFloat         = 21,
@@ -61,6 +65,17 @@ namespace dalnoNex.DAL
             dbSystemField	    = 8192,
             dbUpdatableField	= 32,
             dbVariableField	= 2
+        }
+
+        public enum DaoFieldsAttribute
+        {
+            dbAutoIncrField = 16
+        }
+
+        public enum DaoIndexFieldsAttribute
+        {
+            dbDescending    = 1,
+            dbUnique        = 2
         }
 
         public enum DALConnectionState

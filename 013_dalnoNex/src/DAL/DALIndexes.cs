@@ -1,5 +1,4 @@
 using System.Runtime.InteropServices;
-using VBA=VBA;
 using System.Reflection;
 using System;
 

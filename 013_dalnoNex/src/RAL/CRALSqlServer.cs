@@ -3329,6 +3329,32 @@ namespace dalnoNex.RAL
 		}
 
 		/// <summary>
+		/// ColumnsOf returns the columns of one table, in the shape of ListColumns.
+		/// </summary>
+		/// <param name="pvsTableName">Table Name.</param>
+		/// <returns>DataTable of column information.</returns>
+		public DataTable ColumnsOf( string pvsTableName )
+		{
+			DataTable			rdt = new DataTable();
+			try
+			{
+				SqlDataAdapter	sqladap = new SqlDataAdapter( "select o.name as TableName, c.name as ColumnName, c.xtype as Type, c.length as Length, c.xscale as Scale, c.colstat as Status, c.isnullable as IsNullable, c.cdefault as [Default], c.colorder as Ordinal from sysobjects o " +
+												 " inner join syscolumns c on c.id = o.id " +
+												 " where o.xtype = 'U' and o.name = @TableName " +
+												 " order by c.colorder", _Connection );
+				sqladap.SelectCommand.Transaction = _Transaction;
+				sqladap.SelectCommand.Parameters.AddWithValue( "@TableName", pvsTableName );
+				sqladap.Fill( rdt );
+				sqladap.Dispose();
+				return rdt;
+			}
+			catch ( Exception ex )
+			{
+				throw new Exception( "Error in CRALSqlServer.ColumnsOf(" + pvsTableName + ") : " + ex.Message );
+			}
+		}
+
+		/// <summary>
 		/// ListIndexes returns an 5-column x N row table containing details about all the columns of all the tables.
 		/// </summary>
 		/// <returns>DataTable of all indexes.</returns>
