@@ -164,7 +164,8 @@ Public Class GeoCode
             lsAddress = HttpUtility.UrlEncode(pvsAddress)
 
             ' Only these full English names pick a regional host, in any letter case. Anything
-            ' else, including "USA", uses the .com host. A Nothing country throws here.
+            ' else, including "USA", uses the GeoCodeUri setting, by default the .com host. A
+            ' Nothing country throws here.
             Select Case pvsCountry.ToUpper
                 Case "CANADA" : lsGoogleURI = GeoCode.google_URI_CA
                 Case "GERMANY" : lsGoogleURI = GeoCode.google_URI_DE
@@ -172,7 +173,7 @@ Public Class GeoCode
                 Case "FRANCE" : lsGoogleURI = GeoCode.google_URI_FR
                 Case "ITALY" : lsGoogleURI = GeoCode.google_URI_IT
                 Case "UNITED KINGDOM" : lsGoogleURI = GeoCode.google_URI_UK
-                Case Else : lsGoogleURI = GeoCode.google_URI_US
+                Case Else : lsGoogleURI = My.Settings.GeoCodeUri
             End Select
 
             ' CSV output is required because GetCoordinates splits the reply on commas.

@@ -42,6 +42,19 @@ Namespace My
                 Return defaultInstance
             End Get
         End Property
+
+        ''' <summary>
+        ''' Address of the geocoding service that GeoCode asks for any country without a regional
+        ''' host; an application's config file can point it elsewhere.
+        ''' </summary>
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://maps.google.com/maps/geo?q=")> _
+        Public ReadOnly Property GeoCodeUri() As String
+            Get
+                Return CType(Me("GeoCodeUri"), String)
+            End Get
+        End Property
     End Class
 End Namespace
 
