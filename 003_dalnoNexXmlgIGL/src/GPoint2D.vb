@@ -137,7 +137,7 @@ Public Class GPoint2D
             End Select
             Select Case pvoDocumentProperties.CoordinateReferenceSystem
                 Case CGIGL.CoordinateReferenceSystemEnum.UniversalTransverseMercator
-                    laDefn = lvoProlat.DefineUTM(pvsWgs84Datum, pvoDocumentProperties.Zone, True, lvsUnit)
+                    laDefn = lvoProlat.DefineUTM(pvsWgs84Datum, pvoDocumentProperties.Zone, pvoDocumentProperties.HemisphereNS <> CGIGL.Hemisphere_NS_Enum.NORTH, lvsUnit)
                 Case CGIGL.CoordinateReferenceSystemEnum.StatePlane
                     laDefn = lvoProlat.DefineStatePlane(pvsWgs84Datum, pvoDocumentProperties.Zone, lvsUnit)
                 Case CGIGL.CoordinateReferenceSystemEnum.BritishNationalGrid

@@ -80,9 +80,21 @@ Public Class GUnits
 
     Public Sub ToLandXml(ByRef proXmlTextWriter As dalnoNex.Xml.TextWriter.CXmlTextWriter)
         Try
-            ' The Units element is written with no attributes or children, whatever the properties
-            ' above hold.
+            ' The units go on one Metric or Imperial child, picked by the linear unit; empty
+            ' units are left out.
             proXmlTextWriter.ElementStart("Units")
+            Select Case linearUnit
+                Case "foot", "USSurveyFoot", "inch", "mile" : proXmlTextWriter.ElementStart("Imperial")
+                Case Else : proXmlTextWriter.ElementStart("Metric")
+            End Select
+            If areaUnit <> "" Then proXmlTextWriter.AttributeString("areaUnit", areaUnit)
+            If linearUnit <> "" Then proXmlTextWriter.AttributeString("linearUnit", linearUnit)
+            If volumeUnit <> "" Then proXmlTextWriter.AttributeString("volumeUnit", volumeUnit)
+            If temperatureUnit <> "" Then proXmlTextWriter.AttributeString("temperatureUnit", temperatureUnit)
+            If pressureUnit <> "" Then proXmlTextWriter.AttributeString("pressureUnit", pressureUnit)
+            If angularUnit <> "" Then proXmlTextWriter.AttributeString("angularUnit", angularUnit)
+            If directionUnit <> "" Then proXmlTextWriter.AttributeString("directionUnit", directionUnit)
+            proXmlTextWriter.ElementEnd()
             proXmlTextWriter.ElementEnd()
         Catch ex As Exception
             Throw New Exception("Error in " _

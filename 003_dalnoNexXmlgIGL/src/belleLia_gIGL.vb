@@ -554,14 +554,8 @@ Public Class GCGPoints
                 proXmlTextWriter.ElementStart("CgPoints")
                 If name <> "" Then proXmlTextWriter.AttributeString("name", name)
                 If desc <> "" Then proXmlTextWriter.AttributeString("desc", desc)
-                For Each loCGPoints As GCGPoints In Items
-                    proXmlTextWriter.ElementStart("CgPoints")
-                    If loCGPoints.name <> "" Then proXmlTextWriter.AttributeString("name", loCGPoints.name)
-                    If loCGPoints.desc <> "" Then proXmlTextWriter.AttributeString("desc", loCGPoints.desc)
-                    For Each loGCGPoint As GCGPoint In loCGPoints.Items
-                        loGCGPoint.ToLandXml(proXmlTextWriter)
-                    Next
-                    proXmlTextWriter.ElementEnd()
+                For Each loGCGPoint As GCGPoint In Items
+                    loGCGPoint.ToLandXml(proXmlTextWriter)
                 Next
                 proXmlTextWriter.ElementEnd()
             End If

@@ -244,8 +244,8 @@ Imports System.IO
         Try
             Me.oXmlTextWriter.DocumentStart()
             Me.oXmlTextWriter.ElementStartNS("LandXML", "http://www.landxml.org/schema/LandXML-1.1")
-            Me.oXmlTextWriter.AttributeStringNS("xsi", "xmlns", "http://www.w3.org/2001/XMLSchema-instance")
-            Me.oXmlTextWriter.AttributeStringNS("schemaLocation", "xsi", "http://www.landxml.org/schema/LandXML-1.1/LandXML-1.1.xsd")
+            Me.oXmlTextWriter.AttributeStringNS("xsi", "http://www.w3.org/2000/xmlns/", "http://www.w3.org/2001/XMLSchema-instance")
+            Me.oXmlTextWriter.AttributeStringNS("schemaLocation", "http://www.w3.org/2001/XMLSchema-instance", "http://www.landxml.org/schema/LandXML-1.1/LandXML-1.1.xsd")
 
             ' Application, Units and Surfaces may be Nothing and are then skipped. Alignments
             ' and CGPoints may not be Nothing.

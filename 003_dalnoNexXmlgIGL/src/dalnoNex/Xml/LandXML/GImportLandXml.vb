@@ -1798,13 +1798,11 @@ Namespace Global.dalnoNex.Xml.LandXML
                                     Case "CgPoint"
                                         lbCGPntFound = True
                                         lCGPoint = ProcessCGPoint(proDocument, lxPntNode)
+                                        proDocument.CGPoints.Add(lCGPoint)
                                     Case "Feature"
                                         ProcessCgPointFeature(lCGPoint, lxPntNode)
                                 End Select
                             Next
-                            If lbCGPntFound Then
-                                proDocument.CGPoints.Add(lCGPoint)
-                            End If
                         End If
                     Else
                         Dim lCGPoint As New dalnoNex.Xml.gIGL.GCGPoint
