@@ -32,7 +32,7 @@ Public Class frmPwCheckIn
     Private _Documents As New PwDocuments
 
     ''' <summary>
-    ''' 1053 after check-in, 1050 after server update, 1051 after free, 2 after a failure or cancel;
+    ''' 1050 after check-in, server update or free, 2 after a failure or cancel;
     ''' 0 if no action has run.
     ''' </summary>
     Public ReadOnly Property Result() As Integer
@@ -93,7 +93,7 @@ Public Class frmPwCheckIn
                 lngStatus = oDocument.CheckIn
                 Select Case lngStatus
                     Case 1
-                        _Result = 1053
+                        _Result = 1050
                         Me.DialogResult = System.Windows.Forms.DialogResult.OK
 
                         ' The local copy is removed only after the check-in reports status 1; on
@@ -152,7 +152,7 @@ Public Class frmPwCheckIn
                 lngStatus = oDocument.Free(Me.UserID)
                 Select Case lngStatus
                     Case 1
-                        _Result = 1051
+                        _Result = 1050
                         Me.DialogResult = System.Windows.Forms.DialogResult.OK
 
                         oDocument.DeleteLocalCopy()

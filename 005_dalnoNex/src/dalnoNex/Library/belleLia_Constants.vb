@@ -139,4 +139,10 @@ Public Class belleLia_Constants
     End Enum
 
 End Class
+''' <summary>
+''' The host program's name for these constants: gINT_Constants.enFileFlags is belleLia_Constants.enFileFlags.
+''' </summary>
+Public Class gINT_Constants
+    Inherits belleLia_Constants
+End Class
 End Namespace

@@ -733,7 +733,7 @@ Namespace Bentley.ProjectWise.Integration
                 If voMoniker <> IntPtr.Zero Then
                     voGuid = PwMonikerToGUID(voMoniker)
                     viResult = PwGuidToId(voGuid, viProjectID, viDocumentID)
-                    If viResult = 0 Then
+                    If viResult = 1 Then
                         prsFilename = PwDocumentFilename(viProjectID, viDocumentID)
                         Dim voDocument As PwDocument
                         voDocument = New PwDocument(PwDocument.PwDocumentActionEnum.COPY_OUT, viProjectID, viDocumentID, prsFilename)
@@ -746,7 +746,7 @@ Namespace Bentley.ProjectWise.Integration
                 End If
 
                 ' Returns the raw result here, not LastErrorID: -1 when no moniker was obtained,
-                ' otherwise the value from PwGuidToId. Only 0 fills prsFilename and registers a
+                ' otherwise the value from PwGuidToId. Only 1 fills prsFilename and registers a
                 ' copy-out entry.
                 Return (viResult)
             Else
