@@ -1742,19 +1742,18 @@ Public Class PwShared
         End Try
     End Function
     ''' <summary>
-    ''' The dialog result is returned with IDABORT and IDNONE folded into -1. The project id is
-    ''' passed by value.
+    ''' Returns the project id the dialog chose, or -1 when it was not closed with IDOK. The project
+    ''' id is passed by value, so the dialog writes its choice into the parameter.
     ''' </summary>
     Friend Shared Function PwSelectProjectDialog(ByVal pvlProjectID As Integer, _
                                                  Optional ByVal pvsTitle As String = "") As Integer
         Try
             Dim lResult As Integer = -1
             lResult = aaApi_SelectProjectDlg(IntPtr.Zero, pvsTitle, pvlProjectID)
-            ' IDABORT and IDNONE become -1. Every other dialog code passes through unchanged.
             Select Case lResult
-                Case PwDialogReturnCode.IDABORT
-                    lResult = -1
-                Case PwDialogReturnCode.IDNONE
+                Case PwDialogReturnCode.IDOK
+                    lResult = pvlProjectID
+                Case Else
                     lResult = -1
             End Select
             Return lResult
