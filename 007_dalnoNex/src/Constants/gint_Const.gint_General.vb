@@ -458,6 +458,16 @@ Partial Friend Module xGint_Const
 
     'List separators
     Public Const gs_List_Col_Sep As String = "|"
+    Public Const gs_Delim_FieldNames As String = ","
+    Public Const gs_Delim_TableNames As String = ","
+    Public Const gs_Delim_Fields As String = ";"
+
+    'Expression tokens: <<Table.Field>>, as gs_PointID_HoleDepth_Token.
+    Public Const gs_Expr_PrefixBracket As String = "<<"
+    Public Const gs_Expr_SuffixBracket As String = ">>"
+    Public Const gs_Expr_Dot As String = "."
+    Public Const gs_EmptyString As String = ""
+    Public Const gs_Records As String = "Records"
 
     'Item Format constants.
     Private Const s_Format_Left As String = "L"

@@ -15,8 +15,8 @@ Public Interface IGoogleEarth
    ''' </summary>
    Sub AddLineDecimalCoor(ByVal psName As String, ByVal psDescription As String, _
              ByVal plColor As Integer, ByVal piWidthPixels As Short, _
-             ByRef ptLatLongElevV() As IBelleliaRulesData.LatLongElevDecimalCoor, _
-             Optional ByVal piElevationOption As IBelleliaRulesData.grGoogleEarthElevationOptions = IBelleliaRulesData.grGoogleEarthElevationOptions.gr_GE_ElevationClampToGround)
+             ByRef ptLatLongElevV() As IGintRulesData.LatLongElevDecimalCoor, _
+             Optional ByVal piElevationOption As IGintRulesData.grGoogleEarthElevationOptions = IGintRulesData.grGoogleEarthElevationOptions.gr_GE_ElevationClampToGround)
 
    ''' <summary>
    ''' Each angle is split into parts; decimal = deg + min/60 + sec/3600, so 45° 30' 36" is 45.51.
@@ -43,11 +43,11 @@ Public Interface IGoogleEarth
    ''' </summary>
    Sub AddScreenOverlay(ByVal psName As String, ByVal psDescription As String, ByVal psImageFile As String, _
                         ByVal pdImageHandlePointX As Double, _
-                        ByVal piImageHandlePointXUnits As IBelleliaRulesData.grGoogleEarthImageUnits _
+                        ByVal piImageHandlePointXUnits As IGintRulesData.grGoogleEarthImageUnits _
                         , ByVal pdImageHandlePointY As Double, _
-                        ByVal piImageHandlePointYUnits As IBelleliaRulesData.grGoogleEarthImageUnits, _
-                        ByVal pdScreenX As Double, ByVal piScreenXUnits As IBelleliaRulesData.grGoogleEarthImageUnits, _
-                        ByVal pdScreenY As Double, ByVal piScreenYUnits As IBelleliaRulesData.grGoogleEarthImageUnits)
+                        ByVal piImageHandlePointYUnits As IGintRulesData.grGoogleEarthImageUnits, _
+                        ByVal pdScreenX As Double, ByVal piScreenXUnits As IGintRulesData.grGoogleEarthImageUnits, _
+                        ByVal pdScreenY As Double, ByVal piScreenYUnits As IGintRulesData.grGoogleEarthImageUnits)
    ''' <summary>
    ''' By default Google Earth is launched after execution; pass False to only produce output.
    ''' </summary>
@@ -57,7 +57,7 @@ Public Interface IGoogleEarth
    ''' The elevation option given here is the default; AddLineDecimalCoor can take its own.
    ''' </summary>
    Sub Initialize(ByVal psKMLFileName As String, ByVal psGoogleFolderName As String, _
-                 Optional ByVal piElevationOption As IBelleliaRulesData.grGoogleEarthElevationOptions = IBelleliaRulesData.grGoogleEarthElevationOptions.gr_GE_ElevationClampToGround)
+                 Optional ByVal piElevationOption As IGintRulesData.grGoogleEarthElevationOptions = IGintRulesData.grGoogleEarthElevationOptions.gr_GE_ElevationClampToGround)
 
    ReadOnly Property ProgramExists() As Boolean
 
