@@ -10,8 +10,6 @@ using Bentley.EC.Presentation.Navigation;
 using Bentley.EC.Presentation.View;
 using Bentley.ECObjects.UI;
 using Bentley.ECObjects.Instance;
-using Bentley.ECSystem.ECTypeSystem;
-using Bentley.ECObjects.Helpers;
 
 namespace Bentley.ECOM.SharePointPlugin
 {

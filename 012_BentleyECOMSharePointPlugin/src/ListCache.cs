@@ -28,7 +28,7 @@ namespace Bentley.ECOM.SharePointPlugin
                 throw ThrowingPolicy.Apply(new ArgumentNullException("connection"));
             }
             SharePointRepositoryProvider sp = new SharePointRepositoryProvider();
-            if (sp.GetState(connection, null) != RepositoryState.Open)
+            if (sp.GetState(connection, null) != ConnectionState.Available)
             {
                 throw ThrowingPolicy.Apply(new ClosedRepositoryException(connection.Session, connection.RepositoryIdentifier));
             }

@@ -1,7 +1,6 @@
 namespace Bentley.ECOM.SharePointPlugin
   {
   using Bentley.Logging;
-  using Bentley.ECSystem.Logging;
 
   internal class Logger
     {

@@ -9,12 +9,9 @@ using Bentley.ECObjects.Schema;
 
 using Bentley.ECSystem;
 using Bentley.ECSystem.Repository;
-using Bentley.ECSystem.LocalizedString;
-using Bentley.ECSystem.Datasource;
 
 using Bentley.Exceptions;
 using System.Xml;
-using Bentley.ECSystem.Operations;
 
 namespace Bentley.ECOM.SharePointPlugin
 {

@@ -16,12 +16,12 @@ using Bentley.EC.Persistence.FileSystemResource;
 using System.Web.Services.Protocols;
 using System.Threading;
 using Bentley.Collections;
-using Bentley.ECSystem.Operations;
 using Bentley.Exceptions;
 using System.Globalization;
 
 namespace Bentley.ECOM.SharePointPlugin
     {
+    using FrontPageRPC = Bentley.FrontPageRPC.FrontPageRPC;
     internal class SPDocument : SPListItem
         {
         internal SPDocument() : base (FSObjectType.DOCUMENT)

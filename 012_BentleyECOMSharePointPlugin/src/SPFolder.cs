@@ -18,12 +18,12 @@ using Bentley.Logging;
 using Bentley.ECSystem;
 using Bentley.Exceptions;
 using Microsoft.Win32;
-using ExceptionsResources = Bentley.EC.Persistence.Resources.LocalizedStrings;
 using Resources = Bentley.ECOM.SharePointPlugin.Resources;
 using Bentley.FrontPageRPC;
 
 namespace Bentley.ECOM.SharePointPlugin
 {
+    using FrontPageRPC = Bentley.FrontPageRPC.FrontPageRPC;
     class SPFolder : SPListItem
     {
         internal SPFolder()

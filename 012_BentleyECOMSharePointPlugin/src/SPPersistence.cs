@@ -13,28 +13,19 @@ using System.Xml;
 using Bentley.Collections;
 using Bentley.ECOM.SharePointPlugin;
 using Bentley.ECObjects;
-using Bentley.ECObjects.DgnPlatform;
 using Bentley.ECObjects.Instance;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.Standards;
 using Bentley.ECObjects.XML;
 using Bentley.ECSystem;
 using Bentley.ECSystem.Extensibility;
-using Bentley.ECSystem.Logging;
-using Bentley.ECSystem.Operations;
 using Bentley.ECSystem.Repository;
-using Bentley.ECSystem.Serialization;
 using Bentley.ECSystem.Session;
-using Bentley.EC.Configuration;
 using Bentley.EC.Persistence;
 using Bentley.EC.Persistence.FileSystemResource;
-using Bentley.EC.Persistence.Folder;
 using Bentley.EC.Persistence.Operations;
 using Bentley.EC.Persistence.Query;
 using Bentley.EC.Plugin;
-using Bentley.EC.PropertySetup;
-using Bentley.EC.Security;
-using Bentley.ECPlugins.SharePoint;
 using Bentley.Exceptions;
 using Bentley.Logging;
 
@@ -277,7 +268,7 @@ namespace Bentley.ECOM.SharePointPlugin
             SharePointRepositoryProvider  spProvider = new SharePointRepositoryProvider ();
             if (false == spProvider.SupportsConnection (connection))
                 return;
-            if (RepositoryConnectionSessionState.opened != spProvider.CheckSessionState (connection))
+            if (ConnectionState.Available != spProvider.CheckSessionState (connection))
                 throw ThrowingPolicy.Apply (new ClosedRepositoryException (connection.Session, connection.RepositoryIdentifier));
             if (null == changeSet)
                 throw ThrowingPolicy.Apply (new ArgumentNullException ("changeSet"));
@@ -338,7 +329,7 @@ namespace Bentley.ECOM.SharePointPlugin
             SharePointRepositoryProvider  spProvider = new SharePointRepositoryProvider ();
             if (false == spProvider.SupportsConnection (connection))
                 return;
-            if (RepositoryConnectionSessionState.opened != spProvider.CheckSessionState (connection))
+            if (ConnectionState.Available != spProvider.CheckSessionState (connection))
                 throw ThrowingPolicy.Apply (new ClosedRepositoryException (connection.Session, connection.RepositoryIdentifier));
             if (null == query)
                 throw ThrowingPolicy.Apply (new ArgumentNullException ("query"));
@@ -369,7 +360,7 @@ namespace Bentley.ECOM.SharePointPlugin
             SharePointRepositoryProvider  spProvider = new SharePointRepositoryProvider ();
             if (false == spProvider.SupportsConnection (connection))
                 return;
-            if (RepositoryConnectionSessionState.opened != spProvider.CheckSessionState (connection))
+            if (ConnectionState.Available != spProvider.CheckSessionState (connection))
                 throw ThrowingPolicy.Apply (new ClosedRepositoryException (connection.Session, connection.RepositoryIdentifier));
             if (null == container)
                 throw ThrowingPolicy.Apply (new ArgumentNullException ("container"));
@@ -410,7 +401,7 @@ namespace Bentley.ECOM.SharePointPlugin
             SharePointRepositoryProvider spProvider = new SharePointRepositoryProvider ();
             if (false == spProvider.SupportsConnection (connection))
                 return null;
-            if (RepositoryConnectionSessionState.opened != spProvider.CheckSessionState (connection))
+            if (ConnectionState.Available != spProvider.CheckSessionState (connection))
                 throw ThrowingPolicy.Apply (new ClosedRepositoryException (connection.Session, connection.RepositoryIdentifier));
             Dictionary<string, XmlNode> response;
             List<IECInstance> instances = EvaluateWhereCriteria (connection, query, loadModifiers, query.WhereClause, out response);
@@ -437,7 +428,7 @@ namespace Bentley.ECOM.SharePointPlugin
             SharePointRepositoryProvider spProvider = new SharePointRepositoryProvider ();
             if (false == spProvider.SupportsConnection (connection))
                 return null;
-            if (RepositoryConnectionSessionState.opened != spProvider.CheckSessionState (connection))
+            if (ConnectionState.Available != spProvider.CheckSessionState (connection))
             {
                 throw ThrowingPolicy.Apply (new ClosedRepositoryException (connection.Session, connection.RepositoryIdentifier));
             }
@@ -463,7 +454,7 @@ namespace Bentley.ECOM.SharePointPlugin
             SharePointRepositoryProvider spProvider = new SharePointRepositoryProvider ();
             if (false == spProvider.SupportsConnection (connection))
                 return null;
-            if (RepositoryConnectionSessionState.opened != spProvider.CheckSessionState (connection))
+            if (ConnectionState.Available != spProvider.CheckSessionState (connection))
             {
                 throw ThrowingPolicy.Apply (new ClosedRepositoryException (connection.Session, connection.RepositoryIdentifier));
             }

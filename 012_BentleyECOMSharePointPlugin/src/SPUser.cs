@@ -9,10 +9,7 @@ using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.Instance;
 
 using Bentley.ECSystem;
-using Bentley.ECSystem.Metadata;
 using Bentley.ECSystem.Repository;
-using Bentley.ECSystem.LocalizedString;
-using Bentley.ECSystem.Datasource;
 
 using Bentley.EC.Persistence;
 using Bentley.EC.Persistence.Query;

@@ -11,36 +11,20 @@ using Bentley.Collections;
 
 using Bentley.Exceptions;
 using Bentley.ECSystem;
-using Bentley.ECSystem.ECTypeSystem;
-using Bentley.ECSystem.LoadModifiers;
 using Bentley.ECSystem.Extensibility;
 using Bentley.ECSystem.Session;
 using Bentley.ECSystem.Repository;
-using Bentley.ECSystem.Repository.ECProperties;
-using Bentley.ECSystem.Repository.NodeTypes;
-using Bentley.ECSystem.Repository.QueryDetails;
 
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.UI;
 using Bentley.ECObjects.XML;
-using Bentley.ECObjects.Helpers;
 using Bentley.ECObjects.Instance;
-using Bentley.ECObjects.Query;
 
 using Bentley.EC.Persistence;
-using Bentley.EC.Persistence.Cache;
-using Bentley.EC.Persistence.Exceptions;
 using Bentley.EC.Persistence.Query;
-using Bentley.EC.Persistence.Fragmenter;
-using Bentley.EC.Persistence.Relationships;
 
 using Bentley.EC.Plugin;
-using Bentley.EC.Plugin.CECR;
-using Bentley.EC.Plugin.DataRegistry;
-using Bentley.EC.Plugin.ExternalRepository;
-using Bentley.EC.Plugin.GenericRegistry;
 
-using Bentley.EC.AbstractUI;
 
 using Bentley.EC.Presentation;
 using Bentley.EC.Presentation.Content;
@@ -190,7 +174,7 @@ namespace Bentley.ECOM.SharePointPlugin
             if (null == contentGroup.Name)
                 return 0;
 
-            if (ConnectionHealth.Connected != repositoryProvider.CheckSessionState (connection))
+            if (Bentley.ECSystem.Repository.ConnectionState.Available != repositoryProvider.CheckSessionState (connection))
                 throw ThrowingPolicy.Apply (new ClosedRepositoryException (connection.Session, connection.RepositoryIdentifier));
 
             Logger.Instance.trace("ENTER: SharePointContentProvider - GetContents");

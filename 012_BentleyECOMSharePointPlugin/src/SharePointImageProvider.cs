@@ -2,7 +2,7 @@ using System.Collections;
 using System.Collections.Generic;
 using System.Reflection;
 using System.Xml;
-using Bentley.ECOM.SharePointPlugin.Resources;
+using static Bentley.ECOM.SharePointPlugin.Resources;
 using System;
 using System.Drawing;
 using System.IO;
@@ -325,7 +325,7 @@ namespace Bentley.ECOM.SharePointPlugin
             }
 
             SharePointRepositoryProvider tempProvider = new SharePointRepositoryProvider();
-            if (tempProvider.CheckSessionState(connection) != ECSessionState.Authenticated)
+            if (tempProvider.CheckSessionState(connection) != ConnectionState.Available)
             {
                 return null;
             }

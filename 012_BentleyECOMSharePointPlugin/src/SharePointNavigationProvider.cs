@@ -2,7 +2,6 @@ using System;
 using System.Collections;
 using System.Collections.Generic;
 using Bentley.Collections;
-using Bentley.EC.AbstractUI;
 using Bentley.EC.Persistence;
 using Bentley.EC.Persistence.Query;
 using Bentley.EC.Plugin;
@@ -82,7 +81,7 @@ namespace Bentley.ECOM.SharePointPlugin
             if (!nativeQueryProvider.SupportsConnection(connection))
                 return null;
 
-            if (nativeQueryProvider.CheckSessionState(connection) != SessionState.Open)
+            if (nativeQueryProvider.CheckSessionState(connection) != ConnectionState.Available)
                 throw ThrowingPolicy.Apply(new ClosedRepositoryException(connection.Session, connection.RepositoryIdentifier));
 
             // Check to see if the requested child classes are in the SharePoint type system
@@ -143,7 +142,7 @@ namespace Bentley.ECOM.SharePointPlugin
             if (!nativeQueryProvider.SupportsConnection(connection))
                 return null;
 
-            if (nativeQueryProvider.CheckSessionState(connection) != SessionState.Open)
+            if (nativeQueryProvider.CheckSessionState(connection) != ConnectionState.Available)
                 throw ThrowingPolicy.Apply(new ClosedRepositoryException(connection.Session, connection.RepositoryIdentifier));
 
             // Check to see if the requested child classes are in the SharePoint type system
@@ -226,7 +225,7 @@ namespace Bentley.ECOM.SharePointPlugin
             if (!nativeQueryProvider.SupportsConnection(connection))
                 return null;
 
-            if (nativeQueryProvider.CheckSessionState(connection) != SessionState.Open)
+            if (nativeQueryProvider.CheckSessionState(connection) != ConnectionState.Available)
                 throw ThrowingPolicy.Apply(new ClosedRepositoryException(connection.Session, connection.RepositoryIdentifier));
 
             // Check the last node stored in the storage to see if we need to hit the server
@@ -400,7 +399,7 @@ namespace Bentley.ECOM.SharePointPlugin
             if (!nativeQueryProvider.SupportsConnection(connection))
                 return null;
 
-            if (nativeQueryProvider.CheckSessionState(connection) != SessionState.Open)
+            if (nativeQueryProvider.CheckSessionState(connection) != ConnectionState.Available)
                 throw ThrowingPolicy.Apply(new ClosedRepositoryException(connection.Session, connection.RepositoryIdentifier));
 
             // Check to see if the requested child classes are in the Documents type system
@@ -509,7 +508,7 @@ namespace Bentley.ECOM.SharePointPlugin
             if (!nativeQueryProvider.SupportsConnection(connection))
                 return null;
 
-            if (nativeQueryProvider.CheckSessionState(connection) != SessionState.Open)
+            if (nativeQueryProvider.CheckSessionState(connection) != ConnectionState.Available)
                 throw ThrowingPolicy.Apply(new ClosedRepositoryException(connection.Session, connection.RepositoryIdentifier));
 
             Logger.Instance.trace("ENTER: SPNavProvider - GetParent for " + ((ECKey) ecNavNode.Key).InstanceId);
@@ -580,7 +579,7 @@ namespace Bentley.ECOM.SharePointPlugin
             if (!nativeQueryProvider.SupportsConnection(connection))
                 return null;
 
-            if (nativeQueryProvider.CheckSessionState(connection) != SessionState.Open)
+            if (nativeQueryProvider.CheckSessionState(connection) != ConnectionState.Available)
                 throw ThrowingPolicy.Apply(new ClosedRepositoryException(connection.Session, connection.RepositoryIdentifier));
 
             List<NavNode> childNodes = new List<NavNode>();

@@ -15,19 +15,17 @@ using Bentley.ECObjects;
 using Bentley.ECSystem;
 using Bentley.ECSystem.Repository;
 using Bentley.ECSystem.Session;
-using Bentley.ECSystem.Data;
 using Bentley.Exceptions;
 
-using Bentley.EC.AbstractUI.ListPanel;
 
 using Bentley.SharePoint.WebServices;
 using System.Xml.Schema;
 
-using FileLog = Bentley.Logging.LogIdConsumer;
 using System.Web.Services.Protocols;
 
 namespace Bentley.ECOM.SharePointPlugin
 {
+    using ECObjects = Bentley.ECObjects.ECObjects;
     public abstract class SPConstants
     {
         /// <summary>Class name for a SharePoint site.</summary>
@@ -509,7 +507,7 @@ namespace Bentley.ECOM.SharePointPlugin
                 throw ThrowingPolicy.Apply(new ArgumentNullException("connection"));
             }
             SharePointRepositoryProvider sp = new SharePointRepositoryProvider();
-            if (sp.GetState(connection, null) != RepositoryState.Open)
+            if (sp.GetState(connection, null) != ConnectionState.Available)
             {
                 throw ThrowingPolicy.Apply(new ClosedRepositoryException(connection.Session, connection.RepositoryIdentifier));
             }

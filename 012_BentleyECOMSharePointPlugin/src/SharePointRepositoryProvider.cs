@@ -15,13 +15,11 @@ using Bentley.ECSystem;
 using Bentley.ECSystem.Extensibility;
 using Bentley.ECSystem.Repository;
 using Bentley.ECSystem.Session;
-using Bentley.ECOM.SharePointPlugin.Resources;
+using static Bentley.ECOM.SharePointPlugin.Resources;
 using Bentley.EC.Persistence.FileSystemResource.WorkingDirectoryManager;
 using Bentley.Exceptions;
 using Bentley.SelectServer.Client;
 using Bentley.SharePoint.WebServices;
-using Bentley.ECSystem.Plugin;
-using Bentley.ECUtil;
 using Bentley.EC.Plugin;
 using Bentley.Logging;
 

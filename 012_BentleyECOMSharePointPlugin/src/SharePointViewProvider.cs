@@ -3,14 +3,12 @@ using System.Collections.Generic;
 using System.Text;
 using System.Collections;
 using System.IO;
-using Bentley.ECOM.SPWS;
 using Bentley.ECObjects.Schema;
 using Bentley.ECObjects.Instance;
 using Bentley.EC.Persistence;
 using Bentley.EC.Persistence.Operations;
 using Bentley.ECSystem;
 using Bentley.ECSystem.Extensibility;
-using Bentley.ECSystem.Query;
 using Bentley.EC.Persistence.Query;
 using Bentley.ECSystem.Repository;
 using Bentley.EC.Plugin;
@@ -21,7 +19,6 @@ using Bentley.ECObjects.UI;
 using Bentley.EC.Presentation;
 using Bentley.Exceptions;
 using Bentley.Collections;
-using Bentley.EC.AbstractUI;
 
 namespace Bentley.ECOM.SharePointPlugin
 {
@@ -32,7 +29,7 @@ namespace Bentley.ECOM.SharePointPlugin
     public class SharePointViewProvider : ViewProvider
     {
         // Value of the session state reported for an open connection.
-        private const int SessionStateOpen = 160;
+        private const int SessionStateOpen = (int)ConnectionState.Available;
 
         //PersistenceService object
         private PersistenceService m_persistenceService;

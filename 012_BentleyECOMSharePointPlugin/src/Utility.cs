@@ -13,12 +13,16 @@ namespace Bentley.ECOM.SharePointPlugin
   using Bentley.EC.Persistence;
   using Bentley.EC.Persistence.Query;
   using Bentley.Exceptions;
+  using ECObjects = Bentley.ECObjects.ECObjects;
 
   /// <summary>
   /// Utility class for getting useful info from ECSchema.
   /// </summary>
   public abstract class Utility
     {
+    /// <summary>The type system of the keys of this plug-in's navigation nodes.</summary>
+    public const string TYPESYSTEM_ECOBJECTS = Bentley.EC.Persistence.Utility.TYPESYSTEM_ECOBJECTS;
+
     private Utility()
       {
       }
