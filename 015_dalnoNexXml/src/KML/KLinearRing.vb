@@ -39,11 +39,11 @@ Namespace KML
             proXmlTextWriter.ElementStart("LinearRing")
             MyBase.ToKml(proXmlTextWriter)
             For Each loCoordinate As KCoordinates In _points
-                ' Longitude comes before latitude, with altitude appended only when non-zero. For
+                ' Longitude comes before latitude, with altitude appended only when given and non-zero. For
                 ' example, lon 10.5, lat 47.2, alt 0 gives "10.5,47.2"; with alt 300 it gives
                 ' "10.5,47.2,300".
                 lsCoordinates = loCoordinate.Longitude.ToString & "," & loCoordinate.Latitude.ToString
-                If loCoordinate.AltitudeMeters <> 0 Then
+                If loCoordinate.HasAltitude AndAlso loCoordinate.AltitudeMeters <> 0 Then
                     lsCoordinates = lsCoordinates & "," & loCoordinate.AltitudeMeters.ToString
                 End If
                 ' Every tuple gets a space in front, so two points give " 1,2 3,4" with a leading

@@ -417,7 +417,7 @@ Namespace Schema
                         ElseIf element.RefName IsNot Nothing Then
                             sName = element.RefName.Name
                         End If
-                        If element.QualifiedName.Namespace IsNot Nothing Then
+                        If element.QualifiedName.Namespace <> "" Then
                             sNameSpace = element.QualifiedName.Namespace
                         End If
 
@@ -480,7 +480,7 @@ Namespace Schema
                     ElseIf thisElement.RefName IsNot Nothing Then
                         sName = thisElement.RefName.Name
                     End If
-                    If thisElement.QualifiedName.Namespace IsNot Nothing Then
+                    If thisElement.QualifiedName.Namespace <> "" Then
                         sNameSpace = thisElement.QualifiedName.Namespace
                     End If
 

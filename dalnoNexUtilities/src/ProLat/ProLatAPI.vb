@@ -94,7 +94,8 @@ Public Class ProLatAPI
             Dim ldPoint As Double() = loTransform.MathTransform.Transform(New Double() {prdX * ldFrom, prdY * ldFrom, prdZ * ldFrom})
             prdX = ldPoint(0) / ldTo
             prdY = ldPoint(1) / ldTo
-            prdZ = ldPoint(2) / ldTo
+            ' A transform that keeps to the plane gives back x and y only; the height then keeps its value.
+            prdZ = If(ldPoint.Length > 2, ldPoint(2), prdZ * ldFrom) / ldTo
             Return 0
         Catch oEx As Exception
             Throw New Exception("Error in Convert:" & oEx.Message)
