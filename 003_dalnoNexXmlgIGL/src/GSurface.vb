@@ -22,7 +22,6 @@ Option Explicit On
         Me.New()
         Me.name = pvsName
         Me.desc = pvsDesc
-        Me._TINs.name = pvsName
     End Sub
 
     Public ReadOnly Property Boundaries() As GBoundaries
