@@ -111,7 +111,7 @@ static int doc_named_exists(int p, const char *name)
     return 0;
 }
 
-static int scan(const char *rel, int parent)
+static int scan(const char *rel)
 {
     char path[PW_MAXPATH], sub[PW_MAXPATH]; DIR *dir; struct dirent *e; int changed = 0, i, pid = 0, maxid = 0;
     dspath(path, rel);
@@ -122,7 +122,6 @@ static int scan(const char *rel, int parent)
             pid = maxid + 1; P[np].id = pid; newguid(P[np].guid); snprintf(P[np].rel, PW_MAXPATH, "%s", rel); np++; changed = 1;
         }
     }
-    (void)parent;
     if (!(dir = opendir(path))) return changed;
     while ((e = readdir(dir))) {
         struct stat st;
@@ -132,7 +131,7 @@ static int scan(const char *rel, int parent)
         if (S_ISDIR(st.st_mode)) {
             char r[PW_MAXPATH];
             if (*rel) snprintf(r, sizeof r, "%s/%s", rel, e->d_name); else snprintf(r, sizeof r, "%s", e->d_name);
-            changed |= scan(r, pid);
+            changed |= scan(r);
         } else if (pid && !doc_named_exists(pid, e->d_name) && nd < MAXD) {
             maxid = 0;
             for (i = 0; i < nd; i++) if (D[i].id > maxid) maxid = D[i].id;
@@ -173,7 +172,7 @@ static int load(void)
     changed = 0;
     for (i = 0; i < np; i++) { dspath(f, P[i].rel); if (!exists(f)) { P[i--] = P[--np]; changed = 1; } }
     for (i = 0; i < nd; i++) { if (!proj(D[i].proj)) { D[i--] = D[--nd]; changed = 1; continue; } docfile(&D[i], f); if (!exists(f)) { D[i--] = D[--nd]; changed = 1; } }
-    changed |= scan("", 0);
+    changed |= scan("");
     for (i = 0; i < nu; i++) if (!strcmp(U[i], me())) break;
     if (i == nu && nu < MAXU) { int m = 0; for (j = 0; j < nu; j++) if (uid[j] > m) m = uid[j]; uid[nu] = m + 1; snprintf(U[nu], 128, "%s", me()); nu++; changed = 1; }
     sprintf(f, "%s/%s/srs.txt", root, ds);
@@ -246,8 +245,7 @@ int pw_resolve(const char *path, int *p, int *d)
 
 static void working(char *out)
 {
-    const wch *unused = NULL; char f[PW_MAXPATH], line[PW_MAXPATH + 16]; FILE *in;
-    (void)unused;
+    char f[PW_MAXPATH], line[PW_MAXPATH + 16]; FILE *in;
     sprintf(out, "%s/working", root);
     if ((in = fopen(setting_file(f), "r"))) {
         while (fgets(line, sizeof line, in)) { line[strcspn(line, "\r\n")] = 0; if (!strncmp(line, "171=", 4)) to_native(line + 4, out); }
