@@ -2,7 +2,8 @@
 // with its status bar, selection environment, loaded extensions and current tool; its one document with the
 // map, search tolerance, mouse location, command bars and document events. Commands are created from their
 // CLSID (the class carrying that Guid), as the program does. A document is saved to a binary file: each XY
-// event layer (name, connection string, table, X/Y fields) and each extension's settings (IPersistVariant).
+// event layer (name, connection string less any password, table, X/Y fields) and each extension's settings
+// (IPersistVariant).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -255,7 +256,7 @@ namespace ESRI.ArcGIS.ArcMapUI
                 {
                     XYEventSource src = (XYEventSource)l.FeatureClass;
                     w.Write(l.Name);
-                    w.Write(src.TableName.ConnectionString);
+                    w.Write(string.Join(";", src.TableName.ConnectionString.Split(';').Where(part => !part.Trim().StartsWith("Password=", StringComparison.OrdinalIgnoreCase))));
                     w.Write(src.TableName.Name);
                     w.Write(src.Properties.XFieldName);
                     w.Write(src.Properties.YFieldName);

@@ -233,7 +233,12 @@ namespace ESRI.ArcGIS.Geodatabase
                     object[] values = new object[r.FieldCount];
                     r.GetValues(values);
                     for (int i = 0; i < values.Length; i++)
-                        if (values[i] is long) values[i] = Convert.ToInt32(values[i]);
+                    {
+                        string type = r.GetDataTypeName(i).ToUpperInvariant();
+                        if (values[i] is DBNull) continue;
+                        if (type.Contains("REAL") || type.Contains("FLOA") || type.Contains("DOUB")) values[i] = Convert.ToDouble(values[i]);
+                        else if (values[i] is long) values[i] = Convert.ToInt32(values[i]);
+                    }
                     rows.Add(values);
                 }
             }
