@@ -99,14 +99,14 @@ Friend Class NetDatabaseManager
 
     ''' <summary>
     ''' The text before the first ';' picks the provider, ignoring case. An unknown or empty name
-    ''' gives DB_PROVIDER_NOT_SET. The remaining non-blank segments are rejoined, each followed by
+    ''' gives NONE. The remaining non-blank segments are rejoined, each followed by
     ''' ';', without trimming them.
     ''' </summary>
     Friend Function ProviderNameToType(ByVal pvsConnectString As String, ByRef prsNewConnectString As String) As DAL.Constants.ProviderTypes
         Const ch As Char = ";"c
         Dim intCounter As Integer
         Dim achConnectStringParts() As String
-        Dim ev As DAL.Constants.ProviderTypes = DAL.Constants.ProviderTypes.DB_PROVIDER_NOT_SET
+        Dim ev As DAL.Constants.ProviderTypes = DAL.Constants.ProviderTypes.NONE
         Try
             ' Only the whole string is trimmed, so "MYSQL ;..." keeps its space and does not
             ' match. A Nothing argument fails here and is rethrown wrapped, with the ByRef output
@@ -114,15 +114,15 @@ Friend Class NetDatabaseManager
             achConnectStringParts = pvsConnectString.Trim.Split(ch)
             Select Case achConnectStringParts(0).ToUpper
                 Case "DAO"
-                    ev = DAL.Constants.ProviderTypes.DB_PROVIDER_DAO
+                    ev = DAL.Constants.ProviderTypes.DAO
                 Case "MYSQL"
-                    ev = DAL.Constants.ProviderTypes.DB_PROVIDER_LIBMYSQL
+                    ev = DAL.Constants.ProviderTypes.MySQL
                 Case "ORACLE"
-                    ev = DAL.Constants.ProviderTypes.DB_PROVIDER_ORACLE
+                    ev = DAL.Constants.ProviderTypes.MSOracle
                 Case "SQLSERVER"
-                    ev = DAL.Constants.ProviderTypes.DB_PROVIDER_OLEDB
+                    ev = DAL.Constants.ProviderTypes.SqlServer
                 Case Else
-                    ev = DAL.Constants.ProviderTypes.DB_PROVIDER_NOT_SET
+                    ev = DAL.Constants.ProviderTypes.NONE
             End Select
 
             prsNewConnectString = ""
@@ -135,7 +135,7 @@ Friend Class NetDatabaseManager
             ProviderNameToType = ev
         Catch ex As System.Exception
             prsNewConnectString = ""
-            ev = DAL.Constants.ProviderTypes.DB_PROVIDER_NOT_SET
+            ev = DAL.Constants.ProviderTypes.NONE
             Throw (New System.Exception("Error in " & System.Reflection.MethodBase.GetCurrentMethod.Name & " : " & ex.Message))
         End Try
     End Function

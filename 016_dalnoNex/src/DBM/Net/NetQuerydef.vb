@@ -1,6 +1,5 @@
 Imports dalnoNex.IDAO
 Imports dalnoNex.DBM.Net
-Imports dalnoNex.DAL.Error
 Imports dalnoNex.IDAO.IDAOErrors
 Imports System.Runtime.InteropServices
 

@@ -38,7 +38,7 @@ Friend Class OleDatabaseManager
                 Case "DAO"
                     viProviderType = dalnoNex.DAL.Constants.ProviderTypes.Ddtek
                 Case "SQLSERVER"
-                    viProviderType = dalnoNex.DAL.Constants.ProviderTypes.Sql
+                    viProviderType = dalnoNex.DAL.Constants.ProviderTypes.SqlServer
                 Case Else
                     'No need to Optimise - one time only function
                     'Build new provider connection string and RAL Provider Type
@@ -49,7 +49,7 @@ Friend Class OleDatabaseManager
             prsNewConnectString = ""
             ' Starts at 1 to drop the provider segment. Blank segments are skipped, and every kept
             ' segment gets a trailing ';'. For example, "SqlServer;Data Source=a;;Initial
-            ' Catalog=b" gives Sql and "Data Source=a;Initial Catalog=b;".
+            ' Catalog=b" gives SqlServer and "Data Source=a;Initial Catalog=b;".
             For viIndex = 1 To vsSplit.Length - 1
                 If vsSplit(viIndex).Trim <> "" Then
                     prsNewConnectString &= vsSplit(viIndex) & vcDelim
