@@ -498,8 +498,8 @@ namespace Bentley.ECOM.SharePointPlugin
                     {
                     try
                         {
-                        // we need to lock the file as the document is being read
-                        stream.Lock(0, stream.Length);
+                        // we need to lock the file as the document is being read (Unix locks need a writable handle: none there)
+                        if (Environment.OSVersion.Platform != PlatformID.Unix) stream.Lock(0, stream.Length);
 
                         fprpc.PutDocument (connection.RepositoryIdentifier.Location, destinationPath, stream, putOptions, comments, bKeepCheckedOut, properties, new TransferDelegate (this.TransferCallback), progressUpdateEvent);
                         }
@@ -528,7 +528,7 @@ namespace Bentley.ECOM.SharePointPlugin
                         }
                     finally
                         {
-                        stream.Unlock(0, stream.Length);
+                        if (Environment.OSVersion.Platform != PlatformID.Unix) stream.Unlock(0, stream.Length);
                         }
                     }
                 }
