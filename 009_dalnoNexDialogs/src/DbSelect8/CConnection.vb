@@ -19,9 +19,9 @@ Public Class CConnection
             ' maps to None.
             Select Case pvsDriver
                 Case "SQL Server"
-                    Return ProviderTypes.SQL
+                    Return ProviderTypes.SqlServer
                 Case "Microsoft ODBC for Oracle"
-                    Return ProviderTypes.Oracle
+                    Return ProviderTypes.MSOracle
                 Case Else
                     Return ProviderTypes.None
             End Select

@@ -27,7 +27,7 @@ Friend Class clsDbProvider
         Get
             ' Only SQL has a master database name; every other provider gives Nothing.
             Select Case _ProviderType
-                Case ProviderTypes.SQL
+                Case ProviderTypes.SqlServer
                     Return "MASTER"
             End Select
             Return Nothing
@@ -49,7 +49,7 @@ Friend Class clsDbProvider
                     ' authentication give "Driver={SQL
                     ' Server};SERVER=srv;DATABASE=db;Trusted_Connection=yes;".
                     Select Case _ProviderType
-                        Case ProviderTypes.SQL
+                        Case ProviderTypes.SqlServer
                             sRetVal = "Driver={SQL Server};" & "SERVER=" & pvsServer & ";" & "DATABASE=" & pvsDatabase & ";"
                             If pvbUseWindowsAuthentication Then
                                 sRetVal &= "Trusted_Connection=yes;"

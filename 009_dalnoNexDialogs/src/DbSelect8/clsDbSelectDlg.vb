@@ -63,11 +63,11 @@ Public Class clsDbSelectDlg
   Private _DescriptionFieldType As String
 
   ''' <summary>
-  ''' Only SQL_NATIVE_CLIENT is supported. The first entry is DefaultProviderType, so this array
+  ''' Only SqlServer is supported. The first entry is DefaultProviderType, so this array
   ''' must never be empty.
   ''' </summary>
   Private _SupportedProviderTypes() As Constants.ProviderTypes = new Constants.ProviderTypes() _
-    {Constants.ProviderTypes.SQL_NATIVE_CLIENT}.ToArray
+    {Constants.ProviderTypes.SqlServer}.ToArray
 
 #End Region
 
@@ -835,7 +835,7 @@ Public Class clsDbSelectDlg
 
   ''' <summary>
   ''' Connects at server level and asks the provider whether pvsDestDbName exists. Any exception
-  ''' returns False. Only SQL_NATIVE_CLIENT gets a connection string here.
+  ''' returns False. Only SqlServer gets a connection string here.
   ''' </summary>
   Public Function DatabaseExistsFnB(ByVal pviProviderType As Integer, _
       ByVal pvsDestDbServer As String, ByVal pvsDestDbName As String, _
@@ -845,7 +845,7 @@ Public Class clsDbSelectDlg
 
       lConnection.ProviderType = pviProviderType
       Select Case pviProviderType
-        Case Constants.ProviderTypes.SQL_NATIVE_CLIENT
+        Case Constants.ProviderTypes.SqlServer
           ' An empty user name selects the connection string without credentials; with
           ' credentials, the connection goes to master.
           If pvsUserName = "" Then
@@ -886,7 +886,7 @@ Public Class clsDbSelectDlg
 
       lConnection = New Global.dalnoNex.RAL.CRALConnection
       Select Case pviProviderType
-        Case Constants.ProviderTypes.SQL_NATIVE_CLIENT
+        Case Constants.ProviderTypes.SqlServer
           lConnection.ProviderType = pviProviderType
           If pvsUserName = "" Then
             lConnection.ConnectionString = lConnection.ConnectStringNet1(pvsDestDbServer)
@@ -894,7 +894,7 @@ Public Class clsDbSelectDlg
             lConnection.ConnectionString = lConnection.ConnectStringNetUP(pvsDestDbServer, "master", pvsUserName, pvsPassword)
           End If
 
-        Case Constants.ProviderTypes.OLE_DB_2
+        Case Constants.ProviderTypes.OleDb
           lConnection.ProviderType = pviProviderType
           ' The database name is not used for this server-level connection.
           lConnection.ConnectionString = lConnection.ConnectStringNetUP(pvsDestDbServer, "ignored", pvsUserName, pvsPassword)
@@ -995,7 +995,7 @@ Public Class clsDbSelectDlg
 
       loDatabaseManager = New Global.dalnoNex.IDAO.DatabaseManager
       ' The IDAO database manager expects the upper-case provider name and ";" in front of the
-      ' connection string, such as "SQL_NATIVE_CLIENT;" followed by the string.
+      ' connection string, such as "SQLSERVER;" followed by the string.
       lsDbConnectionString = ProviderTypeToString(ProviderType) & ";"
       loDatabase = loDatabaseManager.OpenDatabase("", False, True, lsDbConnectionString & loConnection.ConnectionString)
 

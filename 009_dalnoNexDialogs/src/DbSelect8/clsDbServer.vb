@@ -31,7 +31,7 @@ Namespace DbSelect8
 
         ''' <summary>
         ''' A blank or whitespace ServerName returns at once and raises no event. On any exception
-        ''' the flags are reset and no event is raised. Only prvSQLClient runs a query; any other
+        ''' the flags are reset and no event is raised. Only SqlServer runs a query; any other
         ''' provider still raises the event with Databases unchanged.
         ''' </summary>
         Friend Sub DbListGet()
@@ -39,7 +39,7 @@ Namespace DbSelect8
                 If Me.ServerName.Trim = "" Then Exit Sub
                 Start_DbListGet()
                 Select Case ProviderType
-                    Case DAL.Constants.ProviderTypes.prvSQLClient
+                    Case DAL.Constants.ProviderTypes.SqlServer
 
                         Dim theConn As New SqlClient.SqlConnection(Me._ConnectionString)
                         Dim cmd As SqlClient.SqlDataAdapter
