@@ -64,7 +64,7 @@ namespace dalnoNex.DAL
 
 		public string ConnectString()
 		{
-			return _Provider.ConnectString(this.ServerName, this.DatabaseName, null, null);
+			return _Provider.ConnectString(this.ServerName, this.DatabaseName, "", "");
 		}
 
 		public string ConnectString(string pvsServer)

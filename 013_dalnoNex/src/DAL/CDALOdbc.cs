@@ -509,6 +509,7 @@ namespace dalnoNex.DAL
                         {
                             while (MyDataReader.Read())
                             {
+                                LE = new CListEntry();
                                 if (!MyDataReader.IsDBNull(0))
                                 {
                                     LE.Name = MyDataReader.GetString(0);

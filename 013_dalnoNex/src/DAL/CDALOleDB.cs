@@ -86,7 +86,7 @@ namespace dalnoNex.DAL
 				{
 					OleDbCommand cmm = new OleDbCommand(pvsCommand, conn);
 					conn.Open();
-					for(i = 0; i < prsParameterNamesV.GetUpperBound(0); i++)
+					for(i = 0; i <= prsParameterNamesV.GetUpperBound(0); i++)
 					{
 						OleDbParameter op = new OleDbParameter(prsParameterNamesV[i], proParameterValuesV[i]);
 						cmm.Parameters.Add(op);

@@ -156,7 +156,7 @@ namespace dalnoNex.RAL
             string vsConnectString = "";
 
             if (bProviderCreated)
-                vsConnectString = _Provider.ConnectStringUP(ServerName, DatabaseName, null, null);
+                vsConnectString = _Provider.ConnectStringUP(ServerName, DatabaseName, "", "");
 
             return vsConnectString;
         }
