@@ -42,7 +42,7 @@ Public Class frmLocateProjectedSystem
         ' "A^B|C^D" gives two list items.
         For Each strListItem In astrResults
             astrFields = Split(strListItem, "^")
-            lstResults.Items.Add(New belleLiaGeoSystemListItem(astrFields(0), astrFields(1)))
+            lstResults.Items.Add(New gINTGeoSystemListItem(astrFields(0), astrFields(1)))
         Next
 
         Me.Cursor = Windows.Forms.Cursors.Default
@@ -77,7 +77,7 @@ Public Class frmLocateProjectedSystem
     End Sub
 
     Private Sub cmdDetailsForSelected_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmdDetailsForSelected.Click
-        Dim oSysListItem As belleLiaGeoSystemListItem
+        Dim oSysListItem As gINTGeoSystemListItem
         ' The details button is enabled only while an item is selected, so SelectedItem is set
         ' here.
         oSysListItem = lstResults.SelectedItem
