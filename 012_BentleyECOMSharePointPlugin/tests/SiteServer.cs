@@ -28,7 +28,11 @@ public class SiteServer
         int port = ((IPEndPoint)probe.LocalEndpoint).Port;
         probe.Stop();
         new Thread(() => SharePointServer.Program.Main(new[] { port.ToString(), Folder })) { IsBackground = true }.Start();
-        Thread.Sleep(1000);
+        for (int i = 0; i < 100; i++)   // until the server listens, 10 s at most
+        {
+            try { using (new TcpClient("127.0.0.1", port)) break; }
+            catch (SocketException) { Thread.Sleep(100); }
+        }
         SiteUrl = "http://127.0.0.1:" + port + "/sites/demo";
         Environment.SetEnvironmentVariable("ECOM_WORKDIR", Path.Combine(Folder, ".work"));
     }

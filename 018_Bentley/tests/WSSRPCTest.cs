@@ -23,7 +23,11 @@ public class WSSRPCTest
         int port = ((IPEndPoint)probe.LocalEndpoint).Port;
         probe.Stop();
         new Thread(() => SharePointServer.Program.Main(new[] { port.ToString(), folder })) { IsBackground = true }.Start();
-        Thread.Sleep(1000);
+        for (int i = 0; i < 100; i++)   // until the server listens, 10 s at most
+        {
+            try { using (new TcpClient("127.0.0.1", port)) break; }
+            catch (SocketException) { Thread.Sleep(100); }
+        }
         m_siteUrl = "http://127.0.0.1:" + port + "/sites/demo";
     }
 
