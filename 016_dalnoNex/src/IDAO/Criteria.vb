@@ -95,6 +95,22 @@ Namespace IDAO
         End Property
 
         ''' <summary>
+        ''' IsTrue under the name NetRecordset calls it by.
+        ''' </summary>
+        Default ReadOnly Property Item(ByVal pvoValue As Object) As Boolean
+            Get
+                Return IsTrue(pvoValue)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' IsTrue under the name OleRecordset calls it by.
+        ''' </summary>
+        Function CompareFieldValue(ByVal pvoValue As Object) As Boolean
+            Return IsTrue(pvoValue)
+        End Function
+
+        ''' <summary>
         ''' Defaults are an empty name and operator, no value and dbTypeNotSet.
         ''' </summary>
         Sub New()

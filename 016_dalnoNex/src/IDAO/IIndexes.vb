@@ -17,6 +17,12 @@ Namespace IDAO
     Delegate Sub Index_Field_DeleteEventHandler(ByVal pvsIndexName As String, ByVal pvsFieldName As String)
     Delegate Sub Index_Field_RenameEventHandler(ByVal pvsIndexName As String, ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
     Delegate Sub Index_RenameEventHandler(ByVal pvsOldIndexName As String, ByVal pvsNewIndexName As String)
+    Event Index_Append As Index_AppendEventHandler
+    Event Index_Delete As Index_DeleteEventHandler
+    Event Index_Rename As Index_RenameEventHandler
+    Event Index_Field_Append As Index_Field_AppendEventHandler
+    Event Index_Field_Delete As Index_Field_DeleteEventHandler
+    Event Index_Field_Rename As Index_Field_RenameEventHandler
 
     ''' <summary>
     ''' No Item member is declared, so members are reached by enumeration.
@@ -24,6 +30,8 @@ Namespace IDAO
     Sub Append(ByVal pvoIndex As IIndex)
 
     ReadOnly Property Count() As Integer
+
+    Default ReadOnly Property Item(ByVal pvoIndex As Object) As IIndex
 
     Sub Delete(ByVal pvsName As String)
 

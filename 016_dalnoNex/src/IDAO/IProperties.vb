@@ -9,10 +9,14 @@ Namespace IDAO
 
     Delegate Sub Property_AppendEventHandler(ByVal pvoProperty As IProperty)
     Delegate Sub Property_DeleteEventHandler(ByVal pvsPropertyName As String)
+    Event Property_Append As Property_AppendEventHandler
+    Event Property_Delete As Property_DeleteEventHandler
 
     Sub Append(ByVal pvoProperty As IProperty)
 
     ReadOnly Property Count() As Integer
+
+    Default ReadOnly Property Item(ByVal pvoIndex As Object) As IProperty
 
     ''' <summary>
     ''' The name is passed ByRef, unlike the other Delete members, so an implementation can

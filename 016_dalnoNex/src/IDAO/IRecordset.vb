@@ -12,6 +12,7 @@ Namespace IDAO
     ''' same name cannot be told apart by it.
     ''' </summary>
     Delegate Sub Recordset_CloseEventHandler(ByVal pvsRecordsetName As String)
+    Event Recordset_Close As Recordset_CloseEventHandler
 
     Property AbsolutePosition() As Integer
 

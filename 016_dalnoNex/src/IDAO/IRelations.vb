@@ -25,6 +25,8 @@ Namespace IDAO
 
     ReadOnly Property Count() As Integer
 
+    Default ReadOnly Property Item(ByVal pvoIndex As Object) As IRelation
+
     Sub Delete(ByVal pvsName As String)
 
     Function Exists(ByVal pvsRelationName As String) As Boolean

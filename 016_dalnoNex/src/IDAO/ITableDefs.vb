@@ -44,6 +44,8 @@ Namespace IDAO
 
     ReadOnly Property Count As Int32
 
+    Default ReadOnly Property Item(ByVal pvoIndex As Object) As ITabledef
+
     ''' <summary>
     ''' Delete and Exists identify a table by its name, while Append takes the object.
     ''' </summary>

@@ -147,7 +147,7 @@ Namespace DBM.Any
     End Set
   End Property
 
-  ReadOnly Property GetChunk(pvlOffset As Integer, pvlNumBytes As Integer) As Object Implements dalnoNex.IDAO.IField.GetChunk
+  ReadOnly Property GetChunk(pvlOffset As Integer, pvlNumBytes As Integer) As Object
     Get
       Throw New InvalidOperationException("AnyTabledefField.GetChunk()")
     End Get

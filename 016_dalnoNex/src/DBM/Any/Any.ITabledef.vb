@@ -19,10 +19,10 @@ Namespace DBM.Any
   ''' </summary>
   Private _DateCreated = Nothing
   ''' <summary>
-  ''' The Fields setter converts any IFields it receives to AnyTabledefFields, so only that type or
+  ''' The Fields setter converts any IFields it receives to Fields, so only that type or
   ''' Nothing can be stored. The same holds for Indexes and Properties.
   ''' </summary>
-  Private _Fields As AnyTabledefFields = Nothing
+  Private _Fields As Fields = Nothing
   Private _Indexes As Indexes = Nothing
   ''' <summary>
   ''' Never assigned in this class, so LastUpdated always returns Nothing.

@@ -8,8 +8,8 @@ Namespace DBM.Any
         Implements System.Collections.IEnumerable
 
 
-        Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler
-        Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler
+        Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler Implements IFields.Field_Property_Append
+        Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler Implements IFields.Field_Property_Delete
         Private WithEvents _Items As VBA.Collection
 
         Public Property Items() As VBA.Collection Implements IFields.Items
@@ -21,9 +21,9 @@ Namespace DBM.Any
             End Set
         End Property
 
-        Friend Event Field_Append As IFields.Field_AppendEventHandler
-        Friend Event Field_Rename As IFields.Field_RenameEventHandler
-        Friend Event Field_Delete As IFields.Field_DeleteEventHandler
+        Friend Event Field_Append As IFields.Field_AppendEventHandler Implements IFields.Field_Append
+        Friend Event Field_Rename As IFields.Field_RenameEventHandler Implements IFields.Field_Rename
+        Friend Event Field_Delete As IFields.Field_DeleteEventHandler Implements IFields.Field_Delete
 
         Public Sub Append(ByVal pvoField As IField) Implements IFields.Append
             Try
@@ -262,7 +262,7 @@ Namespace DBM.Any
             End Try
         End Function
 
-        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IRelation
+        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IRelation Implements dalnoNex.IDAO.IRelations.Item
             Get
                 Try
                     If TypeOf pvoIndex Is String Then

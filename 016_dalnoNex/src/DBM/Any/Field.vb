@@ -110,7 +110,7 @@ Namespace DBM.Any
         ''' <summary>
         ''' Not part of IField. Only code in this assembly can handle it.
         ''' </summary>
-        Friend Event Field_Rename As IField.Field_RenameEventHandler
+        Friend Event Field_Rename As IField.Field_RenameEventHandler Implements IField.Field_Rename
         Public Property ForeignName() As String Implements IField.ForeignName
 			Get
 				ForeignName = _ForeignName

@@ -37,9 +37,9 @@ Namespace DBM.Any
     End Property
 
     ' Collection Events
-    Private Event Field_Append(ByVal pvoField As dalnoNex.IDAO.IField) Implements dalnoNex.IDAO.IFields.Field_Append
-    Private Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String) Implements dalnoNex.IDAO.IFields.Field_Rename
-    Private Event Field_Delete(ByVal pvsFieldName As String) Implements dalnoNex.IDAO.IFields.Field_Delete
+    Friend Event Field_Append(ByVal pvoField As dalnoNex.IDAO.IField) Implements dalnoNex.IDAO.IFields.Field_Append
+    Friend Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String) Implements dalnoNex.IDAO.IFields.Field_Rename
+    Friend Event Field_Delete(ByVal pvsFieldName As String) Implements dalnoNex.IDAO.IFields.Field_Delete
 
 
     ' Field Collection Methods

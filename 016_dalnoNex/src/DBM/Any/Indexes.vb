@@ -87,7 +87,7 @@ Namespace DBM.Any
     End Function
     ' This property, accessible at run time only, specifies the Field object 
     ' or object variable, by name or ordinal number, in the collection. 
-    Default Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.IIndex
+    Default Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.IIndex Implements dalnoNex.IDAO.IIndexes.Item
       Get
         Try
           ' Strings are looked up by collection key. Short and Integer are 0-based positions

@@ -106,7 +106,7 @@ Namespace DBM.Any
     End Function
 
     ' Retrieves a Property with the specified index from the Properties Collection
-    Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.IProperty
+    Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.IProperty Implements dalnoNex.IDAO.IProperties.Item
         Get
             Dim loError As System.Exception
 

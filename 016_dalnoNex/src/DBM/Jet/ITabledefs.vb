@@ -25,7 +25,11 @@ Friend Class JetTabledefs
     Friend Event Table_Rename As IDAO.ITabledefs.Table_RenameEventHandler Implements IDAO.ITabledefs.Table_Rename
 
     Public Sub Append(ByVal proTableDef As IDAO.ITabledef) Implements IDAO.ITabledefs.Append
-        Throw New NotImplementedException("Append")
+        Try
+            _Tabledefs.Append(CType(proTableDef, JetTabledef)._Tabledef)
+        Catch ex As Exception
+            Throw New Exception("Error in Append(): " & ex.Message)
+        End Try
     End Sub
     Public ReadOnly Property Count() As Integer Implements IDAO.ITabledefs.Count
         Get
@@ -60,7 +64,7 @@ Friend Class JetTabledefs
             Throw New Exception("Error in GetEnumerator(): " & ex.Message)
         End Try
     End Function
-    Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.ITabledef
+    Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.ITabledef Implements dalnoNex.IDAO.ITabledefs.Item
         Get
             Try
                 ' pvoIndex is passed through unchanged, so it takes whatever the underlying Item

@@ -102,7 +102,7 @@ End Class
 Friend Class JetRelation
     Implements IDAO.IRelation
 
-    Private _Relation As gInt8d.DRelation = Nothing
+    Friend _Relation As gInt8d.DRelation = Nothing
 
     ''' <summary>
     ''' With this constructor _Relation stays Nothing. Every member then fails and is rethrown with
@@ -253,11 +253,11 @@ Friend Class JetRelation
         End Try
     End Function
 
-    Friend Event Relation_Field_Append As dalnoNex.IDAO.IRelation.Relation_Field_AppendEventHandler
+    Friend Event Relation_Field_Append As dalnoNex.IDAO.IRelation.Relation_Field_AppendEventHandler Implements dalnoNex.IDAO.IRelation.Relation_Field_Append
 
-    Friend Event Relation_Field_Delete As dalnoNex.IDAO.IRelation.Relation_Field_DeleteEventHandler
+    Friend Event Relation_Field_Delete As dalnoNex.IDAO.IRelation.Relation_Field_DeleteEventHandler Implements dalnoNex.IDAO.IRelation.Relation_Field_Delete
 
-    Friend Event Relation_Field_Rename As dalnoNex.IDAO.IRelation.Relation_Field_RenameEventHandler
+    Friend Event Relation_Field_Rename As dalnoNex.IDAO.IRelation.Relation_Field_RenameEventHandler Implements dalnoNex.IDAO.IRelation.Relation_Field_Rename
 
     Public Property Fields() As dalnoNex.IDAO.IFields Implements dalnoNex.IDAO.IRelation.Fields
         Get
@@ -316,7 +316,7 @@ Friend Class JetRelation
         End Set
     End Property
 
-    Friend Event Relation_Rename As dalnoNex.IDAO.IRelation.Relation_RenameEventHandler
+    Friend Event Relation_Rename As dalnoNex.IDAO.IRelation.Relation_RenameEventHandler Implements dalnoNex.IDAO.IRelation.Relation_Rename
 
     Public Property Name() As String Implements IDAO.IRelation.Name
         Get
@@ -434,18 +434,18 @@ Friend Class JetRelations
     Friend Event Relation_Rename As dalnoNex.IDAO.IRelations.Relation_RenameEventHandler
 
     '' <summary>
-    ''   Appending a <see cref="dalnoNex.IDAO.IRelation">Relation</see> object
-    '' is not supported.
+    ''   Appends a <see cref="dalnoNex.IDAO.IRelation">Relation</see> object made by
+    '' CreateRelation to the engine's collection.
     '' </summary>
     '' <param name="pvoRelation">
-    ''   A Relation object.
+    ''   A Jet Relation object.
     '' </param>
-    '' <remarks>
-    ''   Always throws a NotImplementedException.
-    '' </remarks>
     Public Sub Append(ByVal pvoRelation As IDAO.IRelation) Implements IDAO.IRelations.Append
-        ' Relations cannot be added through this wrapper, so callers must not rely on Append.
-        Throw New System.NotImplementedException("Append")
+        Try
+            _Relations.Append(CType(pvoRelation, JetRelation)._Relation)
+        Catch ex As Exception
+            Throw New Exception("Error in Append(): " & ex.Message)
+        End Try
     End Sub
 
     '' <summary>
@@ -513,7 +513,7 @@ Friend Class JetRelations
         End Try
     End Function
 
-    Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.IRelation
+    Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.IRelation Implements dalnoNex.IDAO.IRelations.Item
         Get
             Try
                 ' The index is passed to the engine unchanged, so either an ordinal or a relation

@@ -13,7 +13,7 @@ Friend Class JetField
     ''' fails with a wrapped Exception. Caption, CaptionIsVertical, Description and IsModified still
     ''' work because they do not read it.
     ''' </summary>
-    Private _Field As gInt8d.DField
+    Friend _Field As gInt8d.DField
     Private _IsInitialized As Boolean
     Private _IsModified As Boolean
     ''' <summary>

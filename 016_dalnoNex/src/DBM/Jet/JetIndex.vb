@@ -17,7 +17,7 @@ Namespace DBM.Jet
         ''' This is Nothing after the parameterless constructor, and every property then fails with
         ''' its wrapper message.
         ''' </summary>
-        Private _Index As belleLia8d.DIndex
+        Friend _Index As belleLia8d.DIndex
 
         Public Sub New()
             _Index = Nothing

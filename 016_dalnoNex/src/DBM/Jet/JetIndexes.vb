@@ -33,9 +33,13 @@ Namespace DBM.Jet
         End Sub
 
 
-        Friend Event Index_Append As IDAO.IIndexes.Index_AppendEventHandler
+        Friend Event Index_Append As IDAO.IIndexes.Index_AppendEventHandler Implements IDAO.IIndexes.Index_Append
         Public Sub Append(ByVal pvoIndex As IDAO.IIndex) Implements IDAO.IIndexes.Append
-            Throw New NotImplementedException("Append(index)")
+            Try
+                _Indexes.Append(CType(pvoIndex, JetIndex)._Index)
+            Catch ex As Exception
+                Throw New Exception("Error in Append(index): " & ex.Message)
+            End Try
         End Sub
 
         Public ReadOnly Property Count() As Integer Implements IDAO.IIndexes.Count
@@ -48,7 +52,7 @@ Namespace DBM.Jet
             End Get
         End Property
 
-        Friend Event Index_Delete As IDAO.IIndexes.Index_DeleteEventHandler
+        Friend Event Index_Delete As IDAO.IIndexes.Index_DeleteEventHandler Implements IDAO.IIndexes.Index_Delete
         Public Sub Delete(ByVal pvsName As String) Implements IDAO.IIndexes.Delete
             Try
                 _Indexes.Delete(pvsName)
@@ -73,7 +77,7 @@ Namespace DBM.Jet
             End Try
         End Function
 
-        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IIndex
+        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IIndex Implements dalnoNex.IDAO.IIndexes.Item
             Get
                 Dim pIndex As DIndex
                 Dim pJetIndex As JetIndex
@@ -90,11 +94,11 @@ Namespace DBM.Jet
             End Get
         End Property
 
-        Friend Event Index_Rename As IDAO.IIndexes.Index_RenameEventHandler
+        Friend Event Index_Rename As IDAO.IIndexes.Index_RenameEventHandler Implements IDAO.IIndexes.Index_Rename
 
-        Friend Event Index_Field_Append As IDAO.IIndexes.Index_Field_AppendEventHandler
-        Friend Event Index_Field_Delete As IDAO.IIndexes.Index_Field_DeleteEventHandler
-        Friend Event Index_Field_Rename As IDAO.IIndexes.Index_Field_RenameEventHandler
+        Friend Event Index_Field_Append As IDAO.IIndexes.Index_Field_AppendEventHandler Implements IDAO.IIndexes.Index_Field_Append
+        Friend Event Index_Field_Delete As IDAO.IIndexes.Index_Field_DeleteEventHandler Implements IDAO.IIndexes.Index_Field_Delete
+        Friend Event Index_Field_Rename As IDAO.IIndexes.Index_Field_RenameEventHandler Implements IDAO.IIndexes.Index_Field_Rename
 
         Public Sub Refresh() Implements IDAO.IIndexes.Refresh
             Try

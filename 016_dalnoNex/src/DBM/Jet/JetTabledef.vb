@@ -15,7 +15,7 @@ Namespace DBM.Jet
     ' //////////////////////////////////////////////////
     ' Variables, Constants, & Enums
     ' //////////////////////////////////////////////////
-    Private _Tabledef As gInt8d.DTabledef
+    Friend _Tabledef As gInt8d.DTabledef
 
     ' //////////////////////////////////////////////////
     ' Constructor and Destructor
@@ -169,11 +169,11 @@ Namespace DBM.Jet
     End Property
 
 
-    Friend Event Table_Field_Append As dalnoNex.IDAO.ITabledef.Table_Field_AppendEventHandler
-    Friend Event Table_Field_Delete As dalnoNex.IDAO.ITabledef.Table_Field_DeleteEventHandler
-    Friend Event Table_Field_Rename As dalnoNex.IDAO.ITabledef.Table_Field_RenameEventHandler
-    Friend Event Table_Field_Property_Append As dalnoNex.IDAO.ITabledef.Table_Field_Property_AppendEventHandler
-    Friend Event Table_Field_Property_Delete As dalnoNex.IDAO.ITabledef.Table_Field_Property_DeleteEventHandler
+    Friend Event Table_Field_Append As dalnoNex.IDAO.ITabledef.Table_Field_AppendEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Field_Append
+    Friend Event Table_Field_Delete As dalnoNex.IDAO.ITabledef.Table_Field_DeleteEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Field_Delete
+    Friend Event Table_Field_Rename As dalnoNex.IDAO.ITabledef.Table_Field_RenameEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Field_Rename
+    Friend Event Table_Field_Property_Append As dalnoNex.IDAO.ITabledef.Table_Field_Property_AppendEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Field_Property_Append
+    Friend Event Table_Field_Property_Delete As dalnoNex.IDAO.ITabledef.Table_Field_Property_DeleteEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Field_Property_Delete
 
     Public Property Indexes() As dalnoNex.IDAO.IIndexes Implements dalnoNex.IDAO.ITabledef.Indexes
         Get
@@ -192,12 +192,12 @@ Namespace DBM.Jet
         End Set
     End Property
 
-    Friend Event Table_Index_Append As dalnoNex.IDAO.ITabledef.Table_Index_AppendEventHandler
-    Friend Event Table_Index_Delete As dalnoNex.IDAO.ITabledef.Table_Index_DeleteEventHandler
-    Friend Event Table_Index_Rename As dalnoNex.IDAO.ITabledef.Table_Index_RenameEventHandler
-    Friend Event Table_Index_Field_Append As dalnoNex.IDAO.ITabledef.Table_Index_Field_AppendEventHandler
-    Friend Event Table_Index_Field_Delete As dalnoNex.IDAO.ITabledef.Table_Index_Field_DeleteEventHandler
-    Friend Event Table_Index_Field_Rename As dalnoNex.IDAO.ITabledef.Table_Index_Field_RenameEventHandler
+    Friend Event Table_Index_Append As dalnoNex.IDAO.ITabledef.Table_Index_AppendEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Index_Append
+    Friend Event Table_Index_Delete As dalnoNex.IDAO.ITabledef.Table_Index_DeleteEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Index_Delete
+    Friend Event Table_Index_Rename As dalnoNex.IDAO.ITabledef.Table_Index_RenameEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Index_Rename
+    Friend Event Table_Index_Field_Append As dalnoNex.IDAO.ITabledef.Table_Index_Field_AppendEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Index_Field_Append
+    Friend Event Table_Index_Field_Delete As dalnoNex.IDAO.ITabledef.Table_Index_Field_DeleteEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Index_Field_Delete
+    Friend Event Table_Index_Field_Rename As dalnoNex.IDAO.ITabledef.Table_Index_Field_RenameEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Index_Field_Rename
 
     ReadOnly Property LastUpdated() As Object Implements dalnoNex.IDAO.ITabledef.LastUpdated
         Get
@@ -211,7 +211,7 @@ Namespace DBM.Jet
         End Get
     End Property
 
-    Friend Event Table_Rename As dalnoNex.IDAO.ITabledef.Table_RenameEventHandler
+    Friend Event Table_Rename As dalnoNex.IDAO.ITabledef.Table_RenameEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Rename
 
     Public Property Name() As String Implements dalnoNex.IDAO.ITabledef.Name
         Get
@@ -266,8 +266,8 @@ Namespace DBM.Jet
         End Set
     End Property
 
-    Friend Event Table_Property_Append As dalnoNex.IDAO.ITabledef.Table_Property_AppendEventHandler
-    Friend Event Table_Property_Delete As dalnoNex.IDAO.ITabledef.Table_Property_DeleteEventHandler
+    Friend Event Table_Property_Append As dalnoNex.IDAO.ITabledef.Table_Property_AppendEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Property_Append
+    Friend Event Table_Property_Delete As dalnoNex.IDAO.ITabledef.Table_Property_DeleteEventHandler Implements dalnoNex.IDAO.ITabledef.Table_Property_Delete
 
 
     ReadOnly Property RecordCount() As Integer Implements dalnoNex.IDAO.ITabledef.RecordCount

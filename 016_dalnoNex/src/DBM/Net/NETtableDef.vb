@@ -61,12 +61,12 @@ Friend Class NetTableDef
     ''' <summary>
     ''' These events are Friend, so only code in this assembly can subscribe to them.
     ''' </summary>
-    Friend Event Table_Field_Append As IDAO.ITabledef.Table_Field_AppendEventHandler
-    Friend Event Table_Field_Delete As IDAO.ITabledef.Table_Field_DeleteEventHandler
-    Friend Event Table_Field_Rename As IDAO.ITabledef.Table_Field_RenameEventHandler
+    Friend Event Table_Field_Append As IDAO.ITabledef.Table_Field_AppendEventHandler Implements IDAO.ITabledef.Table_Field_Append
+    Friend Event Table_Field_Delete As IDAO.ITabledef.Table_Field_DeleteEventHandler Implements IDAO.ITabledef.Table_Field_Delete
+    Friend Event Table_Field_Rename As IDAO.ITabledef.Table_Field_RenameEventHandler Implements IDAO.ITabledef.Table_Field_Rename
 
-    Friend Event Table_Field_Property_Append As IDAO.ITabledef.Table_Field_Property_AppendEventHandler
-    Friend Event Table_Field_Property_Delete As IDAO.ITabledef.Table_Field_Property_DeleteEventHandler
+    Friend Event Table_Field_Property_Append As IDAO.ITabledef.Table_Field_Property_AppendEventHandler Implements IDAO.ITabledef.Table_Field_Property_Append
+    Friend Event Table_Field_Property_Delete As IDAO.ITabledef.Table_Field_Property_DeleteEventHandler Implements IDAO.ITabledef.Table_Field_Property_Delete
 #End Region
 
     Private WithEvents _Fields As New NetFields
@@ -156,13 +156,13 @@ Friend Class NetTableDef
 
     ' function Indexes() As dao.Indexes
 #Region "Table_Index Event Definitions"
-    Friend Event Table_Index_Append As IDAO.ITabledef.Table_Index_AppendEventHandler
-    Friend Event Table_Index_Delete As IDAO.ITabledef.Table_Index_DeleteEventHandler
-    Friend Event Table_Index_Rename As IDAO.ITabledef.Table_Index_RenameEventHandler
+    Friend Event Table_Index_Append As IDAO.ITabledef.Table_Index_AppendEventHandler Implements IDAO.ITabledef.Table_Index_Append
+    Friend Event Table_Index_Delete As IDAO.ITabledef.Table_Index_DeleteEventHandler Implements IDAO.ITabledef.Table_Index_Delete
+    Friend Event Table_Index_Rename As IDAO.ITabledef.Table_Index_RenameEventHandler Implements IDAO.ITabledef.Table_Index_Rename
 
-    Friend Event Table_Index_Field_Append As IDAO.ITabledef.Table_Index_Field_AppendEventHandler
-    Friend Event Table_Index_Field_Delete As IDAO.ITabledef.Table_Index_Field_DeleteEventHandler
-    Friend Event Table_Index_Field_Rename As IDAO.ITabledef.Table_Index_Field_RenameEventHandler
+    Friend Event Table_Index_Field_Append As IDAO.ITabledef.Table_Index_Field_AppendEventHandler Implements IDAO.ITabledef.Table_Index_Field_Append
+    Friend Event Table_Index_Field_Delete As IDAO.ITabledef.Table_Index_Field_DeleteEventHandler Implements IDAO.ITabledef.Table_Index_Field_Delete
+    Friend Event Table_Index_Field_Rename As IDAO.ITabledef.Table_Index_Field_RenameEventHandler Implements IDAO.ITabledef.Table_Index_Field_Rename
 #End Region
 
     Private WithEvents _Indexes As New NetIndexes
@@ -265,7 +265,7 @@ Friend Class NetTableDef
     Private _LastUpdated As Object = Nothing
 
     ' function Name() As String
-    Friend Event Table_Rename As IDAO.ITabledef.Table_RenameEventHandler
+    Friend Event Table_Rename As IDAO.ITabledef.Table_RenameEventHandler Implements IDAO.ITabledef.Table_Rename
 
     Public Property Name() As String Implements IDAO.ITabledef.Name
         Get
@@ -289,8 +289,8 @@ Friend Class NetTableDef
 
     ' function Properties() As dao.Properties
 #Region "Table_Property Event Definitions"
-    Friend Event Table_Property_Append As IDAO.ITabledef.Table_Property_AppendEventHandler
-    Friend Event Table_Property_Delete As IDAO.ITabledef.Table_Property_DeleteEventHandler
+    Friend Event Table_Property_Append As IDAO.ITabledef.Table_Property_AppendEventHandler Implements IDAO.ITabledef.Table_Property_Append
+    Friend Event Table_Property_Delete As IDAO.ITabledef.Table_Property_DeleteEventHandler Implements IDAO.ITabledef.Table_Property_Delete
 #End Region
 
     Private WithEvents _Properties As New NetProperties

@@ -115,10 +115,10 @@ Friend Class NetConnection
             Element = Doc.CreateElement("Connection")
             Doc.AppendChild(Element)
 
-            Element.AppendChild(Library.CreateElementAndString(Doc, "DatabaseName", DatabaseName))
+            Element.AppendChild(Xml.Library.CreateElementAndString(Doc, "DatabaseName", DatabaseName))
             ' The enum is stored by member name, so renaming a member changes the saved XML.
-            Element.AppendChild(Library.CreateElementAndString(Doc, "ProviderType", ProviderType.ToString))
-            Element.AppendChild(Library.CreateElementAndString(Doc, "ServerName", ServerName))
+            Element.AppendChild(Xml.Library.CreateElementAndString(Doc, "ProviderType", ProviderType.ToString))
+            Element.AppendChild(Xml.Library.CreateElementAndString(Doc, "ServerName", ServerName))
 
             Return Doc
         Catch ex As Exception

@@ -119,7 +119,7 @@ Friend Class NetDatabaseManager
                     ev = DAL.Constants.ProviderTypes.MySQL
                 Case "ORACLE"
                     ev = DAL.Constants.ProviderTypes.MSOracle
-                Case "SQLSERVER"
+                Case "SQLSERVER", "SQL_NATIVE_CLIENT"
                     ev = DAL.Constants.ProviderTypes.SqlServer
                 Case Else
                     ev = DAL.Constants.ProviderTypes.NONE

@@ -40,7 +40,7 @@ Friend Class NetIndex
         Dim _Item As NetField
         Try
             _Item = New NetField(pvsName, pveType, pvlSize)
-            CType(_Fields, VBA.Collection).Add(_Item)
+            CType(_Fields.Items, VBA.Collection).Add(_Item)
             Return _Item
         Catch ex As Exception
             Throw New Exception("Error in " & System.Reflection.MethodBase.GetCurrentMethod.Name & " : " & ex.Message)

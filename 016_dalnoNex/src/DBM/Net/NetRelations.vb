@@ -151,7 +151,7 @@ Namespace DBM.Net
         End Try
     End Function
 
-    Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.IRelation
+    Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.IRelation Implements dalnoNex.IDAO.IRelations.Item
         Get
             Try
                 ' A string is looked up as the collection key.

@@ -276,7 +276,7 @@ Namespace DBM.Net
             End Try
         End Function
 
-        Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.ITabledef
+        Default Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.ITabledef Implements dalnoNex.IDAO.ITabledefs.Item
             Get
                 Try
                     ' A string is used as the collection key, the table name given when the table

@@ -20,8 +20,8 @@ Namespace DBM.Ole
 #End Region
 
 #Region "Events"
-        Friend Event Property_Append As IProperties.Property_AppendEventHandler
-        Friend Event Property_Delete As IProperties.Property_DeleteEventHandler
+        Friend Event Property_Append As IProperties.Property_AppendEventHandler Implements IProperties.Property_Append
+        Friend Event Property_Delete As IProperties.Property_DeleteEventHandler Implements IProperties.Property_Delete
 #End Region
 
 #Region "Constructors"
@@ -130,7 +130,7 @@ Namespace DBM.Ole
         ''' </summary>
         ''' <param name="pvoIndex"></param>
         ''' <returns></returns>
-        Public ReadOnly Property Item(pvoIndex As Object) As IProperty
+        Public ReadOnly Property Item(pvoIndex As Object) As IProperty Implements dalnoNex.IDAO.IProperties.Item
             Get
                 Try
                     ' A String is looked up as a key. An Int16 or Int32 is a zero-based position:

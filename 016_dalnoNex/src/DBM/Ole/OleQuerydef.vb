@@ -63,9 +63,9 @@ Namespace DBM.Ole
         ''' Returns a detached property that is not added to Properties until the caller appends it.
         ''' The "" defaults keep an omitted value from reaching ToString as Nothing.
         ''' </summary>
-        Public Overloads Function CreateProperty(<Runtime.InteropServices.Optional> <Runtime.InteropServices.DefaultParameterValue("")> pvsName As String,
-                                                 <Runtime.InteropServices.Optional> <Runtime.InteropServices.DefaultParameterValue(IDAO.IDAO_Constants.DataTypeEnum.dbTypeNotSet)> pveType As IDAO.IDAO_Constants.DataTypeEnum,
-                                                 <Runtime.InteropServices.Optional> <Runtime.InteropServices.DefaultParameterValue("")> pvoValue As Object,
+        Public Overloads Function CreateProperty(Optional pvsName As String = "",
+                                                 Optional pveType As IDAO.IDAO_Constants.DataTypeEnum = IDAO.IDAO_Constants.DataTypeEnum.dbTypeNotSet,
+                                                 Optional pvoValue As Object = "",
                                                  Optional pvbDDL As Boolean = False) As IDAO.IProperty Implements IDAO.IQuerydef.CreateProperty
             Try
                 Dim var As OleProperty = New OleProperty(pvsName, pveType, pvoValue, pvbDDL)

@@ -58,7 +58,7 @@ Namespace DBM.Ole
             End Try
         End Function
 
-        Default Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IRelation
+        Default Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IRelation Implements dalnoNex.IDAO.IRelations.Item
             Get
                 Try
                     If TypeOf pvoIndex Is String Then

@@ -111,11 +111,11 @@ Namespace DBM.Ole
         ''' These events use the delegate types declared on ITabledef, so handlers must match that
         ''' interface's signatures.
         ''' </summary>
-        Friend Event Table_Field_Append As ITabledef.Table_Field_AppendEventHandler
-        Friend Event Table_Field_Delete As ITabledef.Table_Field_DeleteEventHandler
-        Friend Event Table_Field_Rename As ITabledef.Table_Field_RenameEventHandler
-        Friend Event Table_Field_Property_Append As ITabledef.Table_Field_Property_AppendEventHandler
-        Friend Event Table_Field_Property_Delete As ITabledef.Table_Field_Property_DeleteEventHandler
+        Friend Event Table_Field_Append As ITabledef.Table_Field_AppendEventHandler Implements ITabledef.Table_Field_Append
+        Friend Event Table_Field_Delete As ITabledef.Table_Field_DeleteEventHandler Implements ITabledef.Table_Field_Delete
+        Friend Event Table_Field_Rename As ITabledef.Table_Field_RenameEventHandler Implements ITabledef.Table_Field_Rename
+        Friend Event Table_Field_Property_Append As ITabledef.Table_Field_Property_AppendEventHandler Implements ITabledef.Table_Field_Property_Append
+        Friend Event Table_Field_Property_Delete As ITabledef.Table_Field_Property_DeleteEventHandler Implements ITabledef.Table_Field_Property_Delete
 
 
         Public Property Fields() As IDAO.IFields Implements ITabledef.Fields
@@ -133,13 +133,13 @@ Namespace DBM.Ole
         End Property : Private _Fields As New OleFields
 
 
-        Friend Event Table_Index_Append As ITabledef.Table_Index_AppendEventHandler
-        Friend Event Table_Index_Delete As ITabledef.Table_Index_DeleteEventHandler
-        Friend Event Table_Index_Rename As ITabledef.Table_Index_RenameEventHandler
+        Friend Event Table_Index_Append As ITabledef.Table_Index_AppendEventHandler Implements ITabledef.Table_Index_Append
+        Friend Event Table_Index_Delete As ITabledef.Table_Index_DeleteEventHandler Implements ITabledef.Table_Index_Delete
+        Friend Event Table_Index_Rename As ITabledef.Table_Index_RenameEventHandler Implements ITabledef.Table_Index_Rename
 
-        Friend Event Table_Index_Field_Append As ITabledef.Table_Index_Field_AppendEventHandler
-        Friend Event Table_Index_Field_Delete As ITabledef.Table_Index_Field_DeleteEventHandler
-        Friend Event Table_Index_Field_Rename As ITabledef.Table_Index_Field_RenameEventHandler
+        Friend Event Table_Index_Field_Append As ITabledef.Table_Index_Field_AppendEventHandler Implements ITabledef.Table_Index_Field_Append
+        Friend Event Table_Index_Field_Delete As ITabledef.Table_Index_Field_DeleteEventHandler Implements ITabledef.Table_Index_Field_Delete
+        Friend Event Table_Index_Field_Rename As ITabledef.Table_Index_Field_RenameEventHandler Implements ITabledef.Table_Index_Field_Rename
 
 
         Public Property Indexes() As IDAO.IIndexes Implements ITabledef.Indexes
@@ -165,7 +165,7 @@ Namespace DBM.Ole
         End Property : private _LastUpdated As Object = Nothing
 
 
-        Friend Event Table_Rename As ITabledef.Table_RenameEventHandler
+        Friend Event Table_Rename As ITabledef.Table_RenameEventHandler Implements ITabledef.Table_Rename
 
 
         Public Property Name() As String Implements ITabledef.Name
@@ -184,8 +184,8 @@ Namespace DBM.Ole
         End Function
 
 
-        Friend Event Table_Property_Append As ITabledef.Table_Property_AppendEventHandler
-        Friend Event Table_Property_Delete As ITabledef.Table_Property_DeleteEventHandler
+        Friend Event Table_Property_Append As ITabledef.Table_Property_AppendEventHandler Implements ITabledef.Table_Property_Append
+        Friend Event Table_Property_Delete As ITabledef.Table_Property_DeleteEventHandler Implements ITabledef.Table_Property_Delete
 
         Public Property Properties() As IDAO.IProperties Implements ITabledef.Properties
             Get

@@ -16,37 +16,37 @@ Namespace DBM.Ole
             Me._Items = pvoCollectionFactory.NewVBACollection
         End Sub
 
-        Friend Event Table_Append As IDAO.ITabledefs.Table_AppendEventHandler
+        Friend Event Table_Append As IDAO.ITabledefs.Table_AppendEventHandler Implements IDAO.ITabledefs.Table_Append
 
-        Friend Event Table_Delete As IDAO.ITabledefs.Table_DeleteEventHandler
+        Friend Event Table_Delete As IDAO.ITabledefs.Table_DeleteEventHandler Implements IDAO.ITabledefs.Table_Delete
 
-        Friend Event Table_Rename As IDAO.ITabledefs.Table_RenameEventHandler
+        Friend Event Table_Rename As IDAO.ITabledefs.Table_RenameEventHandler Implements IDAO.ITabledefs.Table_Rename
 
-        Friend Event Table_Field_Append As IDAO.ITabledefs.Table_Field_AppendEventHandler
+        Friend Event Table_Field_Append As IDAO.ITabledefs.Table_Field_AppendEventHandler Implements IDAO.ITabledefs.Table_Field_Append
 
-        Friend Event Table_Field_Delete As IDAO.ITabledefs.Table_Field_DeleteEventHandler
+        Friend Event Table_Field_Delete As IDAO.ITabledefs.Table_Field_DeleteEventHandler Implements IDAO.ITabledefs.Table_Field_Delete
 
-        Friend Event Table_Field_Rename As IDAO.ITabledefs.Table_Field_RenameEventHandler
+        Friend Event Table_Field_Rename As IDAO.ITabledefs.Table_Field_RenameEventHandler Implements IDAO.ITabledefs.Table_Field_Rename
 
-        Friend Event Table_Field_Property_Append As IDAO.ITabledefs.Table_Field_Property_AppendEventHandler
+        Friend Event Table_Field_Property_Append As IDAO.ITabledefs.Table_Field_Property_AppendEventHandler Implements IDAO.ITabledefs.Table_Field_Property_Append
 
-        Friend Event Table_Field_Property_Delete As IDAO.ITabledefs.Table_Field_Property_DeleteEventHandler
+        Friend Event Table_Field_Property_Delete As IDAO.ITabledefs.Table_Field_Property_DeleteEventHandler Implements IDAO.ITabledefs.Table_Field_Property_Delete
 
-        Friend Event Table_Index_Append As IDAO.ITabledefs.Table_Index_AppendEventHandler
+        Friend Event Table_Index_Append As IDAO.ITabledefs.Table_Index_AppendEventHandler Implements IDAO.ITabledefs.Table_Index_Append
 
-        Friend Event Table_Index_Delete As IDAO.ITabledefs.Table_Index_DeleteEventHandler
+        Friend Event Table_Index_Delete As IDAO.ITabledefs.Table_Index_DeleteEventHandler Implements IDAO.ITabledefs.Table_Index_Delete
 
-        Friend Event Table_Index_Rename As IDAO.ITabledefs.Table_Index_RenameEventHandler
+        Friend Event Table_Index_Rename As IDAO.ITabledefs.Table_Index_RenameEventHandler Implements IDAO.ITabledefs.Table_Index_Rename
 
-        Friend Event Table_Index_Field_Append As IDAO.ITabledefs.Table_Index_Field_AppendEventHandler
+        Friend Event Table_Index_Field_Append As IDAO.ITabledefs.Table_Index_Field_AppendEventHandler Implements IDAO.ITabledefs.Table_Index_Field_Append
 
-        Friend Event Table_Index_Field_Delete As IDAO.ITabledefs.Table_Index_Field_DeleteEventHandler
+        Friend Event Table_Index_Field_Delete As IDAO.ITabledefs.Table_Index_Field_DeleteEventHandler Implements IDAO.ITabledefs.Table_Index_Field_Delete
 
-        Friend Event Table_Index_Field_Rename As IDAO.ITabledefs.Table_Index_Field_RenameEventHandler
+        Friend Event Table_Index_Field_Rename As IDAO.ITabledefs.Table_Index_Field_RenameEventHandler Implements IDAO.ITabledefs.Table_Index_Field_Rename
 
-        Friend Event Table_Property_Append As IDAO.ITabledefs.Table_Property_AppendEventHandler
+        Friend Event Table_Property_Append As IDAO.ITabledefs.Table_Property_AppendEventHandler Implements IDAO.ITabledefs.Table_Property_Append
 
-        Friend Event Table_Property_Delete As IDAO.ITabledefs.Table_Property_DeleteEventHandler
+        Friend Event Table_Property_Delete As IDAO.ITabledefs.Table_Property_DeleteEventHandler Implements IDAO.ITabledefs.Table_Property_Delete
 
         Public Sub Append(ByVal proTableDef As IDAO.ITabledef) Implements IDAO.ITabledefs.Append
             Try
@@ -101,7 +101,7 @@ Namespace DBM.Ole
             End Try
         End Function
 
-        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.ITabledef
+        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.ITabledef Implements dalnoNex.IDAO.ITabledefs.Item
             Get
                 Try
                     If TypeOf (pvoIndex) Is String Then
