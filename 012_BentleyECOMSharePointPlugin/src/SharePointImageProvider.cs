@@ -429,7 +429,13 @@ namespace Bentley.ECOM.SharePointPlugin
             }
 
             if (stream != null)
-                return Image.FromStream(stream, true);
+                using (webResp)
+                {
+                    // the image is read whole so that the response can be closed: an open one holds its connection
+                    MemoryStream imageData = new MemoryStream();
+                    stream.CopyTo(imageData);
+                    return Image.FromStream(imageData, true);
+                }
 
             return null;
         }

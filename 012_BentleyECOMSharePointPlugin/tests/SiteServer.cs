@@ -35,5 +35,6 @@ public class SiteServer
         }
         SiteUrl = "http://127.0.0.1:" + port + "/sites/demo";
         Environment.SetEnvironmentVariable("ECOM_WORKDIR", Path.Combine(Folder, ".work"));
+        Environment.SetEnvironmentVariable("SPHttpTimeout", "10");   // a request left waiting fails in 10 s
     }
 }
