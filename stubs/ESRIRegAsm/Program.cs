@@ -24,6 +24,7 @@ namespace ESRIRegAsm
                 say((unregister ? "unregister " : "register ") + file + " product=" + product + " args=" + string.Join(" ", args));
                 if (file == null || !File.Exists(file)) { say("error: assembly not found"); return 1; }
                 Assembly asm = Assembly.LoadFrom(file);
+                int classes = 0;
                 foreach (Type t in asm.GetTypes().Where(t => t.IsClass && t.IsPublic && t.IsDefined(typeof(GuidAttribute), false) && ComVisible(t)))
                 {
                     string key = "CLSID\\{" + t.GUID.ToString().ToUpperInvariant() + "}";
@@ -42,7 +43,9 @@ namespace ESRIRegAsm
                         if (fn != null) fn.Invoke(null, new object[] { t });
                     }
                     say("  " + key + " " + t.FullName);
+                    classes++;
                 }
+                say((unregister ? "unregistered " : "registered ") + classes + " classes");
             }
             return 0;
         }
