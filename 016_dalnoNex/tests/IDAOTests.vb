@@ -1,0 +1,237 @@
+Imports dalnoNex.IDAO
+Imports C = dalnoNex.IDAO.IDAO_Constants
+
+<TestFixture>
+Public Class IDAOTests
+
+    Private _File As String
+    Private _Dbm As DatabaseManager
+
+    ' A database made through the object model: Holes (counter HoleID, Name, Depth; unique index
+    ' ByName, index ByNameDepth on two fields) and Samples, related by HoleID, with three holes.
+    <SetUp>
+    Public Sub MakeDatabase()
+        _File = IO.Path.Combine(IO.Path.GetTempPath(), "idao-" & Guid.NewGuid.ToString("N") & ".db")
+        _Dbm = New DatabaseManager
+        Dim db As IDatabase = _Dbm.CreateDatabase(_File, LanguageConstants.ABX_DB_LANGUAGE_ENUM.dbLangGeneral)
+        Dim holes As ITabledef = db.CreateTableDef("Holes")
+        Dim id As IField = holes.CreateField("HoleID", C.DataTypeEnum.dbLong)
+        id.Attributes = C.FieldAttributeEnum.dbAutoIncrField
+        holes.Fields.Append(id)
+        holes.Fields.Append(holes.CreateField("Name", C.DataTypeEnum.dbText, 10))
+        holes.Fields.Append(holes.CreateField("Depth", C.DataTypeEnum.dbDouble))
+        Dim byName As IIndex = holes.CreateIndex("ByName")
+        byName.Unique = True
+        byName.Fields.Append(byName.CreateField("Name"))
+        holes.Indexes.Append(byName)
+        Dim byNameDepth As IIndex = holes.CreateIndex("ByNameDepth")
+        byNameDepth.Fields.Append(byNameDepth.CreateField("Name"))
+        byNameDepth.Fields.Append(byNameDepth.CreateField("Depth"))
+        holes.Indexes.Append(byNameDepth)
+        db.TableDefs.Append(holes)
+        Dim samples As ITabledef = db.CreateTableDef("Samples")
+        samples.Fields.Append(samples.CreateField("HoleID", C.DataTypeEnum.dbLong))
+        samples.Fields.Append(samples.CreateField("Top", C.DataTypeEnum.dbDouble))
+        db.TableDefs.Append(samples)
+        Dim rel As IRelation = db.CreateRelation("HoleSamples")
+        rel.Table = "Holes"
+        rel.ForeignTable = "Samples"
+        Dim f As IField = rel.CreateField("HoleID")
+        f.ForeignName = "HoleID"
+        rel.Fields.Append(f)
+        db.Relations.Append(rel)
+        Dim rs As IRecordset = db.OpenRecordset("Holes")
+        For Each h As Object() In {New Object() {"BH-3", 12.5}, New Object() {"BH-1", 8.0}, New Object() {"BH-2", 20.25}}
+            rs.AddNew()
+            rs.Fields("Name").Value = h(0)
+            rs.Fields("Depth").Value = h(1)
+            rs.Update()
+        Next
+        rs.Close()
+        db.Close()
+    End Sub
+
+    <TearDown>
+    Public Sub RemoveDatabase()
+        For Each d As IDatabase In _Dbm.Databases
+            d.Close()
+        Next
+        IO.File.Delete(_File)
+    End Sub
+
+    Private Function Open(Optional ByVal pvbReadOnly As Boolean = False) As IDatabase
+        Return _Dbm.OpenDatabase(_File, False, pvbReadOnly, "")
+    End Function
+
+    ' --- one per job -------------------------------------------------------------------------------
+
+    <Test>
+    Public Sub Job1_OpenDatabaseReadsTheSchema()
+        Dim db As IDatabase = Open(True)
+        Dim holes As ITabledef = db.TableDefs("Holes")
+        Assert.AreEqual(C.DataTypeEnum.dbLong, holes.Fields("HoleID").Type)
+        Assert.AreEqual(CInt(C.FieldAttributeEnum.dbAutoIncrField), holes.Fields("HoleID").Attributes And C.FieldAttributeEnum.dbAutoIncrField)
+        Assert.AreEqual(C.DataTypeEnum.dbText, holes.Fields("Name").Type)
+        Assert.AreEqual(10, holes.Fields("Name").Size)
+        Assert.AreEqual(3, holes.RecordCount)
+        Assert.IsTrue(holes.Indexes("ByName").Unique)
+        Dim rel As IRelation = db.Relations("HoleSamples")
+        Assert.AreEqual("Holes", rel.Table)
+        Assert.AreEqual("Samples", rel.ForeignTable)
+        Assert.AreEqual("HoleID", rel.Fields(0).ForeignName)
+        Assert.AreEqual(False, db.Properties("Updatable").Value)
+        Assert.AreEqual("Holes", holes.Properties("Name").Value)
+    End Sub
+
+    <Test>
+    Public Sub Job2_RecordsetMovesFindsSeeksAndEdits()
+        Dim db As IDatabase = Open()
+        Dim rs As IRecordset = db.OpenRecordset("Holes", C.RecordsetTypeEnum.dbOpenTable)
+        Assert.AreEqual("BH-3", rs.Fields("Name").Value)
+        rs.MoveNext()
+        Assert.AreEqual("BH-1", rs.Fields("Name").Value)
+        rs.MoveLast()
+        rs.MovePrevious()
+        Assert.AreEqual("BH-1", rs.Fields("Name").Value)
+        rs.FindFirst("Depth > 15")
+        Assert.AreEqual("BH-2", rs.Fields("Name").Value)
+        rs.Index = "ByName"
+        rs.Seek("=", "BH-1")
+        Assert.IsFalse(rs.NoMatch)
+        rs.Edit()
+        rs.Fields("Depth").Value = "9.5"
+        rs.Update()
+        rs.Seek("=", "BH-3")
+        rs.Delete()
+        rs.AddNew()
+        rs.Fields("Name").Value = "BH-9"
+        rs.CancelUpdate()
+        rs.AddNew()
+        rs.Fields("Name").Value = "BH-4"
+        rs.Update()
+        rs.Close()
+        rs = db.OpenRecordset("SELECT Name, Depth FROM Holes ORDER BY Name", C.RecordsetTypeEnum.dbOpenSnapshot)
+        Dim rows As String = ""
+        Do Until rs.EOF
+            rows &= rs.Fields("Name").Value & "=" & rs.Fields("Depth").Value.ToString & ";"
+            rs.MoveNext()
+        Loop
+        Assert.AreEqual("BH-1=9.5;BH-2=20.25;BH-4=;", rows)
+    End Sub
+
+    <Test>
+    Public Sub Job3_SchemaChangesAreWrittenToTheDatabase()
+        Dim db As IDatabase = Open()
+        Dim td As ITabledef = db.CreateTableDef("Layers")
+        td.Fields.Append(td.CreateField("Code", C.DataTypeEnum.dbText, 8))
+        td.Fields.Append(td.CreateField("HoleID", C.DataTypeEnum.dbLong))
+        td.Fields.Append(td.CreateField("Note", C.DataTypeEnum.dbMemo))
+        Dim ix As IIndex = td.CreateIndex("PrimaryKey")
+        ix.Primary = True
+        ix.Fields.Append(ix.CreateField("Code"))
+        td.Indexes.Append(ix)
+        db.TableDefs.Append(td)
+        Dim rel As IRelation = db.CreateRelation("HoleLayers")
+        rel.Table = "Holes"
+        rel.ForeignTable = "Layers"
+        Dim f As IField = rel.CreateField("HoleID")
+        f.ForeignName = "HoleID"
+        rel.Fields.Append(f)
+        db.Relations.Append(rel)
+        db.TableDefs("Layers").Fields.Delete("Note")
+        db.Close()
+
+        db = Open(True)
+        Dim layers As ITabledef = db.TableDefs("Layers")
+        Assert.AreEqual(2, layers.Fields.Count)
+        Assert.IsTrue(layers.Indexes("PrimaryKey").Primary)
+        Assert.AreEqual("Layers", db.Relations("HoleLayers").ForeignTable)
+    End Sub
+
+    <Test>
+    Public Sub Job4_SqlServerConnectStringReachesSqlClient()
+        Dim ex As Exception = Assert.Throws(Of Exception)(Sub()
+            Dim db As IDatabase = _Dbm.OpenDatabase("", False, True, "SQLSERVER;Data Source=127.0.0.1,1;Initial Catalog=gint;User ID=sa;Password=x;Connect Timeout=1")
+        End Sub)
+        StringAssert.StartsWith("Error in get_OpenDatabase : Error in CRALConnection.Open", ex.Message)
+    End Sub
+
+    ' --- rules ---------------------------------------------------------------------------------------
+
+    <Test>
+    Public Sub ProviderPrefixPicksTheBackEnd()
+        Assert.AreEqual("Jet", DatabaseManager.BackEndOf(""))
+        Assert.AreEqual("Jet", DatabaseManager.BackEndOf(";pwd=x"))
+        Assert.AreEqual("Jet", DatabaseManager.BackEndOf("dao;"))
+        Assert.AreEqual("Net", DatabaseManager.BackEndOf("SQLSERVER;Data Source=a"))
+        Assert.AreEqual("Net", DatabaseManager.BackEndOf(" sql_native_client;Data Source=a"))
+        Assert.AreEqual("Ole", DatabaseManager.BackEndOf("Provider=SQLOLEDB;Data Source=a"))
+        Dim rest As String = Nothing
+        Assert.AreEqual(DAL.Constants.ProviderTypes.SqlServer,
+                        New DBM.Net.NetDatabaseManager().ProviderNameToType("SQL_NATIVE_CLIENT;Data Source=a;;Initial Catalog=b", rest))
+        Assert.AreEqual("Data Source=a;Initial Catalog=b;", rest)
+    End Sub
+
+    <Test>
+    Public Sub IndexFieldsAreZeroBasedOverTheOneBasedCollection()
+        Dim ix As IIndex = Open(True).TableDefs("Holes").Indexes("ByNameDepth")
+        Assert.AreEqual("Name", ix.Fields(0).Name)
+        Assert.AreEqual("Depth", ix.Fields(1).Name)
+        Dim names As String = ""
+        For Each f As IField In ix.Fields
+            names &= f.Name & ";"
+        Next
+        Assert.AreEqual("Name;Depth;", names)
+    End Sub
+
+    <Test>
+    Public Sub CriteriaCompareAsText()
+        Assert.IsTrue(New Criteria("Qty", "<", 10).IsTrue(9))
+        Assert.IsFalse(New Criteria("Qty", ">", 10).Item(9))
+        Assert.IsTrue(New Criteria("Name", "=", "BH-1").CompareFieldValue("BH-1"))
+        Assert.IsTrue(New Criteria("Name", ">=", "b").IsTrue("a"))
+        Assert.IsTrue(New Criteria("Name", "<=", "a").Item("b"))
+        StringAssert.Contains("Unrecognized Operand (<>)", Assert.Throws(Of Exception)(Function() New Criteria("Qty", "<>", 1).IsTrue(1)).Message)
+    End Sub
+
+    <Test>
+    Public Sub UpdateWritesOnlyChangedFieldsAndSkipsTheCounter()
+        Dim db As IDatabase = Open()
+        Dim rs1 As IRecordset = db.OpenRecordset("Holes")
+        Dim rs2 As IRecordset = db.OpenRecordset("Holes")
+        rs1.Edit()
+        rs2.Edit()
+        rs1.Fields("Name").Value = "BH-7"
+        rs2.Fields("Depth").Value = 1.25
+        rs1.Update()
+        rs2.Update()
+        StringAssert.Contains("Field cannot be updated", Assert.Throws(Of Exception)(Sub()
+            rs1.AddNew()
+            rs1.Fields("HoleID").Value = 99
+        End Sub).Message)
+        rs1.Update()
+        rs1.MoveLast()
+        Assert.AreEqual(4, rs1.Fields("HoleID").Value)
+        Dim check As IRecordset = db.OpenRecordset("SELECT Name, Depth FROM Holes WHERE HoleID = 1")
+        Assert.AreEqual("BH-7", check.Fields("Name").Value)
+        Assert.AreEqual(1.25, check.Fields("Depth").Value)
+    End Sub
+
+    <Test>
+    Public Sub ErrorsComeBackNamingTheMember()
+        Dim rs As IRecordset = Open().OpenRecordset("Holes")
+        rs.MoveLast()
+        rs.MoveNext()
+        Assert.AreEqual("Error in MoveNext(): No current record.", Assert.Throws(Of Exception)(Sub() rs.MoveNext()).Message)
+        Assert.AreEqual("Error in Item() get: Item not found in this collection.", Assert.Throws(Of Exception)(Function() rs.Fields("Nope")).Message)
+        rs.MoveFirst()
+        Assert.AreEqual("Error in Value() set: Update or CancelUpdate without AddNew or Edit.",
+                        Assert.Throws(Of Exception)(Sub() rs.Fields("Name").Value = "x").Message)
+        Assert.AreEqual("Error in Value() set: The field is too small to accept the amount of data you attempted to add.",
+                        Assert.Throws(Of Exception)(Sub()
+                                                        rs.Edit()
+                                                        rs.Fields("Name").Value = "longer than ten"
+                                                    End Sub).Message)
+    End Sub
+
+End Class
