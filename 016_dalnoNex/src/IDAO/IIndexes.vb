@@ -25,7 +25,7 @@ Namespace IDAO
     Event Index_Field_Rename As Index_Field_RenameEventHandler
 
     ''' <summary>
-    ''' No Item member is declared, so members are reached by enumeration.
+    ''' Members are reached by name or 0-based position through the default Item, or by enumeration.
     ''' </summary>
     Sub Append(ByVal pvoIndex As IIndex)
 

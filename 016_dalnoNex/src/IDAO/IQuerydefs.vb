@@ -3,11 +3,13 @@ Namespace IDAO
 Public Interface IQuerydefs
 
     ''' <summary>
-    ''' No Item member is declared, so members are reached by enumeration.
+    ''' Members are reached by name or 0-based position through the default Item, or by enumeration.
     ''' </summary>
     Sub Append(ByVal pvoQueryDef As IQuerydef)
 
     ReadOnly Property Count() As Integer
+
+    Default ReadOnly Property Item(ByVal pvoIndex As Object) As IQuerydef
 
     Sub Delete(ByVal pvsObjectName As String)
 

@@ -15,6 +15,8 @@ Namespace IDAO
 
     ReadOnly Property Count() As Integer
 
+    Default ReadOnly Property Item(ByVal pvoIndex As Object) As IRecordset
+
     Function Exists(ByVal pvsName As String) As Boolean
 
     Function GetEnumerator() As IEnumerator

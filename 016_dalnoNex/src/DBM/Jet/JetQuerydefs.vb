@@ -78,7 +78,7 @@ Namespace DBM.Jet
 
         End Function
 
-        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IQuerydef
+        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IQuerydef Implements dalnoNex.IDAO.IQuerydefs.Item
             Get
 
                 Dim oQuerydef As gInt8d.DQuerydef

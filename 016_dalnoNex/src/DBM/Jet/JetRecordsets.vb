@@ -93,7 +93,7 @@ Namespace DBM.Jet
 
         End Function
 
-        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IRecordset
+        Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IRecordset Implements dalnoNex.IDAO.IRecordsets.Item
             Get
 
                 Dim oRecordset As gInt8d.DRecordset

@@ -57,7 +57,7 @@ Friend Class NetQueryDefs
 	End Sub
 
 	'Gets QueryDef by index or by name specified in the argument
-	Public ReadOnly Property Item(ByVal pvoIndex As Object) As IQuerydef
+	Public ReadOnly Property Item(ByVal pvoIndex As Object) As IQuerydef Implements dalnoNex.IDAO.IQuerydefs.Item
 		Get
 			Try
 				If TypeOf pvoIndex Is String Then

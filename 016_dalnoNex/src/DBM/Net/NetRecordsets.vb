@@ -69,7 +69,7 @@ Friend Class NetRecordsets
   ''' A String looks up by key, a Short or Integer by 1-based position. Any other index type, Long
   ''' included, returns Nothing instead of throwing.
   ''' </summary>
-  Public ReadOnly Property Item(ByVal pvoIndex As Object) As IRecordset
+  Public ReadOnly Property Item(ByVal pvoIndex As Object) As IRecordset Implements dalnoNex.IDAO.IRecordsets.Item
     Get
       Try
         If TypeOf pvoIndex Is String Then

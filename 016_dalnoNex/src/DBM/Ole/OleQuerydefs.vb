@@ -63,7 +63,7 @@ Namespace DBM.Ole
         ''' </summary>
         ''' <param name="pvoIndex"></param>
         ''' <returns></returns>
-        Public ReadOnly Property Item(pvoIndex As Object) As IDAO.IQuerydef
+        Public ReadOnly Property Item(pvoIndex As Object) As IDAO.IQuerydef Implements dalnoNex.IDAO.IQuerydefs.Item
             Get
                 Try
                     ' A String is a key. An Int16 or Int32 is zero-based: Item(2) returns

@@ -58,7 +58,7 @@ Namespace DBM.Ole
             End Try
         End Function
 
-        Default Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IRecordset
+        Default Public ReadOnly Property Item(ByVal pvoIndex As Object) As IDAO.IRecordset Implements dalnoNex.IDAO.IRecordsets.Item
             Get
                 Try
                     If TypeOf pvoIndex Is String Then
