@@ -12,7 +12,6 @@ Namespace IDAO
     ''' Delegate for closing the database and generic database exception reporting with the upper layer.
     ''' </summary>
     Delegate Sub Database_CloseEventHandler(ByVal pvsDatabasename As String)
-    Event Database_Close As Database_CloseEventHandler
 
     ''' <summary>
     ''' Convert an enumerated value into a string

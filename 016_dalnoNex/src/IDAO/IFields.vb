@@ -15,11 +15,6 @@ Namespace IDAO
     Delegate Sub Field_Property_AppendEventHandler(ByVal pvsFieldName As String, ByVal pvoProperty As IProperty)
     Delegate Sub Field_Property_DeleteEventHandler(ByVal pvsFieldName As String, ByVal pvsPropertyName As String)
     Delegate Sub Field_RenameEventHandler(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
-    Event Field_Append As Field_AppendEventHandler
-    Event Field_Delete As Field_DeleteEventHandler
-    Event Field_Property_Append As Field_Property_AppendEventHandler
-    Event Field_Property_Delete As Field_Property_DeleteEventHandler
-    Event Field_Rename As Field_RenameEventHandler
 
     Sub Append(ByVal pvoField As IField)
 

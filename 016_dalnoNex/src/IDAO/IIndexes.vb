@@ -17,12 +17,6 @@ Namespace IDAO
     Delegate Sub Index_Field_DeleteEventHandler(ByVal pvsIndexName As String, ByVal pvsFieldName As String)
     Delegate Sub Index_Field_RenameEventHandler(ByVal pvsIndexName As String, ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
     Delegate Sub Index_RenameEventHandler(ByVal pvsOldIndexName As String, ByVal pvsNewIndexName As String)
-    Event Index_Append As Index_AppendEventHandler
-    Event Index_Delete As Index_DeleteEventHandler
-    Event Index_Rename As Index_RenameEventHandler
-    Event Index_Field_Append As Index_Field_AppendEventHandler
-    Event Index_Field_Delete As Index_Field_DeleteEventHandler
-    Event Index_Field_Rename As Index_Field_RenameEventHandler
 
     ''' <summary>
     ''' Members are reached by name or 0-based position through the default Item, or by enumeration.

@@ -9,8 +9,6 @@ Namespace IDAO
 
     Delegate Sub Property_AppendEventHandler(ByVal pvoProperty As IProperty)
     Delegate Sub Property_DeleteEventHandler(ByVal pvsPropertyName As String)
-    Event Property_Append As Property_AppendEventHandler
-    Event Property_Delete As Property_DeleteEventHandler
 
     Sub Append(ByVal pvoProperty As IProperty)
 

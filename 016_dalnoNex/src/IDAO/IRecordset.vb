@@ -12,7 +12,6 @@ Namespace IDAO
     ''' same name cannot be told apart by it.
     ''' </summary>
     Delegate Sub Recordset_CloseEventHandler(ByVal pvsRecordsetName As String)
-    Event Recordset_Close As Recordset_CloseEventHandler
 
     Property AbsolutePosition() As Integer
 

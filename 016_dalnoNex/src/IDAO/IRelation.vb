@@ -15,10 +15,6 @@ Namespace IDAO
     Delegate Sub Relation_Field_DeleteEventHandler(ByVal pvsRelationName As String, ByVal pvsFieldName As String)
     Delegate Sub Relation_Field_RenameEventHandler(ByVal pvsRelationName As String, ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
     Delegate Sub Relation_RenameEventHandler(ByVal pvsOldRelationName As String, ByVal pvsNewRelationName As String)
-    Event Relation_Field_Append As Relation_Field_AppendEventHandler
-    Event Relation_Field_Delete As Relation_Field_DeleteEventHandler
-    Event Relation_Field_Rename As Relation_Field_RenameEventHandler
-    Event Relation_Rename As Relation_RenameEventHandler
 
     Property Attributes() As Integer
 

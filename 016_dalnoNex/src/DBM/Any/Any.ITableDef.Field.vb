@@ -132,11 +132,11 @@ Namespace DBM.Any
   ''' Private events that exist only to fulfil IField. Nothing in this class raises them, nor
   ''' Field_Rename.
   ''' </summary>
-  Private Event Field_Prop_Append As dalnoNex.IDAO.IField.Field_Property_AppendEventHandler Implements dalnoNex.IDAO.IField.Field_Property_Append
+  Private Event Field_Prop_Append As dalnoNex.IDAO.IField.Field_Property_AppendEventHandler
 
-  Private Event Field_Prop_Delete As dalnoNex.IDAO.IField.Field_Property_DeleteEventHandler Implements dalnoNex.IDAO.IField.Field_Property_Delete
+  Private Event Field_Prop_Delete As dalnoNex.IDAO.IField.Field_Property_DeleteEventHandler
 
-  Friend Event Field_Rename As dalnoNex.IDAO.IField.Field_RenameEventHandler Implements dalnoNex.IDAO.IField.Field_Rename
+  Friend Event Field_Rename As dalnoNex.IDAO.IField.Field_RenameEventHandler
 
   Property ForeignName() As String Implements dalnoNex.IDAO.IField.ForeignName
     Get

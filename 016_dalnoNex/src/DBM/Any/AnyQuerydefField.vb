@@ -118,8 +118,8 @@ Namespace DBM.Any
     End Sub
 
     ' Collection Events
-    Private Event Field_Prop_Append As dalnoNex.IDAO.IField.Field_Property_AppendEventHandler Implements dalnoNex.IDAO.IField.Field_Property_Append
-    Private Event Field_Prop_Delete As dalnoNex.IDAO.IField.Field_Property_DeleteEventHandler Implements dalnoNex.IDAO.IField.Field_Property_Delete
+    Private Event Field_Prop_Append As dalnoNex.IDAO.IField.Field_Property_AppendEventHandler
+    Private Event Field_Prop_Delete As dalnoNex.IDAO.IField.Field_Property_DeleteEventHandler
 
     ' Property Data Members
 	Private _AllowZeroLength As Boolean = False
@@ -129,7 +129,7 @@ Namespace DBM.Any
 	Private _DataUpdatable As Boolean = False
 	Private _DefaultValue As Object = Nothing
 	Private _Description As String = ""
-    Private Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String) Implements dalnoNex.IDAO.IField.Field_Rename
+    Private Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
     Private _Name As String = ""
 	Private _OrdinalPosition As Integer = 0
     ''' <summary>

@@ -8,8 +8,8 @@ Namespace DBM.Any
         Implements System.Collections.IEnumerable
 
 
-        Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler Implements IFields.Field_Property_Append
-        Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler Implements IFields.Field_Property_Delete
+        Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler
+        Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler
         Private WithEvents _Items As VBA.Collection
 
         Public Property Items() As VBA.Collection Implements IFields.Items
@@ -21,9 +21,9 @@ Namespace DBM.Any
             End Set
         End Property
 
-        Friend Event Field_Append As IFields.Field_AppendEventHandler Implements IFields.Field_Append
-        Friend Event Field_Rename As IFields.Field_RenameEventHandler Implements IFields.Field_Rename
-        Friend Event Field_Delete As IFields.Field_DeleteEventHandler Implements IFields.Field_Delete
+        Friend Event Field_Append As IFields.Field_AppendEventHandler
+        Friend Event Field_Rename As IFields.Field_RenameEventHandler
+        Friend Event Field_Delete As IFields.Field_DeleteEventHandler
 
         Public Sub Append(ByVal pvoField As IField) Implements IFields.Append
             Try

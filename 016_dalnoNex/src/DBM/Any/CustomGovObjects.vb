@@ -60,23 +60,20 @@ Namespace DBM.Any
 #Region "  event Relation_Field_Append(ByVal pvsRelationName As String, ByVal pvoField As IField)"
 
   '   event Relation_Field_Append(ByVal pvsRelationName As String, ByVal pvoField As IField)
-  Friend Event Relation_Field_Append(ByVal pvsRelationName As String, ByVal pvoField As IDAO.IField) _
-        Implements IDAO.IRelation.Relation_Field_Append
+  Friend Event Relation_Field_Append(ByVal pvsRelationName As String, ByVal pvoField As IDAO.IField)
 #End Region
 
 #Region "  event Relation_Field_Delete(ByVal pvsRelationName As String, ByVal pvsFieldName As String)"
 
   '   event Relation_Field_Delete(ByVal pvsRelationName As String, ByVal pvsFieldName As String)
-  Friend Event Relation_Field_Delete(ByVal pvsRelationName As String, ByVal pvsFieldName As String) _
-        Implements IDAO.IRelation.Relation_Field_Delete
+  Friend Event Relation_Field_Delete(ByVal pvsRelationName As String, ByVal pvsFieldName As String)
 
 #End Region
 
 #Region "  event Relation_Field_Rename(ByVal pvsRelationName As String, ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)"
 
   '   event Relation_Field_Rename(ByVal pvsRelationName As String, ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
-  Friend Event Relation_Field_Rename(ByVal pvsRelationName As String, ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String) _
-        Implements IDAO.IRelation.Relation_Field_Rename
+  Friend Event Relation_Field_Rename(ByVal pvsRelationName As String, ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
 
 #End Region
 
@@ -123,8 +120,7 @@ Namespace DBM.Any
 #Region "  event Relation_Rename(ByVal pvsOldRelationName As String, ByVal pvsNewRelationName As String)"
 
   '   event Relation_Rename(ByVal pvsOldRelationName As String, ByVal pvsNewRelationName As String)
-  Friend Event Relation_Rename(ByVal pvsOldRelationName As String, ByVal pvsNewRelationName As String) _
-       Implements IDAO.IRelation.Relation_Rename
+  Friend Event Relation_Rename(ByVal pvsOldRelationName As String, ByVal pvsNewRelationName As String)
 
 #End Region
 
@@ -458,23 +454,20 @@ Namespace DBM.Any
 #Region "  event Field_Prop_Append(ByVal pvsFieldName As String, ByVal pvoProperty As IProperty)"
 
   '   event Field_Prop_Append(ByVal pvsFieldName As String, ByVal pvoProperty As IProperty)
-  Private Event Field_Prop_Append(ByVal pvsFieldName As String, ByVal pvoProperty As IDAO.IProperty) _
-        Implements IDAO.IField.Field_Property_Append
+  Private Event Field_Prop_Append(ByVal pvsFieldName As String, ByVal pvoProperty As IDAO.IProperty)
 #End Region
 
 #Region "  event Field_Prop_Delete(ByVal pvsFieldName As String, ByVal pvsPropertyName As String)"
 
   '   event Field_Prop_Delete(ByVal pvsFieldName As String, ByVal pvsPropertyName As String)
-  Private Event Field_Prop_Delete(ByVal pvsFieldName As String, ByVal pvsPropertyName As String) _
-        Implements IDAO.IField.Field_Property_Delete
+  Private Event Field_Prop_Delete(ByVal pvsFieldName As String, ByVal pvsPropertyName As String)
 
 #End Region
 
 #Region "  event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)"
 
   '   event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
-  Friend Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String) _
-        Implements IDAO.IField.Field_Rename
+  Friend Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
 
 #End Region
 
@@ -686,15 +679,13 @@ Namespace DBM.Any
 #Region "  event Field_Property_Append(ByVal pvsFieldName As String, ByVal pvoProperty As IProperty)"
 
   '   event Field_Property_Append(ByVal pvsFieldName As String, ByVal pvoProperty As IProperty)
-  Friend Event Field_Property_Append(ByVal pvsFieldName As String, ByVal pvoProperty As IDAO.IProperty) _
-        Implements IDAO.IFields.Field_Property_Append
+  Friend Event Field_Property_Append(ByVal pvsFieldName As String, ByVal pvoProperty As IDAO.IProperty)
 #End Region
 
 #Region "  event Field_Property_Delete(ByVal pvsFieldName As String, ByVal pvsPropertyName As String)"
 
   '   event Field_Property_Delete(ByVal pvsFieldName As String, ByVal pvsPropertyName As String)
-  Friend Event Field_Property_Delete(ByVal pvsFieldName As String, ByVal pvsPropertyName As String) _
-        Implements IDAO.IFields.Field_Property_Delete
+  Friend Event Field_Property_Delete(ByVal pvsFieldName As String, ByVal pvsPropertyName As String)
 
 #End Region
 
@@ -722,8 +713,7 @@ Namespace DBM.Any
 #Region "  event Field_Append(ByVal pvoField As IField)"
 
   '   event Field_Append(ByVal pvoField As IField)
-  Friend Event Field_Append(ByVal pvoField As IDAO.IField) _
-        Implements IDAO.IFields.Field_Append
+  Friend Event Field_Append(ByVal pvoField As IDAO.IField)
 #End Region
 
 #Region "  procedure Append(pvoField As IField)"
@@ -762,8 +752,7 @@ Namespace DBM.Any
 #Region "  event Field_Delete(ByVal pvsName As String)"
 
   '   event Field_Delete(ByVal pvsName As String)
-  Friend Event Field_Delete(ByVal pvsName As String) _
-        Implements IDAO.IFields.Field_Delete
+  Friend Event Field_Delete(ByVal pvsName As String)
 #End Region
 
 #Region "  procedure Delete(pvsName As String)"
@@ -786,8 +775,7 @@ Namespace DBM.Any
 #Region "  event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)"
 
   '   event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
-  Friend Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String) _
-        Implements IDAO.IFields.Field_Rename
+  Friend Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
 #End Region
 
 #Region "  property Exists(ByVal pvsFieldName As String) As Boolean"

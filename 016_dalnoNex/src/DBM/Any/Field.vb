@@ -104,13 +104,13 @@ Namespace DBM.Any
         ''' <summary>
         ''' These are Private, so handlers can attach only through the IField interface.
         ''' </summary>
-        Private Event Field_Prop_Append As IField.Field_Property_AppendEventHandler Implements IField.Field_Property_Append
-        Private Event Field_Prop_Delete As IField.Field_Property_DeleteEventHandler Implements IField.Field_Property_Delete
+        Private Event Field_Prop_Append As IField.Field_Property_AppendEventHandler
+        Private Event Field_Prop_Delete As IField.Field_Property_DeleteEventHandler
 
         ''' <summary>
         ''' Not part of IField. Only code in this assembly can handle it.
         ''' </summary>
-        Friend Event Field_Rename As IField.Field_RenameEventHandler Implements IField.Field_Rename
+        Friend Event Field_Rename As IField.Field_RenameEventHandler
         Public Property ForeignName() As String Implements IField.ForeignName
 			Get
 				ForeignName = _ForeignName

@@ -9,8 +9,8 @@ Namespace DBM.Any
         Implements IFields, System.Collections.IEnumerable
         Private WithEvents _Items As VBA.Collection
 
-        Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler Implements IFields.Field_Property_Append
-        Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler Implements IFields.Field_Property_Delete
+        Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler
+        Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler
 
         Public Property Items() As VBA.Collection Implements IFields.Items
             Get
@@ -49,9 +49,9 @@ Namespace DBM.Any
             End Try
         End Sub
 
-        Friend Event Field_Append As IFields.Field_AppendEventHandler Implements IFields.Field_Append
+        Friend Event Field_Append As IFields.Field_AppendEventHandler
 
-        Friend Event Field_Rename As IFields.Field_RenameEventHandler Implements IFields.Field_Rename
+        Friend Event Field_Rename As IFields.Field_RenameEventHandler
 
         ''' <summary>
         ''' Adds at the end. Duplicate names are not checked.
@@ -69,7 +69,7 @@ Namespace DBM.Any
             End Get
         End Property
 
-        Friend Event Field_Delete As IFields.Field_DeleteEventHandler Implements IFields.Field_Delete
+        Friend Event Field_Delete As IFields.Field_DeleteEventHandler
 
         ''' <summary>
         ''' Removes by collection key. An unknown key raises an error, which is rewrapped with this

@@ -259,8 +259,8 @@ Namespace DBM.Any
     ''' These events satisfy the IField contract. Nothing in this class raises them, so handlers
     ''' attached through the interface are never called from here.
     ''' </summary>
-    Private Event Field_Prop_Append As dalnoNex.IDAO.IField.Field_Property_AppendEventHandler Implements dalnoNex.IDAO.IField.Field_Property_Append
-    Private Event Field_Prop_Delete As dalnoNex.IDAO.IField.Field_Property_DeleteEventHandler Implements dalnoNex.IDAO.IField.Field_Property_Delete
+    Private Event Field_Prop_Append As dalnoNex.IDAO.IField.Field_Property_AppendEventHandler
+    Private Event Field_Prop_Delete As dalnoNex.IDAO.IField.Field_Property_DeleteEventHandler
     Public ReadOnly Property IsModified() As Boolean Implements dalnoNex.IDAO.IField.IsModified
       Get
         Throw New System.InvalidOperationException(System.Reflection.MethodBase.GetCurrentMethod().Name)
@@ -277,7 +277,7 @@ Namespace DBM.Any
     ''' <summary>
     ''' Declared for IField but never raised, even when Name is assigned.
     ''' </summary>
-    Friend Event Field_Rename(ByVal pvsOldName As String, ByVal pvsNewName As String) Implements dalnoNex.IDAO.IField.Field_Rename
+    Friend Event Field_Rename(ByVal pvsOldName As String, ByVal pvsNewName As String)
 #End Region
   End Class
 End Namespace

@@ -21,8 +21,8 @@ Namespace DBM.Any
     '**********************************************************************
 
     Private WithEvents _Items As VBA.Collection
-    Private Event Field_Property_Append As dalnoNex.IDAO.IFields.Field_Property_AppendEventHandler Implements dalnoNex.IDAO.IFields.Field_Property_Append
-    Private Event Field_Property_Delete As dalnoNex.IDAO.IFields.Field_Property_DeleteEventHandler Implements dalnoNex.IDAO.IFields.Field_Property_Delete
+    Private Event Field_Property_Append As dalnoNex.IDAO.IFields.Field_Property_AppendEventHandler
+    Private Event Field_Property_Delete As dalnoNex.IDAO.IFields.Field_Property_DeleteEventHandler
 
 
     ' Field Collection
@@ -37,9 +37,9 @@ Namespace DBM.Any
     End Property
 
     ' Collection Events
-    Friend Event Field_Append(ByVal pvoField As dalnoNex.IDAO.IField) Implements dalnoNex.IDAO.IFields.Field_Append
-    Friend Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String) Implements dalnoNex.IDAO.IFields.Field_Rename
-    Friend Event Field_Delete(ByVal pvsFieldName As String) Implements dalnoNex.IDAO.IFields.Field_Delete
+    Friend Event Field_Append(ByVal pvoField As dalnoNex.IDAO.IField)
+    Friend Event Field_Rename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
+    Friend Event Field_Delete(ByVal pvsFieldName As String)
 
 
     ' Field Collection Methods

@@ -17,12 +17,12 @@ Namespace DBM.Any
     Private _Items As VBA.Collection
 #End Region
 #Region "Events"
-    Friend Event Index_Append As dalnoNex.IDAO.IIndexes.Index_AppendEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Append
-    Friend Event Index_Delete As dalnoNex.IDAO.IIndexes.Index_DeleteEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Delete
-    Friend Event Index_Rename As dalnoNex.IDAO.IIndexes.Index_RenameEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Rename
-    Friend Event Index_Field_Append As dalnoNex.IDAO.IIndexes.Index_Field_AppendEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Field_Append
-    Friend Event Index_Field_Delete As dalnoNex.IDAO.IIndexes.Index_Field_DeleteEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Field_Delete
-    Friend Event Index_Field_Rename As dalnoNex.IDAO.IIndexes.Index_Field_RenameEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Field_Rename
+    Friend Event Index_Append As dalnoNex.IDAO.IIndexes.Index_AppendEventHandler
+    Friend Event Index_Delete As dalnoNex.IDAO.IIndexes.Index_DeleteEventHandler
+    Friend Event Index_Rename As dalnoNex.IDAO.IIndexes.Index_RenameEventHandler
+    Friend Event Index_Field_Append As dalnoNex.IDAO.IIndexes.Index_Field_AppendEventHandler
+    Friend Event Index_Field_Delete As dalnoNex.IDAO.IIndexes.Index_Field_DeleteEventHandler
+    Friend Event Index_Field_Rename As dalnoNex.IDAO.IIndexes.Index_Field_RenameEventHandler
 #End Region
 #Region "Constructor/Destructor"
     Public Sub New()

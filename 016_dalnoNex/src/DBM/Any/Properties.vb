@@ -26,8 +26,8 @@ Namespace DBM.Any
 
     ' Property Collection
 
-    Private Event Property_Append(ByVal pvoProperty As dalnoNex.IDAO.IProperty) Implements dalnoNex.IDAO.IProperties.Property_Append
-    Private Event Property_Delete(ByVal pvsName As String) Implements dalnoNex.IDAO.IProperties.Property_Delete
+    Private Event Property_Append(ByVal pvoProperty As dalnoNex.IDAO.IProperty)
+    Private Event Property_Delete(ByVal pvsName As String)
     Private _Items As VBA.Collection
 
     ' Property Collection Methods

@@ -14,11 +14,11 @@ Namespace DBM.Jet
 
         Private _Fields As gInt8d.DIndexFields
 
-        Friend Event Field_Append As IFields.Field_AppendEventHandler Implements IFields.Field_Append
-        Friend Event Field_Delete As IFields.Field_DeleteEventHandler Implements IFields.Field_Delete
-        Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler Implements IFields.Field_Property_Append
-        Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler Implements IFields.Field_Property_Delete
-        Friend Event Field_Rename As IFields.Field_RenameEventHandler Implements IFields.Field_Rename
+        Friend Event Field_Append As IFields.Field_AppendEventHandler
+        Friend Event Field_Delete As IFields.Field_DeleteEventHandler
+        Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler
+        Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler
+        Friend Event Field_Rename As IFields.Field_RenameEventHandler
 
         Public Sub New()
             _Fields = Nothing
@@ -351,8 +351,8 @@ Namespace DBM.Jet
 
         Private _Properties As gInt8d.DProperties
 
-        Friend Event Property_Append As IProperties.Property_AppendEventHandler Implements IProperties.Property_Append
-        Friend Event Property_Delete As IProperties.Property_DeleteEventHandler Implements IProperties.Property_Delete
+        Friend Event Property_Append As IProperties.Property_AppendEventHandler
+        Friend Event Property_Delete As IProperties.Property_DeleteEventHandler
 
         Public Sub New()
             _Properties = Nothing

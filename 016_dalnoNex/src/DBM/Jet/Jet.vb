@@ -253,11 +253,11 @@ Friend Class JetRelation
         End Try
     End Function
 
-    Friend Event Relation_Field_Append As dalnoNex.IDAO.IRelation.Relation_Field_AppendEventHandler Implements dalnoNex.IDAO.IRelation.Relation_Field_Append
+    Friend Event Relation_Field_Append As dalnoNex.IDAO.IRelation.Relation_Field_AppendEventHandler
 
-    Friend Event Relation_Field_Delete As dalnoNex.IDAO.IRelation.Relation_Field_DeleteEventHandler Implements dalnoNex.IDAO.IRelation.Relation_Field_Delete
+    Friend Event Relation_Field_Delete As dalnoNex.IDAO.IRelation.Relation_Field_DeleteEventHandler
 
-    Friend Event Relation_Field_Rename As dalnoNex.IDAO.IRelation.Relation_Field_RenameEventHandler Implements dalnoNex.IDAO.IRelation.Relation_Field_Rename
+    Friend Event Relation_Field_Rename As dalnoNex.IDAO.IRelation.Relation_Field_RenameEventHandler
 
     Public Property Fields() As dalnoNex.IDAO.IFields Implements dalnoNex.IDAO.IRelation.Fields
         Get
@@ -316,7 +316,7 @@ Friend Class JetRelation
         End Set
     End Property
 
-    Friend Event Relation_Rename As dalnoNex.IDAO.IRelation.Relation_RenameEventHandler Implements dalnoNex.IDAO.IRelation.Relation_Rename
+    Friend Event Relation_Rename As dalnoNex.IDAO.IRelation.Relation_RenameEventHandler
 
     Public Property Name() As String Implements IDAO.IRelation.Name
         Get

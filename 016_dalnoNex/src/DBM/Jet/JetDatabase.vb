@@ -14,8 +14,6 @@ Namespace DBM.Jet
 
         Private _Database As gInt8d.DDataBase = Nothing
 
-        Public Event Database_Close As IDAO.IDatabase.Database_CloseEventHandler Implements IDAO.IDatabase.Database_Close
-
         Public Sub New()
             MyBase.New()
         End Sub
@@ -39,9 +37,7 @@ Namespace DBM.Jet
 
         Public Sub Close() Implements IDAO.IDatabase.Close
             Try
-                Dim sName As String = _Database.Name
                 _Database.Close()
-                RaiseEvent Database_Close(sName)
             Catch ex As Exception
                 Throw New Exception("Error in Close(): " & ex.Message)
             End Try

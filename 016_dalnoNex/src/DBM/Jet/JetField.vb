@@ -360,9 +360,9 @@ Friend Class JetField
     ''' Friend access limits handling these events through the class to this assembly. Code outside
     ''' the assembly can still attach handlers through the IField interface.
     ''' </summary>
-    Friend Event Field_Rename As dalnoNex.IDAO.IField.Field_RenameEventHandler Implements dalnoNex.IDAO.IField.Field_Rename
-    Friend Event Field_Property_Append As dalnoNex.IDAO.IField.Field_Property_AppendEventHandler Implements dalnoNex.IDAO.IField.Field_Property_Append
-    Friend Event Field_Property_Delete As dalnoNex.IDAO.IField.Field_Property_DeleteEventHandler Implements dalnoNex.IDAO.IField.Field_Property_Delete
+    Friend Event Field_Rename As dalnoNex.IDAO.IField.Field_RenameEventHandler
+    Friend Event Field_Property_Append As dalnoNex.IDAO.IField.Field_Property_AppendEventHandler
+    Friend Event Field_Property_Delete As dalnoNex.IDAO.IField.Field_Property_DeleteEventHandler
 
     ''' -----------------------------------------------------------------------------
     ''' <summary>

@@ -22,7 +22,7 @@ Namespace DBM.Jet
         ''' </summary>
         Private _Fields As belleLia8d.DFields
 
-        Friend Event Field_Append As IDAO.IFields.Field_AppendEventHandler Implements IDAO.IFields.Field_Append
+        Friend Event Field_Append As IDAO.IFields.Field_AppendEventHandler
         Public Sub Append(ByVal pvoField As IDAO.IField) Implements IDAO.IFields.Append
             Try
                 _Fields.Append(CType(pvoField, JetField)._Field)
@@ -43,7 +43,7 @@ Namespace DBM.Jet
             End Get
         End Property
 
-        Friend Event Field_Delete As IDAO.IFields.Field_DeleteEventHandler Implements IDAO.IFields.Field_Delete
+        Friend Event Field_Delete As IDAO.IFields.Field_DeleteEventHandler
         Public Sub Delete(ByVal pvsName As String) Implements IDAO.IFields.Delete
             Try
                 _Fields.Delete(pvsName)
@@ -77,9 +77,9 @@ Namespace DBM.Jet
             End Get
         End Property
 
-        Friend Event Field_Property_Append As IDAO.IFields.Field_Property_AppendEventHandler Implements IDAO.IFields.Field_Property_Append
-        Friend Event Field_Property_Delete As IDAO.IFields.Field_Property_DeleteEventHandler Implements IDAO.IFields.Field_Property_Delete
-        Friend Event Field_Rename As IDAO.IFields.Field_RenameEventHandler Implements IDAO.IFields.Field_Rename
+        Friend Event Field_Property_Append As IDAO.IFields.Field_Property_AppendEventHandler
+        Friend Event Field_Property_Delete As IDAO.IFields.Field_Property_DeleteEventHandler
+        Friend Event Field_Rename As IDAO.IFields.Field_RenameEventHandler
 
 
         Public Property Items() As VBA.Collection Implements IDAO.IFields.Items

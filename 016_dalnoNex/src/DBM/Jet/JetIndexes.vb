@@ -33,7 +33,7 @@ Namespace DBM.Jet
         End Sub
 
 
-        Friend Event Index_Append As IDAO.IIndexes.Index_AppendEventHandler Implements IDAO.IIndexes.Index_Append
+        Friend Event Index_Append As IDAO.IIndexes.Index_AppendEventHandler
         Public Sub Append(ByVal pvoIndex As IDAO.IIndex) Implements IDAO.IIndexes.Append
             Try
                 _Indexes.Append(CType(pvoIndex, JetIndex)._Index)
@@ -52,7 +52,7 @@ Namespace DBM.Jet
             End Get
         End Property
 
-        Friend Event Index_Delete As IDAO.IIndexes.Index_DeleteEventHandler Implements IDAO.IIndexes.Index_Delete
+        Friend Event Index_Delete As IDAO.IIndexes.Index_DeleteEventHandler
         Public Sub Delete(ByVal pvsName As String) Implements IDAO.IIndexes.Delete
             Try
                 _Indexes.Delete(pvsName)
@@ -94,11 +94,11 @@ Namespace DBM.Jet
             End Get
         End Property
 
-        Friend Event Index_Rename As IDAO.IIndexes.Index_RenameEventHandler Implements IDAO.IIndexes.Index_Rename
+        Friend Event Index_Rename As IDAO.IIndexes.Index_RenameEventHandler
 
-        Friend Event Index_Field_Append As IDAO.IIndexes.Index_Field_AppendEventHandler Implements IDAO.IIndexes.Index_Field_Append
-        Friend Event Index_Field_Delete As IDAO.IIndexes.Index_Field_DeleteEventHandler Implements IDAO.IIndexes.Index_Field_Delete
-        Friend Event Index_Field_Rename As IDAO.IIndexes.Index_Field_RenameEventHandler Implements IDAO.IIndexes.Index_Field_Rename
+        Friend Event Index_Field_Append As IDAO.IIndexes.Index_Field_AppendEventHandler
+        Friend Event Index_Field_Delete As IDAO.IIndexes.Index_Field_DeleteEventHandler
+        Friend Event Index_Field_Rename As IDAO.IIndexes.Index_Field_RenameEventHandler
 
         Public Sub Refresh() Implements IDAO.IIndexes.Refresh
             Try

@@ -456,7 +456,7 @@ Namespace DBM.Jet
             End Get
         End Property
 
-        Public Event Recordset_Close(ByVal pvsRecordsetName As String) Implements IDAO.IRecordset.Recordset_Close
+        Public Event Recordset_Close(ByVal pvsRecordsetName As String)
 
         Public Sub ReQuery() Implements IDAO.IRecordset.ReQuery
             Try

@@ -18,7 +18,7 @@ Namespace DBM.Net
         Private _Items As VBA.Collection = _
             New VBACollectionFactory.CollectionFactory().NewVBACollection
 
-        Friend Event Index_Field_Append As dalnoNex.IDAO.IIndexes.Index_Field_AppendEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Field_Append
+        Friend Event Index_Field_Append As dalnoNex.IDAO.IIndexes.Index_Field_AppendEventHandler
         Private Sub ehIndexFieldAppend(ByVal pvsIndexName As String, ByVal pvoField As dalnoNex.IDAO.IField)
 
             ' Forwards a field append from one contained NetIndex to this collection's listeners.
@@ -40,7 +40,7 @@ Namespace DBM.Net
 
         End Sub
 
-        Friend Event Index_Field_Delete As dalnoNex.IDAO.IIndexes.Index_Field_DeleteEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Field_Delete
+        Friend Event Index_Field_Delete As dalnoNex.IDAO.IIndexes.Index_Field_DeleteEventHandler
         Private Sub ehIndexFieldDelete(ByVal pvsIndexName As String, ByVal pvsFieldName As String)
 
             Try
@@ -56,11 +56,11 @@ Namespace DBM.Net
 
         End Sub
 
-        Friend Event Index_Append As dalnoNex.IDAO.IIndexes.Index_AppendEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Append
+        Friend Event Index_Append As dalnoNex.IDAO.IIndexes.Index_AppendEventHandler
 
-        Friend Event Index_Delete As dalnoNex.IDAO.IIndexes.Index_DeleteEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Delete
+        Friend Event Index_Delete As dalnoNex.IDAO.IIndexes.Index_DeleteEventHandler
 
-        Friend Event Index_Rename As dalnoNex.IDAO.IIndexes.Index_RenameEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Rename
+        Friend Event Index_Rename As dalnoNex.IDAO.IIndexes.Index_RenameEventHandler
         Private Sub ehIndexRename(ByVal pvsOldIndexName As String, ByVal pvsNewIndexName As String)
 
             Try
@@ -76,7 +76,7 @@ Namespace DBM.Net
 
         End Sub
 
-        Friend Event Index_Field_Rename As dalnoNex.IDAO.IIndexes.Index_Field_RenameEventHandler Implements dalnoNex.IDAO.IIndexes.Index_Field_Rename
+        Friend Event Index_Field_Rename As dalnoNex.IDAO.IIndexes.Index_Field_RenameEventHandler
         Private Sub ehIndexFieldRename(ByVal pvsIndexName As String, ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
             Try
                 RaiseEvent Index_Field_Rename(pvsIndexName, pvsOldFieldName, pvsNewFieldName)
@@ -379,7 +379,7 @@ Namespace DBM.Net
         Private _Items As VBA.Collection = _
             New VBACollectionFactory.CollectionFactory().NewVBACollection
 
-        Friend Event Property_Append As dalnoNex.IDAO.IProperties.Property_AppendEventHandler Implements dalnoNex.IDAO.IProperties.Property_Append
+        Friend Event Property_Append As dalnoNex.IDAO.IProperties.Property_AppendEventHandler
 
         Public Sub Append(ByVal pvoProperty As dalnoNex.IDAO.IProperty) _
             Implements dalnoNex.IDAO.IProperties.Append
@@ -435,7 +435,7 @@ Namespace DBM.Net
 
         End Property
 
-        Friend Event Property_Delete As dalnoNex.IDAO.IProperties.Property_DeleteEventHandler Implements dalnoNex.IDAO.IProperties.Property_Delete
+        Friend Event Property_Delete As dalnoNex.IDAO.IProperties.Property_DeleteEventHandler
 
         Public Sub Delete(ByRef pvsPropertyName As String) Implements dalnoNex.IDAO.IProperties.Delete
 

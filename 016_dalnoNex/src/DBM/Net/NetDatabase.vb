@@ -22,7 +22,7 @@ Namespace DBM.Net
         ''' <summary>
         ''' Raised by Close with the database name, after the connection has been closed.
         ''' </summary>
-        Friend Event Database_Close As IDatabase.Database_CloseEventHandler Implements IDatabase.Database_Close
+        Friend Event Database_Close As IDatabase.Database_CloseEventHandler
         Private _Name As String = ""
         Private WithEvents _Properties As New NetProperties
         Private _QueryDefs As New NetQueryDefs

@@ -18,7 +18,7 @@ Friend Class NetDatabases
                 Implements IDAO.IDatabases.Add
         Try
             ' Closing the database then removes it from this collection through ehDatabase_Close.
-            AddHandler pvoDatabase.Database_Close, AddressOf ehDatabase_Close
+            AddHandler CType(pvoDatabase, NetDatabase).Database_Close, AddressOf ehDatabase_Close
             ' The name is the Collection key, and Collection keys compare case-insensitively, so a
             ' second name that differs only in case makes Add throw.
             _Items.Add(pvoDatabase, pvoDatabase.Name)

@@ -20,12 +20,12 @@ Friend Class NetField
     Private _Chunk As Object
     Private _IsInitialized As Boolean = False
     Private _IsModified As Boolean = False
-    Friend Event Field_Rename As IDAO.IField.Field_RenameEventHandler Implements IDAO.IField.Field_Rename
+    Friend Event Field_Rename As IDAO.IField.Field_RenameEventHandler
     Private _Name As String = ""
     Private _OrdinalPosition As Integer = -1
     Private WithEvents _Properties As New NetProperties
-    Friend Event Field_Property_Append As IDAO.IField.Field_Property_AppendEventHandler Implements IDAO.IField.Field_Property_Append
-    Friend Event Field_Property_Delete As IDAO.IField.Field_Property_DeleteEventHandler Implements IDAO.IField.Field_Property_Delete
+    Friend Event Field_Property_Append As IDAO.IField.Field_Property_AppendEventHandler
+    Friend Event Field_Property_Delete As IDAO.IField.Field_Property_DeleteEventHandler
     Private _Required As Boolean = False
     Private _Size As Integer = 0
     Private _SourceField As String = ""

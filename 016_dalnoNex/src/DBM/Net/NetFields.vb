@@ -18,7 +18,7 @@ Friend Class NetFields
     End Sub
 
 #Region "Field_Property_Append Event"
-    Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler Implements IFields.Field_Property_Append
+    Friend Event Field_Property_Append As IFields.Field_Property_AppendEventHandler
     ''' <summary>
     ''' Passes on a property append from a contained field. The property must be a NetProperty or
     ''' the cast throws. DoEvents lets form handlers run before control returns to the field.
@@ -36,7 +36,7 @@ Friend Class NetFields
 #End Region
 
 #Region "Field_Property_Delete Event"
-    Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler Implements IFields.Field_Property_Delete
+    Friend Event Field_Property_Delete As IFields.Field_Property_DeleteEventHandler
     Private Sub ehFieldPropertyDelete(ByVal pvsFieldName As String, ByVal pvsPropertyName As String)
         'NetField incoming event
         Try
@@ -49,7 +49,7 @@ Friend Class NetFields
 #End Region
 
 #Region "Field_Append Event"
-    Friend Event Field_Append As IFields.Field_AppendEventHandler Implements IFields.Field_Append
+    Friend Event Field_Append As IFields.Field_AppendEventHandler
     ''' <summary>
     ''' The caller's field is wrapped before it is stored, but Field_Append carries the caller's
     ''' object, not the stored wrapper.
@@ -100,7 +100,7 @@ Friend Class NetFields
 #End Region
 
 #Region "Field_Delete Event"
-    Friend Event Field_Delete As IFields.Field_DeleteEventHandler Implements IFields.Field_Delete
+    Friend Event Field_Delete As IFields.Field_DeleteEventHandler
     Public Sub Delete(ByVal pvsName As String) Implements IFields.Delete
         Dim ldbField As NetField
         Try
@@ -126,7 +126,7 @@ Friend Class NetFields
 #End Region
 
 #Region "Field_Rename Event"
-    Friend Event Field_Rename As IFields.Field_RenameEventHandler Implements IFields.Field_Rename
+    Friend Event Field_Rename As IFields.Field_RenameEventHandler
     Private Sub ehFieldRename(ByVal pvsOldFieldName As String, ByVal pvsNewFieldName As String)
         'NetFields incoming event
         Try

@@ -990,7 +990,7 @@ Friend Class NetRecordset
     End Get
   End Property
 
-  Friend Event Recordset_Close As IRecordset.Recordset_CloseEventHandler Implements IRecordset.Recordset_Close
+  Friend Event Recordset_Close As IRecordset.Recordset_CloseEventHandler
 
   Public Sub ReQuery() Implements IRecordset.ReQuery
   End Sub

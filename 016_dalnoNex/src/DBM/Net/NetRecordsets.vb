@@ -19,7 +19,7 @@ Friend Class NetRecordsets
       If pvoRecordset.Name Is Nothing Or pvoRecordset.Name = "" Then
         _Items.Add(CType(pvoRecordset, NetRecordset))
       Else
-        AddHandler pvoRecordset.Recordset_Close, AddressOf ehRecordsetClose
+        AddHandler CType(pvoRecordset, NetRecordset).Recordset_Close, AddressOf ehRecordsetClose
         ' Collection keys ignore case, so a second recordset whose name differs only in case
         ' throws here.
         _Items.Add(CType(pvoRecordset, NetRecordset), pvoRecordset.Name)

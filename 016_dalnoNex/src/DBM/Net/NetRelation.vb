@@ -50,7 +50,7 @@ Friend Class NetRelation
 
 #Region "Events"
 
-  Friend Event Relation_Field_Append As IRelation.Relation_Field_AppendEventHandler Implements IRelation.Relation_Field_Append
+  Friend Event Relation_Field_Append As IRelation.Relation_Field_AppendEventHandler
 
   Private Sub ehFieldAppend(ByVal pvoField As IField) Handles _Fields.Field_Append
     Try
@@ -65,7 +65,7 @@ Friend Class NetRelation
     End Try
   End Sub
 
-  Friend Event Relation_Field_Delete As IRelation.Relation_Field_DeleteEventHandler Implements IRelation.Relation_Field_Delete
+  Friend Event Relation_Field_Delete As IRelation.Relation_Field_DeleteEventHandler
 
   Private Sub ehFieldDelete(ByVal pvsName As String) Handles _Fields.Field_Delete
     Try
@@ -77,7 +77,7 @@ Friend Class NetRelation
     End Try
   End Sub
 
-  Friend Event Relation_Field_Rename As IRelation.Relation_Field_RenameEventHandler Implements IRelation.Relation_Field_Rename
+  Friend Event Relation_Field_Rename As IRelation.Relation_Field_RenameEventHandler
 
   Private Sub ehFieldRename(ByVal psOldName As String, ByVal psNewName As String) Handles _Fields.Field_Rename
     Try
@@ -89,7 +89,7 @@ Friend Class NetRelation
     End Try
   End Sub
 
-  Friend Event Relation_Rename As IRelation.Relation_RenameEventHandler Implements IRelation.Relation_Rename
+  Friend Event Relation_Rename As IRelation.Relation_RenameEventHandler
 
 #End Region ' Events
 

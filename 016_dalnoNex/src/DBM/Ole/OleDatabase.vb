@@ -25,7 +25,7 @@ Friend Class OleDatabase
     End Property
 
     ' IDatabase Interface
-    Public Event Database_Close As IDAO.IDatabase.Database_CloseEventHandler Implements IDAO.IDatabase.Database_Close
+    Public Event Database_Close As IDAO.IDatabase.Database_CloseEventHandler
     Private _Name As String = "" ' local variable to hold property value
     Private _Properties As New OleProperties ' local variable to hold property value
     Private _QueryDefs As New OleQueryDefs  ' local variable to hold property value

@@ -24,9 +24,9 @@ Friend Class OleField
     Private _DefaultValue As Object = ""
     Private _Description As String = ""
     Private _FieldSize As Integer = 0
-    Private Event Field_Prop_Append As IField.Field_Property_AppendEventHandler Implements IField.Field_Property_Append
-    Private Event Field_Prop_Delete As IField.Field_Property_DeleteEventHandler Implements IField.Field_Property_Delete
-    Friend Event Field_Rename As IField.Field_RenameEventHandler Implements IField.Field_Rename
+    Private Event Field_Prop_Append As IField.Field_Property_AppendEventHandler
+    Private Event Field_Prop_Delete As IField.Field_Property_DeleteEventHandler
+    Friend Event Field_Rename As IField.Field_RenameEventHandler
     Private _ForeignName As String = ""
     Private _Chunk As Object
     Private _IsInitialized As Boolean

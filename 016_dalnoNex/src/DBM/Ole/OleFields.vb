@@ -27,11 +27,11 @@ Friend Class OleFields
     Private mcolItems As VBA.Collection
 
 
-    Friend Event Field_Append As IDAO.IFields.Field_AppendEventHandler Implements IDAO.IFields.Field_Append
-    Friend Event Field_Rename As IDAO.IFields.Field_RenameEventHandler Implements IDAO.IFields.Field_Rename
-    Friend Event Field_Property_Append As IDAO.IFields.Field_Property_AppendEventHandler Implements IDAO.IFields.Field_Property_Append
-    Friend Event Field_Property_Delete As IDAO.IFields.Field_Property_DeleteEventHandler Implements IDAO.IFields.Field_Property_Delete
-    Friend Event Field_Delete As IDAO.IFields.Field_DeleteEventHandler Implements IDAO.IFields.Field_Delete
+    Friend Event Field_Append As IDAO.IFields.Field_AppendEventHandler
+    Friend Event Field_Rename As IDAO.IFields.Field_RenameEventHandler
+    Friend Event Field_Property_Append As IDAO.IFields.Field_Property_AppendEventHandler
+    Friend Event Field_Property_Delete As IDAO.IFields.Field_Property_DeleteEventHandler
+    Friend Event Field_Delete As IDAO.IFields.Field_DeleteEventHandler
 
 
     '_____ Interface _____

@@ -12,12 +12,12 @@ Friend Class OleIndexes
     Implements IEnumerable
 
 
-    Friend Event Index_Append As IDAO.IIndexes.Index_AppendEventHandler Implements IDAO.IIndexes.Index_Append
-    Friend Event Index_Delete As IDAO.IIndexes.Index_DeleteEventHandler Implements IDAO.IIndexes.Index_Delete
-    Friend Event Index_Rename As IDAO.IIndexes.Index_RenameEventHandler Implements IDAO.IIndexes.Index_Rename
-    Friend Event Index_Field_Append As IDAO.IIndexes.Index_Field_AppendEventHandler Implements IDAO.IIndexes.Index_Field_Append
-    Friend Event Index_Field_Delete As IDAO.IIndexes.Index_Field_DeleteEventHandler Implements IDAO.IIndexes.Index_Field_Delete
-    Friend Event Index_Field_Rename As IDAO.IIndexes.Index_Field_RenameEventHandler Implements IDAO.IIndexes.Index_Field_Rename
+    Friend Event Index_Append As IDAO.IIndexes.Index_AppendEventHandler
+    Friend Event Index_Delete As IDAO.IIndexes.Index_DeleteEventHandler
+    Friend Event Index_Rename As IDAO.IIndexes.Index_RenameEventHandler
+    Friend Event Index_Field_Append As IDAO.IIndexes.Index_Field_AppendEventHandler
+    Friend Event Index_Field_Delete As IDAO.IIndexes.Index_Field_DeleteEventHandler
+    Friend Event Index_Field_Rename As IDAO.IIndexes.Index_Field_RenameEventHandler
 
 
     '_____ Interface _____

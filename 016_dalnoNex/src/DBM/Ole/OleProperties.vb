@@ -20,8 +20,8 @@ Namespace DBM.Ole
 #End Region
 
 #Region "Events"
-        Friend Event Property_Append As IProperties.Property_AppendEventHandler Implements IProperties.Property_Append
-        Friend Event Property_Delete As IProperties.Property_DeleteEventHandler Implements IProperties.Property_Delete
+        Friend Event Property_Append As IProperties.Property_AppendEventHandler
+        Friend Event Property_Delete As IProperties.Property_DeleteEventHandler
 #End Region
 
 #Region "Constructors"

@@ -29,7 +29,7 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
     Private _Name As String
     Private _NoMatch As Boolean
     Private _Properties As OleProperties
-    Public Event Recordset_Close As IRecordset.Recordset_CloseEventHandler Implements IRecordset.Recordset_Close
+    Public Event Recordset_Close As IRecordset.Recordset_CloseEventHandler
     Private _Sort As String
     Private _Tabledefs As OleTableDefs
     Private _Transactions As Boolean

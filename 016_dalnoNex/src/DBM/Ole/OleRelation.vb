@@ -58,9 +58,9 @@ Namespace DBM.Ole
             End Try
         End Function
 
-        Friend Event Relation_Field_Append As IDAO.IRelation.Relation_Field_AppendEventHandler Implements IDAO.IRelation.Relation_Field_Append
-        Friend Event Relation_Field_Delete As IDAO.IRelation.Relation_Field_DeleteEventHandler Implements IDAO.IRelation.Relation_Field_Delete
-        Friend Event Relation_Field_Rename As IDAO.IRelation.Relation_Field_RenameEventHandler Implements IDAO.IRelation.Relation_Field_Rename
+        Friend Event Relation_Field_Append As IDAO.IRelation.Relation_Field_AppendEventHandler
+        Friend Event Relation_Field_Delete As IDAO.IRelation.Relation_Field_DeleteEventHandler
+        Friend Event Relation_Field_Rename As IDAO.IRelation.Relation_Field_RenameEventHandler
 
         Public Property Fields() As IDAO.IFields Implements IDAO.IRelation.Fields
             Get
@@ -80,7 +80,7 @@ Namespace DBM.Ole
             End Set
         End Property
 
-        Friend Event Relation_Rename As IDAO.IRelation.Relation_RenameEventHandler Implements IDAO.IRelation.Relation_Rename
+        Friend Event Relation_Rename As IDAO.IRelation.Relation_RenameEventHandler
 
         Public Property Name() As String Implements IDAO.IRelation.Name
             Get
