@@ -132,7 +132,12 @@ NextLoTableDef:
                                         ' Column names go through Library.ToXmlName because a
                                         ' database column name need not be a valid XML element
                                         ' name. The schema records the mapping under XmlAlias.
-                                        .ElementString(Library.ToXmlName(loField.Name), loField.Value.ToString)
+                                        ' Binary values are written as base64, as in PageToGxl.
+                                        If TypeOf loField.Value Is Byte() Then
+                                            .ElementByte(Library.ToXmlName(loField.Name), CType(loField.Value, Byte()))
+                                        Else
+                                            .ElementString(Library.ToXmlName(loField.Name), loField.Value.ToString)
+                                        End If
                                     End If
                                 Next
                                 .ElementEnd()
@@ -344,7 +349,7 @@ NextLoTableDef:
     End Sub
 
     ''' <summary>
-    ''' Several source types collapse to one string: dbBig64, dbInteger and dbNumeric give
+    ''' Several source types collapse to one string: dbBigInt, dbInteger and dbNumeric give
     ''' "integer"; dbText and dbMemo give "string"; dbDate, dbTime and dbTimeStamp give "date". The
     ''' original type cannot be recovered from the file. Unlisted values yield a text marker instead
     ''' of raising.
@@ -352,7 +357,7 @@ NextLoTableDef:
     Private Function DataTypeToXml(ByVal pveDataType As IDAO_constants.DataTypeEnum) As String
         Try
             Select Case pveDataType
-                Case IDAO_constants.DataTypeEnum.dbBig64 : Return ("integer")
+                Case IDAO_constants.DataTypeEnum.dbBigInt : Return ("integer")
                 Case IDAO_constants.DataTypeEnum.dbBinary : Return ("binary")
                 Case IDAO_constants.DataTypeEnum.dbBoolean : Return ("boolean")
                 Case IDAO_constants.DataTypeEnum.dbByte : Return ("byte")
@@ -372,7 +377,7 @@ NextLoTableDef:
                 Case IDAO_constants.DataTypeEnum.dbText : Return ("string")
                 Case IDAO_constants.DataTypeEnum.dbTime : Return ("date")
                 Case IDAO_constants.DataTypeEnum.dbTimeStamp : Return ("date")
-                Case IDAO_constants.DataTypeEnum.dtNotSet : Return ("type not set")
+                Case IDAO_constants.DataTypeEnum.dbTypeNotSet : Return ("type not set")
                 Case IDAO_constants.DataTypeEnum.dbVarBinary : Return ("BLOB")
                 Case Else : Return "unknown IDAO DataType"
             End Select

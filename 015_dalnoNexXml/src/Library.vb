@@ -31,9 +31,9 @@ Public Class Library
     ''' <remarks></remarks>
     Public Shared Function ToXmlName(ByVal ElementName As String) As String
         Try
-            ' Only the space character is replaced, e.g. "Pipe Size" becomes "Pipe_Size". Tabs,
-            ' leading digits and other invalid characters pass through unchanged.
-            Return (ElementName.Replace(" ", "_"))
+            ' Spaces become "_", e.g. "Pipe Size" becomes "Pipe_Size"; any other character not
+            ' allowed in a name (a leading digit, "(", "/", ...) is escaped as _xHHHH_.
+            Return (XmlConvert.EncodeLocalName(ElementName.Replace(" ", "_")))
         Catch ex As Exception
             Throw New Exception("Error in " & Reflection.MethodBase.GetCurrentMethod.Name & " : " & ex.Message)
         End Try
