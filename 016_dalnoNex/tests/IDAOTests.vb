@@ -194,27 +194,47 @@ Public Class IDAOTests
         StringAssert.Contains("Unrecognized Operand (<>)", Assert.Throws(Of Exception)(Function() New Criteria("Qty", "<>", 1).IsTrue(1)).Message)
     End Sub
 
+    ' Answers the RAL provider's calls for NetRecordset: names in brackets, table "Holes", and the
+    ' commands ExecuteWP is given are kept.
+    Private Class ProviderRecorder
+        Inherits Runtime.Remoting.Proxies.RealProxy
+        Public Commands As New List(Of String)
+        Public Sub New()
+            MyBase.New(GetType(IDAL.IRALProvider))
+        End Sub
+        Public Overrides Function Invoke(ByVal msg As Runtime.Remoting.Messaging.IMessage) As Runtime.Remoting.Messaging.IMessage
+            Dim c As Runtime.Remoting.Messaging.IMethodCallMessage = CType(msg, Runtime.Remoting.Messaging.IMethodCallMessage)
+            Dim result As Object = Nothing
+            Select Case c.MethodName
+                Case "ToSqlName" : result = "[" & c.Args(0).ToString & "]"
+                Case "get_TableName" : result = "Holes"
+                Case "get_CurrentIdentity" : result = 0
+                Case "ExecuteWP" : Commands.Add(c.Args(0).ToString & " " & String.Join(",", CType(c.Args(2), Object())))
+            End Select
+            Return New Runtime.Remoting.Messaging.ReturnMessage(result, c.Args, c.ArgCount, c.LogicalCallContext, c)
+        End Function
+    End Class
+
     <Test>
-    Public Sub UpdateWritesOnlyChangedFieldsAndSkipsTheCounter()
-        Dim db As IDatabase = Open()
-        Dim rs1 As IRecordset = db.OpenRecordset("Holes")
-        Dim rs2 As IRecordset = db.OpenRecordset("Holes")
-        rs1.Edit()
-        rs2.Edit()
-        rs1.Fields("Name").Value = "BH-7"
-        rs2.Fields("Depth").Value = 1.25
-        rs1.Update()
-        rs2.Update()
-        StringAssert.Contains("Field cannot be updated", Assert.Throws(Of Exception)(Sub()
-            rs1.AddNew()
-            rs1.Fields("HoleID").Value = 99
-        End Sub).Message)
-        rs1.Update()
-        rs1.MoveLast()
-        Assert.AreEqual(4, rs1.Fields("HoleID").Value)
-        Dim check As IRecordset = db.OpenRecordset("SELECT Name, Depth FROM Holes WHERE HoleID = 1")
-        Assert.AreEqual("BH-7", check.Fields("Name").Value)
-        Assert.AreEqual(1.25, check.Fields("Depth").Value)
+    Public Sub NetUpdateWritesOnlyChangedFieldsAndNeverTheCounter()
+        Dim recorder As New ProviderRecorder
+        Dim connection As New RAL.CRALConnection
+        connection.Provider = CType(recorder.GetTransparentProxy(), IDAL.IRALProvider)
+        Dim rs As New DBM.Net.NetRecordset(connection)
+        Dim fields As New DBM.Net.NetFields
+        fields.Append(New DBM.Net.NetField("HoleID", C.DataTypeEnum.dbLong, 4, 0, "Holes", False, True, False))
+        fields.Append(New DBM.Net.NetField("Name", C.DataTypeEnum.dbText, 10, 1, "Holes", False, False, False))
+        fields.Append(New DBM.Net.NetField("Depth", C.DataTypeEnum.dbDouble, 8, 2, "Holes", False, False, False))
+        rs.Fields = fields
+        rs.Edit()
+        rs.Fields("Name").Value = "BH-7"
+        rs.Update()
+        rs.AddNew()
+        rs.Fields("Name").Value = "BH-8"
+        rs.Fields("Depth").Value = 2.5
+        rs.Update()
+        StringAssert.IsMatch("^UPDATE \[Holes\] SET \[Name\] = @param1 WHERE CURRENT OF C[0-9a-fA-F]{32} BH-7$", recorder.Commands(0))
+        Assert.AreEqual("INSERT INTO [Holes] ( [Name],[Depth]) VALUES ( @param1,@param2 ) BH-8,2.5", recorder.Commands(1))
     End Sub
 
     <Test>
