@@ -215,7 +215,7 @@ Friend Class frmDbSelect
                     ' Any failure while checking existence cancels the OK silently; only a missing
                     ' database gets a message.
                     connMaster = Provider.ConnectionStringFnS(ServerName, "Master", UserName, Password, WindowsAuthentication, False)
-                    oConnection = New dalnoNex.RAL.CRALConnection(Provider.ProviderType, connMaster)
+                    oConnection = New Global.dalnoNex.RAL.CRALConnection(Provider.ProviderType, connMaster)
                     If oConnection.Provider.DatabaseExists(Me.txtDbName.Text) = False Then
                         System.Windows.Forms.MessageBox.Show("The specified database name '" & Me.txtDbName.Text & "' does not exist." & vbCrLf & "Please specify a valid database name.", Me.Text, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                         bCancel = True
@@ -234,7 +234,7 @@ Friend Class frmDbSelect
                 psConnectionString = Provider.ConnectionStringFnS(Me.ServerName, Me.DatabaseName, UserName, Password, WindowsAuthentication, False)
                 psConnectionStringODBC = Provider.ConnectionStringFnS(Me.ServerName, Me.DatabaseName, UserName, Password, WindowsAuthentication, True)
                 Try
-                    oConnection = New dalnoNex.RAL.CRALConnection
+                    oConnection = New Global.dalnoNex.RAL.CRALConnection
                     oConnection.ProviderType = Provider.ProviderType
                     'if return db must exist, try to connect to the dbname
                     'otherwise connect to master
@@ -929,7 +929,7 @@ Friend Class frmDbSelect
             End With
             'set up for sorting on column by selecting a clsListViewSorter object
 
-            oSorter = New dalnoNex.Dialogs.DbSelect8.clsListViewSorter
+            oSorter = New Global.dalnoNex.Dialogs.DbSelect8.clsListViewSorter
             ' The previous sort column carries over from the old sorter. If the new data has fewer
             ' columns, SortListview resets it to 0.
             oSorter.SortColumn = iSortColumn 'sort on column used before

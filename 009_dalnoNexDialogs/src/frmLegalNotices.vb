@@ -21,8 +21,9 @@ Public Class frmLegalNotices
     End Property
 
     Private Sub cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOK.Click
-        ' Disposing closes the form and frees its controls, so Notice cannot be read once OK is
-        ' clicked.
+        ' Closing ends the modal loop and gives the owner back its input; disposing then frees the
+        ' controls, so Notice cannot be read once OK is clicked.
+        Me.Close()
         Me.Dispose()
     End Sub
 

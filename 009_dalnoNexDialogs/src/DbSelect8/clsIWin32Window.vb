@@ -8,6 +8,10 @@ Namespace DbSelect8
     Friend Class clsIWin32Window
         Implements System.Windows.Forms.IWin32Window
 
+        Public Sub New(ByVal phWnd As Integer)
+            _Handle = New System.IntPtr(phWnd)
+        End Sub
+
         Public ReadOnly Property Handle() As System.IntPtr Implements System.Windows.Forms.IWin32Window.Handle
             Get
                 Return _Handle
