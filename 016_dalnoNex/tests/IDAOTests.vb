@@ -139,6 +139,9 @@ Public Class IDAOTests
         rel.Fields.Append(f)
         db.Relations.Append(rel)
         db.TableDefs("Layers").Fields.Delete("Note")
+        db.Properties.Append(db.CreateProperty("gINTProjectName", C.DataTypeEnum.dbText, "North Site"))
+        db.Properties.Append(db.CreateProperty("Scratch", C.DataTypeEnum.dbLong, 5))
+        db.Properties.Delete("Scratch")
         db.Close()
 
         db = Open(True)
@@ -146,6 +149,8 @@ Public Class IDAOTests
         Assert.AreEqual(2, layers.Fields.Count)
         Assert.IsTrue(layers.Indexes("PrimaryKey").Primary)
         Assert.AreEqual("Layers", db.Relations("HoleLayers").ForeignTable)
+        Assert.AreEqual("North Site", db.Properties("gINTProjectName").Value)
+        Assert.Throws(Of Exception)(Function() db.Properties("Scratch"))
     End Sub
 
     <Test>
@@ -252,6 +257,7 @@ Public Class IDAOTests
                                                         rs.Edit()
                                                         rs.Fields("Name").Value = "longer than ten"
                                                     End Sub).Message)
+        Assert.AreEqual("Error in Delete(): You can't delete a built-in property.", Assert.Throws(Of Exception)(Sub() Open().Properties.Delete("Version")).Message)
     End Sub
 
 End Class

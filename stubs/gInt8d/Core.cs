@@ -53,6 +53,7 @@ namespace gInt8d
                 case 3264: return new DaoException(n, "No field defined--cannot append TableDef or Index.");
                 case 3265: return new DaoException(n, "Item not found in this collection.");
                 case 3270: return new DaoException(n, "Property not found.");
+                case 3367: return new DaoException(n, "Cannot append. An object with that name already exists in the collection.");
                 case 3303: return new DaoException(n, "Cannot delete this field or table. It is part of one or more relationships.");
                 case 3384: return new DaoException(n, "You can't delete a built-in property.");
                 case 3421: return new DaoException(n, "Data type conversion error.");
@@ -491,9 +492,11 @@ namespace gInt8d
         object Value { get; set; }
     }
 
-    // A property: built in (read from and written to its object) or made by CreateProperty.
+    // A property: built in (read from and written to its object) or made by CreateProperty; once appended to a
+    // database's Properties, its value is kept in MSysDaoMeta (Kind "P": a row for the type, one for the value).
     public class DProperty : _DProperty, INamed
     {
+        internal DDataBase Db;
         private readonly object _owner;
         private readonly PropertyInfo _info;
         private string _name;
@@ -530,7 +533,7 @@ namespace gInt8d
             get => BuiltIn ? _info.GetValue(_owner) : _value;
             set
             {
-                if (!BuiltIn) { _value = value; return; }
+                if (!BuiltIn) { _value = value; Db?.SetMeta("P", "", _name, "Value", Dao.ToDb(_type, value)); return; }
                 if (!_info.CanWrite || _info.GetSetMethod() == null) throw Dao.Err(3219);
                 Type t = _info.PropertyType;
                 _info.SetValue(_owner, t == typeof(object) ? value : Convert.ChangeType(value, t, CultureInfo.CurrentCulture));
@@ -541,6 +544,7 @@ namespace gInt8d
     public interface _DProperties
     {
         int Count { get; }
+        void Append(DProperty property);
         void Delete(string name);
         DProperty this[object index] { get; }
         void Refresh();
@@ -561,11 +565,29 @@ namespace gInt8d
                 string[] p = n.Split(':');
                 return new DProperty(_owner, p[0], _owner.GetType().GetProperty(p[p.Length - 1]));
             }).ToList();
+            if (_owner is DDataBase db && db.HasTable("MSysDaoMeta"))
+                foreach (object[] r in db.Rows("SELECT t.Name, t.Value, v.Value FROM MSysDaoMeta t LEFT JOIN MSysDaoMeta v ON v.Kind='P' AND " +
+                    "v.Owner='' AND v.Name=t.Name AND v.Prop='Value' WHERE t.Kind='P' AND t.Owner='' AND t.Prop='Type' ORDER BY t.rowid"))
+                    List.Add(new DProperty((string)r[0], Convert.ToInt32(r[1]), Dao.To(Convert.ToInt32(r[1]), r[2])) { Db = db });
+        }
+
+        // User-defined properties are kept for a database only.
+        public void Append(DProperty property)
+        {
+            if (!(_owner is DDataBase db)) throw Dao.Err(3251);
+            if (List.Any(p => string.Equals(p.Name, property.Name, StringComparison.OrdinalIgnoreCase))) throw Dao.Err(3367);
+            db.SetMeta("P", "", property.Name, "Type", property.PropertyType);
+            property.Db = db;
+            property.Value = property.Value;
+            List.Add(property);
         }
 
         public void Delete(string name)
         {
-            if (this[name].BuiltIn) throw Dao.Err(3384);
+            DProperty p = this[name];
+            if (p.BuiltIn) throw Dao.Err(3384);
+            ((DDataBase)_owner).DropMeta("P", "", p.Name);
+            List.Remove(p);
         }
     }
 }

@@ -254,7 +254,7 @@ Namespace DBM.Jet
     Friend Class JetProperty
         Implements IProperty
 
-        Private _Property As gInt8d.DProperty
+        Friend _Property As gInt8d.DProperty
 
         Public Sub New()
             _Property = Nothing
@@ -342,8 +342,8 @@ Namespace DBM.Jet
     End Class
 
     ''' <summary>
-    ''' Wraps a COM DProperties collection behind IProperties. Count, Delete, Item and Refresh all
-    ''' pass through to the COM object.
+    ''' Wraps a COM DProperties collection behind IProperties. Append, Count, Delete, Item and Refresh
+    ''' all pass through to the COM object.
     ''' </summary>
     <ClassInterface(ClassInterfaceType.AutoDual)> _
     Friend Class JetProperties
@@ -370,7 +370,11 @@ Namespace DBM.Jet
         End Sub
 
         Public Sub Append(ByVal pvoProperty As IProperty) Implements IProperties.Append
-            Throw New NotImplementedException("Append")
+            Try
+                CType(_Properties, gInt8d._DProperties).Append(CType(pvoProperty, JetProperty)._Property)
+            Catch ex As Exception
+                Throw New Exception("Error in Append(): " & ex.Message)
+            End Try
 
         End Sub
 
