@@ -51,10 +51,12 @@ Public Module Program
         Return 0
     End Function
 
-    ''' <summary>A small project database: boreholes and their samples, related by PointID.</summary>
+    ''' <summary>A small project database: boreholes and their samples, related by PointID; a gint and another property.</summary>
     Public Function MakeProject(ByVal pvsFile As String) As IDatabase
         If File.Exists(pvsFile) Then File.Delete(pvsFile)
         Dim loDb As IDatabase = New DatabaseManager().CreateDatabase(pvsFile, LanguageConstants.ABX_DB_LANGUAGE_ENUM.dbLangGeneral)
+        loDb.Properties.Append(loDb.CreateProperty("gINTProjectName", T.dbText, "North Site"))
+        loDb.Properties.Append(loDb.CreateProperty("ProjectClient", T.dbText, "County Roads"))
 
         Dim loPoint As ITabledef = loDb.CreateTableDef("POINT")
         loPoint.Fields.Append(loPoint.CreateField("PointID", T.dbText, 20))

@@ -38,6 +38,8 @@ Public Class CGXLTests
         Assert.AreEqual("B-1", loRows(0)("PointID").InnerText)
         Assert.AreEqual(Convert.ToBase64String(New Byte() {71, 73, 70, 56, 0, 255}), loRows(0)("Photo").InnerText)
         Assert.AreEqual(3, loXml.SelectNodes("/Database/Data/Tables/Table[@name='SAMPLE']/Rows/row").Count)
+        ' of the database's properties only the gint* ones are written
+        Assert.AreEqual("gINTProjectName=North Site", String.Join(" ", From n As XmlNode In loXml.SelectNodes("/Database/Properties/*") Select n.Name & "=" & n.InnerText))
     End Sub
 
     <Test>
