@@ -107,7 +107,6 @@ Partial Class frmDbSelect
         '
         'btnOK
         '
-        Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.Dock = System.Windows.Forms.DockStyle.Fill
         Me.btnOK.Location = New System.Drawing.Point(520, 3)
         Me.btnOK.Name = "btnOK"
