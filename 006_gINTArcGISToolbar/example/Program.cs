@@ -1,7 +1,8 @@
-// Does the GIS desktop program's part for the gINT toolbar: loads the extension and the selection tool in the
-// stand-in program, opens and saves a document, and drives the tool and the context menu's commands as a user
-// would; then prints what the gINT stand-in received.
-// Usage: gINTArcGISToolbarExample.exe [folder with NorthSite.gpj and SouthSite.gpj]
+// Does the GIS desktop program's part for the gINT toolbar: loads the extension, puts the toolbar's commands and
+// baseline layer menu on a "gINT" menu by their CLSID, opens and saves a document, and drives the menu, the
+// selection tool and the context menu's commands as a user would; then prints what the gINT stand-in received.
+// With "local", only the local import runs (gINT's export opened through Jet OLE DB, which Mono lacks).
+// Usage: gINTArcGISToolbarExample.exe [folder with NorthSite.gpj and SouthSite.gpj] [local]
 using System;
 using System.Collections;
 using System.IO;
@@ -12,6 +13,7 @@ using ESRI.ArcGIS.Carto;
 using ESRI.ArcGIS.esriSystem;
 using ESRI.ArcGIS.Framework;
 using ESRI.ArcGIS.Geodatabase;
+using ESRI.ArcGIS.Display;
 using ESRI.ArcGIS.Geometry;
 using gINT8;
 using gINTArcGISToolbar;
@@ -19,23 +21,38 @@ using gINTArcGISToolbar;
 internal static class Program
 {
     private static MxApplication app;
+    private static ICommandBar gintMenu;
 
     private static void Main(string[] args)
     {
         string dir = Path.GetFullPath(args.Length > 0 ? args[0] : "006_gINTArcGISToolbar/example");
         string[] projects = { Path.Combine(dir, "NorthSite.gpj"), Path.Combine(dir, "SouthSite.gpj") };
 
-        // 1. Start-up, the gINT layer from the host's export, settings saved into a document and loaded back.
+        // 1. Start-up, the gINT menu, the gINT layer from the host's enterprise database, settings saved into a
+        // document and loaded back.
         app = new MxApplication();
         app.LoadExtension(new gINTExtension());
         app.NewDocument();
+        gintMenu = app.Document.CommandBars.Create("gINT", esriCmdBarType.esriCmdBarTypeMenu);
+        object missing = Type.Missing;
+        foreach (Type t in new[] { typeof(ImportPrjCmd), typeof(ImportEntPrjCmd), typeof(BaselineLayerMenu), typeof(AboutCmd) })
+            gintMenu.Add(new UIDClass { Value = t.GUID.ToString("B") }, ref missing);
         string gpj = string.Join("\r\n", projects);
-        string geo = gINT.Instance().IntegrateProjectsGeoDataFnS(ref gpj, "POINT", "East", "North");
-        Console.WriteLine("1. host export: " + geo);
-        // The user connects to the gINT enterprise database (user name and password) in gINT's dialog.
-        clsGintActiveX.EnterpriseLogin = new[] { "127.0.0.1", geo, "1", "gisuser", "Bore#hole42", "SQLOLEDB", "Driver=SQLite3;Database=" + geo };
         IMxDocument doc = (IMxDocument)app.Document;
-        ArcGISUtilities.AddXYEventLayer(doc.ActiveView, doc.FocusMap, "");
+        if (args.Length > 1 && args[1] == "local")
+        {
+            // The user picks the two projects in gINT's dialog; gINT exports them; the import opens the export.
+            clsGintActiveX.ProjectSelection = new[] { gpj, "POINT", "East", "North" };
+            Click("Import gINT Projects");
+            Console.WriteLine("local import: " + string.Join("; ", clsGintActiveX.Calls) + "; layers: " + doc.FocusMap.LayerCount);
+            return;
+        }
+        // The host's enterprise database: gINT's own export of the two projects. The user connects to it (user
+        // name and password) in gINT's dialog.
+        string geo = new clsGintActiveX().IntegrateProjectsGeoDataFnS(ref gpj, "POINT", "East", "North");
+        Console.WriteLine("1. host export: " + geo);
+        clsGintActiveX.EnterpriseLogin = new[] { "127.0.0.1", geo, "1", "gisuser", "Bore#hole42", "SQLOLEDB", "Driver=SQLite3;Database=" + geo };
+        Click("Import gINT Enterprise Projects");
         IFeatureLayer layer = (IFeatureLayer)doc.FocusMap.get_Layer(0);
         Console.WriteLine("   layer: " + layer.Name + " (" + Count(layer.FeatureClass) + " boreholes)");
         string mxd = Path.Combine(Path.GetTempPath(), "gINTExample.mxd");
@@ -66,19 +83,22 @@ internal static class Program
             Console.WriteLine("     " + item.Caption + (item.SubMenu == null ? "" : ": " + string.Join(", ", Leaves(item.SubMenu).Select(c => c.Caption))));
         }
 
-        // 3. Every command of the menu (and the two current-borehole buttons), with a baseline for the fences.
+        // 3. The user adds a line layer, picks it in the baseline layer menu and ctrl-drags over its line; then every
+        // command of the context menu (and the two current-borehole buttons).
         FeatureClass lines = new FeatureClass("Baseline", esriGeometryType.esriGeometryPolyline);
         IFeature line = lines.CreateFeature();
         PolylineClass shape = new PolylineClass();
-        object missing = Type.Missing;
         shape.AddPoint(new PointClass(950, 1200), ref missing, ref missing);
         shape.AddPoint(new PointClass(1250, 1300), ref missing, ref missing);
         line.Shape = shape;
-        ArcGISUtilities.BaselineLayer = new FeatureLayerClass { Name = "Baseline", FeatureClass = lines };
+        doc.FocusMap.AddLayer(new FeatureLayerClass { Name = "Baseline", FeatureClass = lines });
+        gintMenu.Popup(0, 0);
+        Console.WriteLine("3. gINT menu: " + string.Join(", ", Leaves(gintMenu).Select(c => c.Caption)));
+        Click("Baseline");
         Drag(900, 1150, 1300, 1350, 2);
         clsGintActiveX.DialogAnswers[105] = Path.Combine(dir, "Standard.glb");
         clsGintActiveX.Calls.Clear();
-        Console.WriteLine("3. commands (recorded by the gINT stand-in):");
+        Console.WriteLine("   commands (recorded by the gINT stand-in):");
         var commands = Leaves(menu).Select(c => c.Command).ToList();
         commands.Add((ESRI.ArcGIS.SystemUI.ICommand)app.CreateCommand(new UIDClass { Value = "{" + typeof(TextDocsCurrentBoreholeCommand).GUID + "}" }));
         commands.Add((ESRI.ArcGIS.SystemUI.ICommand)app.CreateCommand(new UIDClass { Value = "{" + typeof(GraphicTextCurrentBoreholeCommand).GUID + "}" }));
@@ -96,6 +116,9 @@ internal static class Program
                 Console.WriteLine("     selection: " + Selected());
         }
         Console.WriteLine("   library now: " + gINT.Instance().Library);
+        clsGintActiveX.Calls.Clear();
+        Click("About gINT Toolbar");
+        Console.WriteLine("4. about: " + string.Join("; ", clsGintActiveX.Calls));
         app.Shutdown();
     }
 
@@ -107,10 +130,25 @@ internal static class Program
         return n;
     }
 
+    // The user opens the gINT menu and clicks the item with this caption.
+    private static void Click(string caption)
+    {
+        gintMenu.Popup(0, 0);
+        Leaves(gintMenu).First(c => c.Caption == caption).Execute();
+    }
+
+    // The boreholes the user sees highlighted: drawn with the gINT renderer's selection symbol.
     private static string Selected()
     {
-        return string.Join(" ", ArcGISUtilities.SelectedFeatures.Values.Cast<IFeature>()
-            .Select(f => (string)f.get_Value(f.Fields.FindField("PointID"))).OrderBy(s => s));
+        IMap map = ((IMxDocument)app.Document).FocusMap;
+        IGeoFeatureLayer layer = Enumerable.Range(0, map.LayerCount).Select(i => map.get_Layer(i)).OfType<IGeoFeatureLayer>().First(l => l.Name.StartsWith("gINT"));
+        ISymbol highlight = ((gINTRenderer)layer.Renderer).SelectedSymbol;
+        var points = ((ScreenDisplayClass)((IMxDocument)app.Document).ActiveView.ScreenDisplay).Drawn.Where(d => d.Value == highlight).Select(d => (IPoint)d.Key).ToList();
+        var ids = new System.Collections.Generic.List<string>();
+        IFeatureCursor c = layer.FeatureClass.Search(null, false);
+        for (IFeature f = c.NextFeature(); f != null; f = c.NextFeature())
+            if (points.Any(p => p.X == ((IPoint)f.Shape).X && p.Y == ((IPoint)f.Shape).Y)) ids.Add((string)f.get_Value(f.Fields.FindField("PointID")));
+        return string.Join(" ", ids.OrderBy(s => s));
     }
 
     private static int[] Pixel(double x, double y)

@@ -36,6 +36,7 @@ public class ToolbarTests
         gINTSelectionTool.ClosestBorehole = -1;
         gINT.GPJList = "";
         clsGintActiveX.Calls.Clear();
+        clsGintActiveX.ProjectSelection = null;
         app = new MxApplication();
         app.LoadExtension(new gINTExtension());
         app.NewDocument();
@@ -45,13 +46,19 @@ public class ToolbarTests
     [TearDown]
     public void StopHost() { app.Shutdown(); }
 
+    // The host's enterprise database (gINT's export of both projects); the user imports it, logging in in gINT's dialog.
     private void AddGintLayer()
     {
         string gpj = Path.Combine(dir, "North.gpj") + "\r\n" + Path.Combine(dir, "South.gpj");
-        string geo = gINT.Instance().IntegrateProjectsGeoDataFnS(ref gpj, "POINT", "East", "North");
+        string geo = new clsGintActiveX().IntegrateProjectsGeoDataFnS(ref gpj, "POINT", "East", "North");
         clsGintActiveX.EnterpriseLogin = new[] { "127.0.0.1", geo, "1", "gisuser", Password, "SQLOLEDB", "Driver=SQLite3;Database=" + geo };
-        ArcGISUtilities.AddXYEventLayer(doc.ActiveView, doc.FocusMap, "");
+        Command(typeof(ImportEntPrjCmd)).OnClick();
         clsGintActiveX.Calls.Clear();
+    }
+
+    private ESRI.ArcGIS.SystemUI.ICommand Command(Type type)
+    {
+        return app.CreateCommand(new UIDClass { Value = type.GUID.ToString("B") });
     }
 
     private int[] Pixel(double x, double y)
@@ -100,6 +107,11 @@ public class ToolbarTests
     {
         AddGintLayer();
         IFeatureLayer layer = (IFeatureLayer)doc.FocusMap.get_Layer(0);
+        IFeatureCursor boreholes = layer.FeatureClass.Search(null, false);
+        int count = 0;
+        while (boreholes.NextFeature() != null) count++;
+        Assert.AreEqual(5, count);
+        Assert.IsInstanceOf<gINTRenderer>(((IGeoFeatureLayer)layer).Renderer);
         string[] name = layer.Name.Split(';');
         Assert.AreEqual("gINT", name[0]);
         Assert.AreEqual(Password, gINT.DecryptString(name[4]));
@@ -161,6 +173,66 @@ public class ToolbarTests
         new ClearSelectionCommand().OnClick();
         Assert.AreEqual(0, ArcGISUtilities.SelectedFeatures.Count);
         Assert.IsFalse(((ScreenDisplayClass)doc.ActiveView.ScreenDisplay).Drawn.Any(d => d.Value == ((gINTRenderer)ArcGISUtilities.Renderer).SelectedSymbol));
+    }
+
+    [Test]
+    public void LocalImport_CancelledProjectSelectionKeepsTheLayer()
+    {
+        AddGintLayer();
+        Command(typeof(ImportPrjCmd)).OnClick();
+        Assert.AreEqual("SelectProjectsFnB", string.Join(" ", clsGintActiveX.Calls.Select(c => c.Member)));
+        Assert.AreEqual(1, doc.FocusMap.LayerCount);
+    }
+
+    [Test]
+    public void About_ReachesTheHost()
+    {
+        Command(typeof(AboutCmd)).OnClick();
+        Assert.AreEqual("AboutArcGISToolbar", clsGintActiveX.Calls.Single().Member);
+        StringAssert.EndsWith("|08.30.04.260|gINT Toolbar for ArcGIS|", clsGintActiveX.Calls[0].Parameters);
+    }
+
+    [Test]
+    public void BaselineMenu_ListsLineLayers_ThePickedOneIsSelectedByCtrlClickAndSentToTheFence()
+    {
+        AddGintLayer();
+        FeatureClass lines = new FeatureClass("Lines", esriGeometryType.esriGeometryPolyline);
+        PolylineClass shape = new PolylineClass();
+        object missing = Type.Missing;
+        shape.AddPoint(new PointClass(950, 1200), ref missing, ref missing);
+        shape.AddPoint(new PointClass(1250, 1300), ref missing, ref missing);
+        lines.CreateFeature().Shape = shape;
+        FeatureLayerClass line = new FeatureLayerClass { Name = "Section A", FeatureClass = lines };
+        doc.FocusMap.AddLayer(line);
+
+        ICommandBar menu = app.Document.CommandBars.Create("gINT", esriCmdBarType.esriCmdBarTypeMenu);
+        menu.Add(new UIDClass { Value = typeof(BaselineLayerMenu).GUID.ToString("B") }, ref missing);
+        menu.Popup(0, 0);
+        Assert.AreEqual(1, menu.Count);
+        Assert.AreEqual("Section A", menu.get_Item(0).Caption);
+        menu.get_Item(0).Execute();
+        Assert.AreSame(line, ArcGISUtilities.BaselineLayer);
+
+        SelectTool();
+        Click(1100, 1250, 2);
+        Assert.AreEqual(1, line.SelectionSet.Count);
+        new OutputFenceAllBoreholesCommand().OnClick();
+        StringAssert.EndsWith("<<NONE>><<\x13\0950\01200\0\01250\01300>>", clsGintActiveX.Calls[0].Parameters);
+    }
+
+    [Test]
+    public void Click_SelectsWithinTheEightPixelTolerance()
+    {
+        AddGintLayer();
+        SelectTool();
+        int[] b1 = Pixel(1000, 1500);
+        app.MouseDown(1, 1, b1[0] + 6, b1[1]);
+        app.MouseUp(1, 1, b1[0] + 6, b1[1]);
+        Assert.AreEqual("B-1", Selected());
+        int[] s1 = Pixel(1000, 1000);
+        app.MouseDown(1, 1, s1[0] + 10, s1[1]);
+        app.MouseUp(1, 1, s1[0] + 10, s1[1]);
+        Assert.AreEqual("B-1", Selected());
     }
 
     [Test]

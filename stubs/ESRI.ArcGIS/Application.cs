@@ -1,7 +1,8 @@
 // Stand-in for the GIS desktop program itself (ESRI.ArcGIS.Framework, .ArcMapUI, .Controls): the application
 // with its status bar, selection environment, loaded extensions and current tool; its one document with the
-// map, search tolerance, mouse location, command bars and document events. Commands are created from their
-// CLSID (the class carrying that Guid), as the program does. A document is saved to a binary file: each XY
+// map, search tolerance, mouse location, command bars and document events. Commands and multi-item menus are
+// created from their CLSID (the class carrying that Guid), as the program does; a multi-item gives its entries when
+// its bar pops up. A document is saved to a binary file: each XY
 // event layer (name, connection string less any password, table, X/Y fields) and each extension's settings
 // (IPersistVariant).
 using System;
@@ -41,6 +42,7 @@ namespace ESRI.ArcGIS.Framework
         string Caption { get; }
         ICommand Command { get; }
         ICommandBar SubMenu { get; }
+        void Execute();
     }
 
     public interface ICommandBar
@@ -63,23 +65,35 @@ namespace ESRI.ArcGIS.Framework
         public string Caption { get; internal set; }
         public ICommand Command { get; internal set; }
         public ICommandBar SubMenu { get; internal set; }
+        internal IMultiItem MultiItem;
+        internal int Index = -1;
+
+        /// <summary>The user clicks the item: the command's OnClick, or the multi-item's OnItemClick for this entry.</summary>
+        public void Execute()
+        {
+            if (Command != null) Command.OnClick();
+            else if (MultiItem != null && Index >= 0) MultiItem.OnItemClick(Index);
+        }
     }
 
     public class CommandBarClass : ICommandBar
     {
-        private readonly List<ICommandItem> _items = new List<ICommandItem>();
+        private readonly List<CommandItem> _declared = new List<CommandItem>();
+        private List<CommandItem> _items = new List<CommandItem>();
         private readonly CommandBarsClass _bars;
         internal CommandBarClass(CommandBarsClass bars, string caption) { _bars = bars; Caption = caption; }
         public string Caption { get; private set; }
         public int Count { get { return _items.Count; } }
         public ICommandItem get_Item(int Index) { return _items[Index]; }
 
-        /// <summary>Creates the command whose class has this CLSID; an unknown CLSID adds nothing and gives null.</summary>
+        /// <summary>Creates the command or multi-item whose class has this CLSID; an unknown CLSID adds nothing and gives null.</summary>
         public ICommandItem Add(UID ID, ref object Index)
         {
             ICommand cmd = _bars.Application.CreateCommand(ID);
-            if (cmd == null) return null;
-            CommandItem item = new CommandItem { Caption = cmd.Caption, Command = cmd };
+            IMultiItem multi = cmd == null ? _bars.Application.Create(ID) as IMultiItem : null;
+            if (cmd == null && multi == null) return null;
+            CommandItem item = cmd != null ? new CommandItem { Caption = cmd.Caption, Command = cmd } : new CommandItem { Caption = multi.Caption, MultiItem = multi };
+            _declared.Add(item);
             _items.Add(item);
             return item;
         }
@@ -87,11 +101,19 @@ namespace ESRI.ArcGIS.Framework
         public ICommandBar CreateMenu(string Caption, ref object Index)
         {
             CommandBarClass sub = new CommandBarClass(_bars, Caption);
-            _items.Add(new CommandItem { Caption = Caption, SubMenu = sub });
+            CommandItem item = new CommandItem { Caption = Caption, SubMenu = sub };
+            _declared.Add(item);
+            _items.Add(item);
             return sub;
         }
 
-        public void Popup(int X, int Y) { _bars.LastPopup = this; }
+        /// <summary>Shows the bar as a pop-up menu; each multi-item stands as the entries its OnPopup counts.</summary>
+        public void Popup(int X, int Y)
+        {
+            _items = _declared.SelectMany(d => d.MultiItem == null ? new[] { d } : Enumerable.Range(0, d.MultiItem.OnPopup(_bars.Application))
+                .Select(i => new CommandItem { Caption = d.MultiItem.get_ItemCaption(i), MultiItem = d.MultiItem, Index = i })).ToList();
+            _bars.LastPopup = this;
+        }
     }
 
     public class CommandBarsClass : ICommandBars
@@ -195,14 +217,19 @@ namespace ESRI.ArcGIS.ArcMapUI
         /// <summary>Creates and hooks the command whose class carries this CLSID; null when there is none.</summary>
         public ICommand CreateCommand(UID id)
         {
+            ICommand cmd = Create(id) as ICommand;
+            if (cmd != null) cmd.OnCreate(this);
+            return cmd;
+        }
+
+        /// <summary>Creates the command or multi-item whose class carries this CLSID; null when there is none.</summary>
+        internal object Create(UID id)
+        {
             Guid clsid = new Guid(id.Value);
             Type type = AppDomain.CurrentDomain.GetAssemblies().SelectMany(SafeTypes)
-                .FirstOrDefault(t => typeof(ICommand).IsAssignableFrom(t) && !t.IsAbstract
+                .FirstOrDefault(t => (typeof(ICommand).IsAssignableFrom(t) || typeof(IMultiItem).IsAssignableFrom(t)) && !t.IsAbstract
                                      && t.IsDefined(typeof(GuidAttribute), false) && t.GUID == clsid);
-            if (type == null) return null;
-            ICommand cmd = (ICommand)Activator.CreateInstance(type);
-            cmd.OnCreate(this);
-            return cmd;
+            return type == null ? null : Activator.CreateInstance(type);
         }
 
         private static IEnumerable<Type> SafeTypes(System.Reflection.Assembly a)

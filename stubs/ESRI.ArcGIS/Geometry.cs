@@ -113,10 +113,10 @@ namespace ESRI.ArcGIS.Geometry
         public ISpatialReference SpatialReference { get; set; }
         public IEnvelope Envelope { get { return this; } }
 
-        /// <summary>Grows each side by dx/2, dy/2 (or scales the size by dx, dy when asRatio), about the centre.</summary>
+        /// <summary>Moves each side out by dx, dy (or scales the size by dx, dy about the centre when asRatio).</summary>
         public void Expand(double dx, double dy, bool asRatio)
         {
-            double w = asRatio ? Width * dx : Width + dx, h = asRatio ? Height * dy : Height + dy;
+            double w = asRatio ? Width * dx : Width + 2 * dx, h = asRatio ? Height * dy : Height + 2 * dy;
             double cx = (XMin + XMax) / 2, cy = (YMin + YMax) / 2;
             XMin = cx - w / 2; XMax = cx + w / 2; YMin = cy - h / 2; YMax = cy + h / 2;
         }

@@ -107,6 +107,15 @@ namespace ESRI.ArcGIS.SystemUI
         void OnClick();
     }
 
+    /// <summary>A menu item whose entries are made when its menu pops up.</summary>
+    public interface IMultiItem
+    {
+        string Caption { get; }
+        int OnPopup(object hook);
+        string get_ItemCaption(int index);
+        void OnItemClick(int index);
+    }
+
     public interface ITool
     {
         void OnMouseDown(int Button, int Shift, int X, int Y);
