@@ -106,6 +106,17 @@ Public Class evneMexTest
     End Sub
 
     <Test>
+    Public Sub ElevationOfAUsFootSystemIsConvertedLikeXAndY()
+        Dim geo = NewEvneMex()
+        geo.SourceCoordinateSystem = "CA83-IIIF"
+        geo.DestinationCoordinateSystem = "CA83-III"
+        geo.SourceUnits = evneMex.enProjectUnits.Feet
+        Dim x As Double = 6272553.479, y As Double = 2097098.608, z As Double = 100 / UsFoot
+        Assert.IsTrue(geo.ConvertCoordinateSucceededFnB(x, y, z))
+        Assert.AreEqual(100.0, z, 0.001)
+    End Sub
+
+    <Test>
     Public Sub FeetAreUsSurveyFeetOnBothSides()
         Dim geo = NewEvneMex()
         geo.SourceCoordinateSystem = "LL84"

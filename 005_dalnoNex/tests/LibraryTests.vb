@@ -113,7 +113,10 @@ Public Class LibraryTests
         Dim lsNames() As String = Nothing, lsDescriptions() As String = Nothing, liCount As Short
         loLandXml.ListAlignments(lsFile, lsNames, lsDescriptions, liCount)
         Assert.AreEqual({"Access", "Track"}, lsNames.Take(liCount).ToArray)
-        Assert.Greater(loLandXml.GetAlignmentPolyline(lsFile, "Access").PointList3D.Items.Count, 2)
+        ' 100 m north, then a 45-degree right turn of radius 100 m (78.54 m).
+        Dim loPoints3D = loLandXml.GetAlignmentPolyline(lsFile, "Access").PointList3D.Items.Cast(Of dalnoNex.Xml.gIGL.GPoint3D).ToList
+        Dim ldLength As Double = Enumerable.Range(1, loPoints3D.Count - 1).Sum(Function(i) Math.Sqrt((loPoints3D(i).X - loPoints3D(i - 1).X) ^ 2 + (loPoints3D(i).Y - loPoints3D(i - 1).Y) ^ 2))
+        Assert.AreEqual(178.54, ldLength, 0.1)
         Assert.AreEqual("Error", loLandXml.GetAlignment(lsFile, "Nowhere").name, "an unknown alignment comes back named Error")
         Dim lsSurfaces() As String = Nothing, lsTypes() As String = Nothing
         loLandXml.ListSurfaces(lsFile, lsSurfaces, lsTypes, liCount)

@@ -25,6 +25,8 @@ namespace Bentley.GeoCoordinates
 
         private readonly CoordinateSystem system;
         private readonly GeographicCoordinateSystem geographic;
+        // Metres in one unit of the Cartesian coordinates, elevation included (ProjNET takes and gives z in metres).
+        private readonly double metersPerUnit = 1;
 
         public BaseGeoCoordinateSystem(string keyName)
         {
@@ -58,6 +60,7 @@ namespace Bentley.GeoCoordinates
             system = factory.CreateFromWkt("PROJCS[\"" + Name + "\"," + geographicWkt + ",PROJECTION[\"" + projectionName + "\"]" + parameters
                 + ",UNIT[\"" + unit.Name + "\"," + unit.ConversionFactor.ToString("R", CultureInfo.InvariantCulture) + "]]");
             geographic = ((ProjectedCoordinateSystem)system).GeographicCoordinateSystem;
+            metersPerUnit = unit.ConversionFactor;
         }
 
         public string Name { get; }
@@ -73,7 +76,7 @@ namespace Bentley.GeoCoordinates
         // Cartesian coordinates of this system (in its units) to latitude and longitude on its datum.
         public void LatLongFromCartesian(out GeoPoint outLatLong, DPoint3d inCartesian)
         {
-            double[] p = Transform(system, geographic, inCartesian.x, inCartesian.y, inCartesian.z);
+            double[] p = Transform(system, geographic, inCartesian.x, inCartesian.y, inCartesian.z * metersPerUnit);
             outLatLong = new GeoPoint { longitude = p[0], latitude = p[1], elevation = p[2] };
         }
 
@@ -81,7 +84,7 @@ namespace Bentley.GeoCoordinates
         public void CartesianFromLatLong(out DPoint3d outCartesian, GeoPoint inLatLong)
         {
             double[] p = Transform(geographic, system, inLatLong.longitude, inLatLong.latitude, inLatLong.elevation);
-            outCartesian = new DPoint3d { x = p[0], y = p[1], z = p[2] };
+            outCartesian = new DPoint3d { x = p[0], y = p[1], z = p[2] / metersPerUnit };
         }
 
         // Latitude and longitude on this system's datum to latitude and longitude on the destination's datum.

@@ -79,7 +79,7 @@ Friend Class clsDbProvider
     End Function
 
     Public Overrides Function ToString() As String
-        ' Returns the enum member name, such as "SQL" or "None".
+        ' Returns the enum member name, such as "SqlServer" or "NONE".
         Return System.Enum.GetName(GetType(ProviderTypes), _ProviderType)
     End Function
 
