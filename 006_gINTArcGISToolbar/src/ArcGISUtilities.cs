@@ -57,13 +57,7 @@ namespace gINTArcGISToolbar
                 {
                     // Not an Enterprise database, treat as standard path for now
                     gINT.MxDocument.FocusMap.DeleteLayer(gintLayer);
-                    gINT.GeoDatabasePath = gINT.Instance().IntegrateProjectsGeoDataFnS(
-                        ref gINT.GPJList, gINT.CoordTable, gINT.EastField, gINT.NorthField);
-                    if (gINT.GeoDatabasePath != "")
-                    {
-                        AddXYEventLayer(gINT.ActiveView, gINT.MxDocument.FocusMap, gINT.GeoDatabasePath);
-                    }
-                    EnsureProperRendererOnGINTLayer(gINT.ActiveView, gINT.MxDocument.FocusMap);
+                    ImportProjects();
                     return true;
                 }
                 else if (((IXYEventSource)gintLayer.FeatureClass).EventTable.HasOID == false)
@@ -76,6 +70,18 @@ namespace gINTArcGISToolbar
                 return true;
             }
             return false;
+        }
+
+        // gINT exports the projects of gINT.GPJList to its geodatabase; the gINT layer is added over it, with the gINT renderer.
+        public static void ImportProjects()
+        {
+            gINT.GeoDatabasePath = gINT.Instance().IntegrateProjectsGeoDataFnS(
+                ref gINT.GPJList, gINT.CoordTable, gINT.EastField, gINT.NorthField);
+            if (gINT.GeoDatabasePath != "")
+            {
+                AddXYEventLayer(gINT.ActiveView, gINT.MxDocument.FocusMap, gINT.GeoDatabasePath);
+            }
+            EnsureProperRendererOnGINTLayer(gINT.ActiveView, gINT.MxDocument.FocusMap);
         }
 
         public static void AddXYEventLayer(IActiveView ActiveView,

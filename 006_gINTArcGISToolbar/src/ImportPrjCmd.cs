@@ -89,13 +89,7 @@ namespace gINTArcGISToolbar
       IGeoFeatureLayer gintLayer = ArcGISUtilities.GetGINTGeoFeatureLayer();
       if (gintLayer != null)
         gINT.MxDocument.FocusMap.DeleteLayer(gintLayer);
-      gINT.GeoDatabasePath = gINT.Instance().IntegrateProjectsGeoDataFnS(
-          ref gINT.GPJList, gINT.CoordTable, gINT.EastField, gINT.NorthField);
-      if (gINT.GeoDatabasePath != "")
-      {
-        ArcGISUtilities.AddXYEventLayer(gINT.ActiveView, gINT.MxDocument.FocusMap, gINT.GeoDatabasePath);
-      }
-      ArcGISUtilities.EnsureProperRendererOnGINTLayer(gINT.ActiveView, gINT.MxDocument.FocusMap);
+      ArcGISUtilities.ImportProjects();
     }
     #endregion
   }

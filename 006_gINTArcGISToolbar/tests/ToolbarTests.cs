@@ -97,7 +97,7 @@ public class ToolbarTests
 
     private gINTSelectionTool SelectTool()
     {
-        gINTSelectionTool tool = (gINTSelectionTool)app.CreateCommand(new UIDClass { Value = "{" + typeof(gINTSelectionTool).GUID + "}" });
+        gINTSelectionTool tool = (gINTSelectionTool)Command(typeof(gINTSelectionTool));
         app.SelectTool(tool);
         return tool;
     }
