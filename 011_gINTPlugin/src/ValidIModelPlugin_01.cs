@@ -380,8 +380,8 @@ namespace gINTPlugin
                         textElem.TextStyle.NodeJustification = MsdTextJustification.msdTextJustificationCenterCenter;
                         textElem.TextStyle.Justification = MsdTextJustification.msdTextJustificationCenterCenter;
                         textElem.TextStyle.Direction = MsdTextDirection.msdTextDirectionHorizontal;
-                        textElem.TextStyle.Height = diameter / 2;
-                        textElem.TextStyle.Width = diameter / 2;
+                        textElem.TextStyle.Height = diameter1 / 4;
+                        textElem.TextStyle.Width = diameter1 / 4;
                         textElem.Redraw(MsdDrawingMode.msdDrawingModeNormal);
                         IntPtr vcInstance = (IntPtr)textElem.MdlElementDescrP(true);
                         bool createNewInstanceResult = IModelDgnServices.CreateInstance(fileName, schemaFullPath,

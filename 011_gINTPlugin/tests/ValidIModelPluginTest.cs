@@ -94,11 +94,12 @@ namespace gINTPlugin
 
         [TestCase(0.5, 1.0)]
         [TestCase(0.0, 10.0)]
-        public void ConeIsTwiceTheSizeOr10WhenSizeIsNotPositive(double size, double cone)
+        public void ConeIsTwiceTheSizeOr10WhenSizeIsNotPositiveAndTheLabelAQuarterOfIt(double size, double cone)
         {
             Create(true, size);
             CollectionAssert.AreEqual(new[] { cone, cone, cone },
                 app.ActiveModelReference.Elements.OfType<ConeElement>().Select(c => c.Radius));
+            Assert.AreEqual(cone / 4, app.ActiveModelReference.Elements.OfType<TextElement>().Single().TextStyle.Height);
         }
 
         [Test]
