@@ -34,7 +34,7 @@ namespace Bentley.ECOM.SharePointPlugin
             Hashtable classToFieldInfo = fieldInfo.FieldDisplayInfoTable;
             if (classToFieldInfo == null)
                 return (null == className || className.Length == 0) && propertyName == fieldInfo.Name;
-            if (classToFieldInfo.ContainsKey(className) == false)
+            if (className == null || classToFieldInfo.ContainsKey(className) == false)
                 return false;
             FieldDisplayInfo fdi = classToFieldInfo[className] as FieldDisplayInfo;
             if (fdi.Name == propertyName)
