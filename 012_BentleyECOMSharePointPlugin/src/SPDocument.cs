@@ -409,6 +409,7 @@ namespace Bentley.ECOM.SharePointPlugin
                     {
                     throw ThrowingPolicy.Apply (new OperationFailedException (string.Format (Resources.LocalizedStrings.GetString ("CheckinFailedSessionTimeout"), connection.RepositoryIdentifier.Location + "/" + documentUrl, we.Message), we));
                     }
+                throw ThrowingPolicy.Apply (new OperationFailedException (string.Format (Resources.LocalizedStrings.GetString ("CheckinFailed"), connection.RepositoryIdentifier.Location + "/" + documentUrl), we));
                 }
             catch (Exception e)
                 {
