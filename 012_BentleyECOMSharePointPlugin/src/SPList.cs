@@ -190,7 +190,10 @@ namespace Bentley.ECOM.SharePointPlugin
                 string monikerProper = moniker.Substring(serverUrl.Length + 1);
                 PropertyExpression monikerExp = new PropertyExpression(RelationalOperator.LIKE, docSetProp, monikerProper);
                 monikerExpressions.Add(monikerExp);
-
+                if (monikerExpressions.Count > 1)
+                    {
+                    monikerExpressions.SetLogicalOperatorBefore(monikerExpressions.Count - 1, LogicalOperator.OR);
+                    }
                 }
             return monikerExpressions;
             }

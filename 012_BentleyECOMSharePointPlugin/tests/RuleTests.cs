@@ -70,6 +70,9 @@ public class RuleTests
         IECClass document = LocalSchema().GetClass("Document");
         WhereCriteria fileRef = new SPDocument { ForClass = document }.GetPropertyExpressionFromMoniker(null, new MonikerExpression("http://127.0.0.1:1/sites/demo/Shared Documents/plan.txt/"));
         Assert.AreEqual("sites/demo/Shared Documents/plan.txt", ((Expression)fileRef[0]).RightSideString);
+        WhereCriteria lists = new SPList { ForClass = LocalSchema().GetClass("List") }.GetPropertyExpressionFromMoniker(null,
+            new MonikerExpression("http://127.0.0.1:1/sites/demo/A/Forms/AllItems.aspx", "http://127.0.0.1:1/sites/demo/B/Forms/AllItems.aspx"));
+        Assert.AreEqual(LogicalOperator.Or, lists.GetLogicalOperatorBefore(1));
     }
 
     [Test]
