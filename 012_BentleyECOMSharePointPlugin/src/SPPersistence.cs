@@ -950,7 +950,7 @@ namespace Bentley.ECOM.SharePointPlugin
                     {
                         originalInstanceId = instance.InstanceId;
                         this.ExecuteInsertOrUpdateOperation(connection, instance, comments, changeSet, writeModifiers, 
-                                                            ecOperation as InsertOrUpdateOperation, operationSequence, i, extendedParameters);
+                                                            ecOperation as InsertOrUpdateOperation, operationSequence, ref i, extendedParameters);
                         continue;
                     }
 
@@ -1100,7 +1100,7 @@ namespace Bentley.ECOM.SharePointPlugin
             spBase.Insert(connection, writeModifiers, comments, insertOperation);
         }
         private void ExecuteInsertOrUpdateOperation(RepositoryConnection connection, IECInstance instance, string comments, ChangeSet changeSet, WriteModifiers writeModifiers, InsertOrUpdateOperation insertOrUpdateOperation, 
-                                        IList<ECOperation> operationSequence, int index, IExtendedParameters extendedParameters)
+                                        IList<ECOperation> operationSequence, ref int index, IExtendedParameters extendedParameters)
         {
             SPBaseClass spBase = GetSPClass (connection, instance.ClassDefinition);
             if(spBase == null)
