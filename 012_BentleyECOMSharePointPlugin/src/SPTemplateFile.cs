@@ -66,7 +66,8 @@ namespace Bentley.ECOM.SharePointPlugin
 
             foreach (string instanceId in instanceIdExpr.InstanceIdSet)
             {
-                dirList.Add(Path.GetDirectoryName(instanceId));
+                if (!dirList.Contains(Path.GetDirectoryName(instanceId)))
+                    dirList.Add(Path.GetDirectoryName(instanceId));
                 PropertyExpression propExpr = new PropertyExpression(RelationalOperator.EQ, urlProp, instanceId);
                 newExpr.Add(propExpr);
                 if (newExpr.Count > 1)
@@ -87,7 +88,8 @@ namespace Bentley.ECOM.SharePointPlugin
             foreach (string moniker in monikerExpr.MonikerSet)
             {
                 string path = moniker.Substring(connection.RepositoryIdentifier.Location.Length + 1);
-                dirList.Add(Path.GetDirectoryName(path));
+                if (!dirList.Contains(Path.GetDirectoryName(path)))
+                    dirList.Add(Path.GetDirectoryName(path));
                 PropertyExpression propExpr = new PropertyExpression(RelationalOperator.EQ, urlProp, path);
                 newExpr.Add(propExpr);
                 if (newExpr.Count > 1)
