@@ -29,6 +29,8 @@ namespace Bentley.ECOM.SharePointPlugin
 				{
 				WhereCriterion where = whereCriteria[i];
 				Expression expr = where as Expression;
+				if (null == expr)
+					continue;
 				if (expr is ECInstanceIdExpression)
 					{
 					// Convert the expression into a PropertyExpression
