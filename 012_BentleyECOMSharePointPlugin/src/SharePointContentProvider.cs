@@ -356,11 +356,11 @@ namespace Bentley.ECOM.SharePointPlugin
 				if (column == null)
 					continue;
 
-                if ("ECSYSTEM_KEY" == fieldInfo.Name)
+                if (null != node && "ECSYSTEM_KEY" == fieldInfo.Name)
                     row [column] = node.Key;
-                else if ("ECPRESENTATION_NAVNODE" == fieldInfo.Name)
+                else if (null != node && "ECPRESENTATION_NAVNODE" == fieldInfo.Name)
                     row [column] = node;
-                else if ("spicon" == fieldInfo.Name || "DocIcon" == fieldInfo.Name)
+                else if (null != node && ("spicon" == fieldInfo.Name || "DocIcon" == fieldInfo.Name))
                     row [column] = node.CollapsedImageID;
                 else
                 {
