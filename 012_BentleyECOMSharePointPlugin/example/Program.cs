@@ -88,12 +88,10 @@ public static class Program
         ViewProvider views = ExtensionManager.GetExtensions<ViewProvider>().First();
         ContentProvider content = ExtensionManager.GetExtensions<ContentProvider>().First();
         ImageProvider images = ExtensionManager.GetExtensions<ImageProvider>().First();
-        Bentley.Collections.ExtendedParameters withDocuments = new Bentley.Collections.ExtendedParameters();
-        withDocuments["NonContainerNodesExclude"] = true;
         foreach (NavNode library in navigation.GetRootNodes(connection, null).ElementsInAllPages)
         {
             Console.WriteLine("Node {0}", library.Label);
-            foreach (NavNode child in navigation.GetChildren(connection, library, -1, withDocuments).ElementsInAllPages)
+            foreach (NavNode child in navigation.GetChildren(connection, library, -1, null).ElementsInAllPages)
                 Console.WriteLine("  {0} {1}  {2}", child.Key.ClassName, child.Label, child.ExtendedData[SPConstants.MONIKER]);
 
             ECView view = new ECView();

@@ -723,7 +723,7 @@ namespace Bentley.ECOM.SharePointPlugin
             else if (((ECKey) ecNavNode.Key).ClassName == "List" || ((ECKey) ecNavNode.Key).ClassName == "Folder")
             {
                 AddFolderNodes(connection, nodes, ecNavNode, extendedParameters);
-                if (extendedParameters != null && extendedParameters.ContainsKey("NonContainerNodesExclude"))
+                if (extendedParameters == null || !extendedParameters.ContainsKey("NonContainerNodesExclude"))
                 {
                     AddDocumentNodes(connection, nodes, ecNavNode, extendedParameters);
                 }

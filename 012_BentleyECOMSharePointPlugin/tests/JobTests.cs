@@ -75,10 +75,13 @@ public class JobTests
         Assert.AreEqual("Shared Documents", PersistenceServiceFactory.GetService().ExecuteQuery(c, libraries).ElementsInAllPages.Single()["Title"].StringValue);
 
         NavNode library = ExtensionManager.GetExtensions<NavigationProvider>().First().GetRootNodes(c, null).ElementsInAllPages.Single();
-        Bentley.Collections.ExtendedParameters withDocuments = new Bentley.Collections.ExtendedParameters();
-        withDocuments["NonContainerNodesExclude"] = true;
-        CollectionAssert.IsSupersetOf(ExtensionManager.GetExtensions<NavigationProvider>().First().GetChildren(c, library, -1, withDocuments).ElementsInAllPages.Select(n => n.Label).ToList(),
+        CollectionAssert.IsSupersetOf(ExtensionManager.GetExtensions<NavigationProvider>().First().GetChildren(c, library, -1, null).ElementsInAllPages.Select(n => n.Label).ToList(),
             new[] { "Drawings", "plan.txt" });
+        Bentley.Collections.ExtendedParameters foldersOnly = new Bentley.Collections.ExtendedParameters();
+        foldersOnly["NonContainerNodesExclude"] = true;
+        List<string> folders = ExtensionManager.GetExtensions<NavigationProvider>().First().GetChildren(c, library, -1, foldersOnly).ElementsInAllPages.Select(n => n.Label).ToList();
+        CollectionAssert.Contains(folders, "Drawings");
+        CollectionAssert.DoesNotContain(folders, "plan.txt");
 
         ECView view = new ECView();
         ExtensionManager.GetExtensions<ViewProvider>().First().GetView(c, view, library, null, null);
