@@ -20,7 +20,7 @@ namespace dalnoNex.DAL
                     string sParamName = ItemMatch.ToString();
                     if (retVal.IndexOf("@" + sParamName) == -1)
                     {
-                        retVal = retVal.Replace(sParamName,"?");
+                        retVal = Regex.Replace(retVal, Regex.Escape(sParamName) + @"(?!\w)", "?");
                     }
                 }
                 return retVal;
