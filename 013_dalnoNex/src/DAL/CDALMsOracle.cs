@@ -89,7 +89,7 @@ namespace dalnoNex.DAL
         public static string ConnectString(string pvsServer, string pvsDatabase, string pvsUserName, string pvsPassword)
         {
             string sRet = "";
-            sRet = "data source=" + pvsServer + ";" + "initial catalog=" + pvsDatabase + ";";
+            sRet = "data source=" + pvsServer + ";";
             if (pvsUserName.Trim().Length > 0)
             {
                 sRet = sRet + "User Id=" + pvsUserName + ";";
