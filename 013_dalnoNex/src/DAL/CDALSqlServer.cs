@@ -274,7 +274,7 @@ public static void ExecuteWP(string pvsConnectString, string pvsCommand, ref str
 
             for (iCnt = 0; iCnt < prsParameterNamesV.GetUpperBound(0) + 1; iCnt++)
             {
-                myParameter = new SqlParameter(prsParameterNamesV[iCnt], proParameterValuesV[iCnt]);
+                myParameter = new SqlParameter(prsParameterNamesV[iCnt], proParameterValuesV[iCnt] ?? DBNull.Value);
                 SQLcommand.Parameters.Add(myParameter);
             }
 
@@ -382,13 +382,13 @@ public static int SqlCmdI(string pvsConnectString, string pvsCommand)
 
             o = SQLcommand.ExecuteScalar();
 
-            if (o is System.DBNull)
+            if (o == null || o is System.DBNull)
             {
                 result = 0;
             }
             else
             {
-                result = Convert.ToInt32(o.ToString());
+                result = Convert.ToInt32(o);
             }
         }
         catch (Exception e)
@@ -449,7 +449,7 @@ public static decimal SqlCmdN(string pvsConnectString, string pvsCommand)
 					result = ((decimal)o);
 				}
 				
-				if (o is int)
+				if (o is int || o is long || o is short || o is byte || o is double || o is float)
 				{
 					result = Convert.ToDecimal(o);
 				}
@@ -500,7 +500,7 @@ public static string SqlCmdS(string pvsConnectString, string pvsCommand)
 	
 			o = SQLcommand.ExecuteScalar();
 	
-			if(o is System.DBNull)
+			if(o == null || o is System.DBNull)
 			{
 				result = null;
 			}
@@ -851,7 +851,11 @@ public static System.Collections.SortedList SqlCmdSI(string sConnectString, stri
 						case "decimal":
 							sID = (SQLreader.GetDecimal(1)).ToString();
 							break;
+						case "int":
+							sID = (SQLreader.GetInt32(1)).ToString();
+							break;
 						default:
+							sID = null;
 							break;
 					}
 				
