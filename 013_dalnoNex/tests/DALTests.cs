@@ -136,6 +136,8 @@ public class DALTests
             Assert.AreEqual("NULL", p.ToSqlParam(null, Constants.DataTypeEnum.dbLong));
             Assert.AreEqual("''", p.ToSqlParam(null));
             Assert.AreEqual("#3/1/2024 2:30:00 PM#", DALLib.ToSqlParam(day));
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
+            Assert.AreEqual("#3/1/2024 2:30:00 PM#", DALLib.ToSqlParam(day));
         }
         finally
         {

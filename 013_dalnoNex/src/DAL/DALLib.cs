@@ -1,5 +1,6 @@
 using System;
 using System.Data.OleDb;
+using System.Globalization;
 
 
 namespace dalnoNex.DAL
@@ -223,7 +224,7 @@ namespace dalnoNex.DAL
                 if (pvoValue is string)
                     return "'" + pvoValue.ToString().Replace("'", "''") + "'";
                 if (pvoValue is DateTime)
-                    return "#" + pvoValue.ToString() + "#";
+                    return "#" + ((DateTime)pvoValue).ToString("M/d/yyyy h:mm:ss tt", CultureInfo.InvariantCulture) + "#";
                 return pvoValue.ToString();
             }
             catch(Exception e)
@@ -302,7 +303,7 @@ namespace dalnoNex.DAL
                                 strSqlType += "(1)";
                             break;
                         case (int) Constants.DataTypeEnum.dbDateTime:
-                            strSqlType += "#" + pvoDefault.Replace("\"","") + "#";
+                            strSqlType += "'" + pvoDefault.Replace("\"","").Replace("'", "''") + "'";
                             break;
                         case (int) Constants.DataTypeEnum.dbDouble:
                             strSqlType += "(" + pvoDefault.Replace("\"","") + ")";
