@@ -80,7 +80,10 @@ namespace dalnoNex.DAL
                 //read the image data from the first matching row
                 if (rs.Read())
                 {
-                    return (byte[])rs["img_data"];
+                    byte[] imageData = (byte[])rs["img_data"];
+                    rs.Close();
+                    conn.Close();
+                    return imageData;
                 }  
                 conn.Close();
                 return emptyImage;
