@@ -49,7 +49,7 @@ namespace dalnoNex.RAL
             {
                 _ProviderType = value;
                 if (_ProviderType != ProviderTypes.NONE)
-                    _Provider = this.NewProvider();
+                    _Provider = string.IsNullOrEmpty(_ConnectionString) ? this.NewProvider() : this.NewProvider(_ConnectionString);
             }
         }
 
