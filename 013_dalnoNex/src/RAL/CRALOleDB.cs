@@ -513,6 +513,8 @@ namespace dalnoNex.RAL {
 			}
 			catch( Exception ex ) 
 			{
+				if ( _DataReader != null && _DataReader.IsClosed == false )
+					_DataReader.Close();
 				throw new Exception( "Error in " + MethodInfo.GetCurrentMethod().Name + " : " + ex.Message );
 			}
 		}
@@ -603,7 +605,7 @@ namespace dalnoNex.RAL {
 			StringBuilder sbSQL	= new StringBuilder( "INSERT INTO " + ToSqlName( pvsTableName ) + " ( " );
 			string[] strParameterNamesV = new string[ prsColumnNames.Length ];
 
-			for ( i = 0; i < proColumnValues.Length - 1; i++ ) 
+			for ( i = 0; i < proColumnValues.Length; i++ ) 
 			{
 				if ( i == 0 ) 
 				{
@@ -618,15 +620,15 @@ namespace dalnoNex.RAL {
 			}
 			sbSQL.Append( ") VALUES ( " );
 
-			for ( i = 0; i < proColumnValues.Length - 1; i++ ) 
+			for ( i = 0; i < proColumnValues.Length; i++ ) 
 			{
 				if ( i == 0 )
 				{
-					sbSQL.Append( strParameterNamesV[ i ] );
+					sbSQL.Append( "?" );
 				}
 				else
 				{
-					sbSQL.Append( "," + strParameterNamesV[ i ] );
+					sbSQL.Append( ",?" );
 				}
 			}
 
@@ -844,10 +846,10 @@ namespace dalnoNex.RAL {
 						ix = 0;
 						
 						// DAO v4 is a bit mask
-						if ( (bool)drOrig[ 6 ] == true )
+						if ( (bool)drOrig[ 7 ] == true )
 							ix |= (int)DAL.Constants.DaoIndexFieldsAttribute.dbUnique;
 
-						if ( (bool)drOrig[ 7 ] == true ) 
+						if ( drOrig[ 20 ] != DBNull.Value && Convert.ToInt32( drOrig[ 20 ] ) == 2 ) 
 							ix |= (int)DAL.Constants.DaoIndexFieldsAttribute.dbDescending; 
 
 						dr[ 2 ] = ix;
@@ -1372,7 +1374,7 @@ namespace dalnoNex.RAL {
 
 				objCmd = _Command.ExecuteScalar();
 
-				if ( Object.Equals( objCmd, null ) ) 
+				if ( Object.Equals( objCmd, null ) || objCmd is System.DBNull ) 
 					iRet = 0;
 				else 
 					iRet = Convert.ToInt32( objCmd.ToString() );
@@ -1444,7 +1446,7 @@ namespace dalnoNex.RAL {
 					if ( objCmd is decimal )
 						decRet = (decimal)objCmd;
 
-					if ( objCmd is int )
+					if ( objCmd is int || objCmd is long || objCmd is short || objCmd is double || objCmd is float || objCmd is byte )
 						decRet = Convert.ToDecimal( objCmd );
 				}
 				return decRet;
@@ -1807,8 +1809,10 @@ namespace dalnoNex.RAL {
 									entry.ID = -1;
 								else
 								{
-									if ( _DataReader.GetDataTypeName( 1 ) == "decimal" ) 
+									if ( _DataReader.GetFieldType( 1 ) == typeof( decimal ) ) 
 										entry.ID = Convert.ToInt32( _DataReader.GetDecimal( 1 ) );
+									else if ( _DataReader.GetFieldType( 1 ) == typeof( int ) ) 
+										entry.ID = _DataReader.GetInt32( 1 );
 									else
 										entry.ID = -2;
 								}
@@ -1861,10 +1865,10 @@ namespace dalnoNex.RAL {
 									entry.Data = -1;
 								else
 								{
-									if ( _DataReader.GetDataTypeName( 1 ) == "decimal" ) 
+									if ( _DataReader.GetFieldType( 1 ) == typeof( decimal ) ) 
 										entry.Data = Convert.ToInt32( _DataReader.GetDecimal( 1 ) );
 									else
-										if ( _DataReader.GetDataTypeName( 1 ) == "int" ) 
+										if ( _DataReader.GetFieldType( 1 ) == typeof( int ) ) 
 										entry.Data = _DataReader.GetInt32( 1 );
 									else
 										entry.Data = -2;
@@ -1910,10 +1914,13 @@ namespace dalnoNex.RAL {
 					{
 						strKey = _DataReader.GetString( 0 );
                 		
-						switch( _DataReader.GetDataTypeName( 1 ) ) 
+						switch( _DataReader.GetFieldType( 1 ).Name ) 
 						{
-							case "decimal":
+							case "Decimal":
 								strValue = _DataReader.GetDecimal( 1 ).ToString();
+								break;
+							default:
+								strValue = _DataReader.IsDBNull( 1 ) ? null : _DataReader.GetValue( 1 ).ToString();
 								break;
 						}
                 			
@@ -2030,12 +2037,12 @@ namespace dalnoNex.RAL {
 					if ( pvoValue == null ) 
 						return "''";
 
-					string strTemp = pvoValue.ToString().Replace( "’", "’’" );
+					string strTemp = pvoValue.ToString();
 					strTemp = strTemp.Replace( "'", "''" );
 					return "'" + strTemp + "'";
 				}
 				if ( pvoValue is DateTime ) 
-					return "'" + pvoValue.ToString() + "'";
+					return "'" + ((DateTime)pvoValue).ToString( "M/d/yyyy h:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture ) + "'";
 
 				if ( pvoValue is byte ) 
 				{
@@ -2158,6 +2165,9 @@ namespace dalnoNex.RAL {
 			{
 				if ( pvoValue == null ) 
 					return "NULL";
+
+				if ( pvoValue is DateTime )
+					pvoValue = ((DateTime)pvoValue).ToString( "M/d/yyyy h:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture );
 
 				if ( pvoValue.ToString() == "1/1/0001 12:00:00 AM" )
 					return "NULL";
