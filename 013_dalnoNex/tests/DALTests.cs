@@ -113,10 +113,10 @@ public class DALTests
     }
 
     [Test]
-    public void StringValuesDoubleBothQuoteKinds()
+    public void StringValuesDoubleApostrophesOnly()
     {
         IRALProvider p = new CRALSqlServer();
-        Assert.AreEqual("'O’’Neil''s'", p.ToSqlParam("O’Neil's"));
+        Assert.AreEqual("'O’Neil''s'", p.ToSqlParam("O’Neil's"));
         Assert.AreEqual("'it''s'", p.ToSqlParam("it's", Constants.DataTypeEnum.dbText));
         Assert.AreEqual("'it''s'", DALLib.ToSqlParam("it's"));
     }
@@ -138,6 +138,8 @@ public class DALTests
             Assert.AreEqual("#3/1/2024 2:30:00 PM#", DALLib.ToSqlParam(day));
             Thread.CurrentThread.CurrentCulture = new CultureInfo("de-DE");
             Assert.AreEqual("#3/1/2024 2:30:00 PM#", DALLib.ToSqlParam(day));
+            Assert.AreEqual("'3/1/2024 2:30:00 PM'", p.ToSqlParam(day));
+            Assert.AreEqual("NULL", p.ToSqlParam(DateTime.MinValue));
         }
         finally
         {

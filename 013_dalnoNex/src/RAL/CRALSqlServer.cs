@@ -662,7 +662,7 @@ namespace dalnoNex.RAL
 			{
 				string sql;
 
-				sql	= "EXEC sp_rename '" + EscapeQuotes( ToSqlName( pvsOldDatabaseName ) ) + "', '" + EscapeQuotes( ToSqlName( pvsNewDatabaseName ) ) + "', 'DATABASE'";
+				sql	= "EXEC sp_rename '" + EscapeQuotes( ToSqlName( pvsOldDatabaseName ) ) + "', '" + EscapeQuotes( pvsNewDatabaseName ) + "', 'DATABASE'";
 				Execute( sql );
 				return true;
 			}
@@ -1082,6 +1082,7 @@ namespace dalnoNex.RAL
 			try
 			{
 				_State = Constants.DALConnectionState.Connecting;
+				_Connection.ConnectionString = _ConnectionString;
 				_Connection.Open();
 				_Command = new SqlCommand();
 				_Command.Connection = _Connection;
@@ -1292,7 +1293,7 @@ namespace dalnoNex.RAL
 			string				sql;			// BATS 4230: Alter Relation Name
 			try
 			{
-				sql = "EXEC sp_rename '" + EscapeQuotes( ToSqlName( pvsOldRelationName ) ) + "','" + EscapeQuotes( ToSqlName( pvsNewRelationName ) ) + "'";
+				sql = "EXEC sp_rename '" + EscapeQuotes( ToSqlName( pvsOldRelationName ) ) + "','" + EscapeQuotes( pvsNewRelationName ) + "'";
 				Execute( sql );
 				return true;
 			}
@@ -1478,7 +1479,7 @@ namespace dalnoNex.RAL
 				_Command.CommandText = pvsCommand;
 				_Command.Parameters.Clear();
 				object o	= _Command.ExecuteScalar();
-				if (o is System.DBNull)
+				if (o == null || o is System.DBNull)
 					rvi = 0;
 				else
 					rvi = Convert.ToInt32( o.ToString() );
@@ -1538,7 +1539,7 @@ namespace dalnoNex.RAL
 				_Command.CommandText = pvsCommand;
 				_Command.Parameters.Clear();
 				o			= _Command.ExecuteScalar();
-				if (o is System.DBNull)
+				if (o == null || o is System.DBNull)
 					rvs = null;
 				else
 					rvs = o.ToString();
@@ -1565,7 +1566,7 @@ namespace dalnoNex.RAL
 				_Command.Parameters.Clear();
 				o = _Command.ExecuteScalar();
 				if (o is System.DBNull)
-					rvdt = Convert.ToDateTime( 0 );
+					rvdt = new DateTime();
 				else
 					rvdt = Convert.ToDateTime( o );
 				return rvdt;
@@ -1690,6 +1691,9 @@ namespace dalnoNex.RAL
 										case "decimal":
 											ple.ID = Convert.ToInt32( _DataReader.GetDecimal( 1 ) );
 											break;
+										case "int":
+											ple.ID = _DataReader.GetInt32( 1 );
+											break;
 										default:
 											ple.ID = -2;
 											break;
@@ -1810,6 +1814,9 @@ namespace dalnoNex.RAL
 						{
 							case "decimal":
 								value = _DataReader.GetDecimal(1).ToString();
+								break;
+							default:
+								value = _DataReader.IsDBNull( 1 ) ? null : _DataReader.GetValue( 1 ).ToString();
 								break;
 						}
 						rvs.Add( key, value );
@@ -2279,6 +2286,9 @@ namespace dalnoNex.RAL
 				if (pvoValue == null)
 					return "NULL";
 
+				if (pvoValue is DateTime)
+					pvoValue = ((DateTime)pvoValue).ToString("M/d/yyyy h:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture);
+
 				if (pvoValue.ToString() == "1/1/0001 12:00:00 AM")
 					return "NULL";
 
@@ -2313,7 +2323,7 @@ namespace dalnoNex.RAL
 				if (pvoValue == null)
 					return "''";
 
-				string rvs = pvoValue.ToString().Replace("’","’’");
+				string rvs = pvoValue.ToString();
 				rvs = rvs.Replace( "'", "''" );
 				return "'" + rvs + "'";
 			}
@@ -2462,7 +2472,7 @@ namespace dalnoNex.RAL
 								rvs = rvs + "(1)";
 							break;
 						case (short)Constants.DataTypeEnum.dbDate:
-							rvs = rvs + "#" + dv.Replace("\"","") + "#";
+							rvs = rvs + "'" + dv.Replace("\"","") + "'";
 							break;
 						case (short)Constants.DataTypeEnum.dbDouble:
 							rvs = rvs + "(" + dv.Replace("\"","") + ")";
@@ -2569,18 +2579,12 @@ namespace dalnoNex.RAL
 				_Command.CommandType = System.Data.CommandType.Text;
 				_Command.CommandText = SQL_List_Schemas;
 				_DataReader = _Command.ExecuteReader();
+				ArrayList schNames = new ArrayList();
 				try
 				{
 					while (_DataReader.Read())
 					{
-						schName = _DataReader.GetString(0);
-						tnchild = new TreeNode( schName );
-						tnchild.Tag = tn.Tag;
-						tn.Nodes.Add( tnchild );
-
-						//Fill in the Tables, Views.
-						TreeTables(schName, tnchild);
-						TreeViews(schName, tnchild);
+						schNames.Add( _DataReader.GetString(0) );
 					}
 				}
 				catch ( Exception ex )
@@ -2590,6 +2594,17 @@ namespace dalnoNex.RAL
 				finally 
 				{
 					_DataReader.Close();
+				}
+				foreach ( string sn in schNames )
+				{
+					schName = sn;
+					tnchild = new TreeNode( schName );
+					tnchild.Tag = tn.Tag;
+					tn.Nodes.Add( tnchild );
+
+					//Fill in the Tables, Views.
+					TreeTables(schName, tnchild);
+					TreeViews(schName, tnchild);
 				}
 			}
 			catch ( Exception ex )
@@ -2614,20 +2629,17 @@ namespace dalnoNex.RAL
 				_Command.CommandType = System.Data.CommandType.Text;
 				_Command.CommandText = SQL_List_Tables;
 				_DataReader = _Command.ExecuteReader();
+				TreeNode tn2 = new TreeNode( "Tables" );
+				ArrayList tblNames = new ArrayList();
+				ArrayList objectIds = new ArrayList();
 				try
 				{
 					// "Tables"
-					TreeNode tn2 = new TreeNode( "Tables" );
 					tn.Nodes.Add( tn2 );
 					while (_DataReader.Read())
 					{
-						tblName = _DataReader.GetString(0);
-						objectId = _DataReader.GetInt32( 1 );
-						tnchild = new TreeNode( tblName );
-						tn2.Nodes.Add( tnchild );
-
-						//Fill in the Columns.
-						this.TreeColumns( pvsUserName, objectId, tnchild );
+						tblNames.Add( _DataReader.GetString(0) );
+						objectIds.Add( _DataReader.GetInt32( 1 ) );
 					}
 				}
 				catch ( Exception ex )
@@ -2637,6 +2649,16 @@ namespace dalnoNex.RAL
 				finally 
 				{
 					_DataReader.Close();
+				}
+				for ( int i = 0; i < tblNames.Count; i++ )
+				{
+					tblName = (string)tblNames[i];
+					objectId = (int)objectIds[i];
+					tnchild = new TreeNode( tblName );
+					tn2.Nodes.Add( tnchild );
+
+					//Fill in the Columns.
+					this.TreeColumns( pvsUserName, objectId, tnchild );
 				}
 			}
 			catch ( Exception ex )
@@ -2879,20 +2901,17 @@ namespace dalnoNex.RAL
 				_Command.CommandType = System.Data.CommandType.Text;
 				_Command.CommandText = SQL_List_Views;
 				_DataReader = _Command.ExecuteReader();
+				TreeNode tn2 = new TreeNode( "Views" );
+				ArrayList viewNames = new ArrayList();
+				ArrayList objectIds = new ArrayList();
 				try
 				{
 					// "Views"
-					TreeNode tn2 = new TreeNode( "Views" );
 					tn.Nodes.Add( tn2 );
 					while (_DataReader.Read())
 					{
-						viewName = _DataReader.GetString( 0 );
-						objectId = _DataReader.GetInt32( 1 );
-						tnchild = new TreeNode( viewName );
-						tn2.Nodes.Add( tnchild );
-
-						//Fill in the Columns.
-						this.TreeColumns( pvsUserName, objectId, tnchild );
+						viewNames.Add( _DataReader.GetString( 0 ) );
+						objectIds.Add( _DataReader.GetInt32( 1 ) );
 					}
 				}
 				catch ( Exception ex )
@@ -2902,6 +2921,16 @@ namespace dalnoNex.RAL
 				finally 
 				{
 					_DataReader.Close();
+				}
+				for ( int i = 0; i < viewNames.Count; i++ )
+				{
+					viewName = (string)viewNames[i];
+					objectId = (int)objectIds[i];
+					tnchild = new TreeNode( viewName );
+					tn2.Nodes.Add( tnchild );
+
+					//Fill in the Columns.
+					this.TreeColumns( pvsUserName, objectId, tnchild );
 				}
 			}
 			catch ( Exception ex )
@@ -3164,7 +3193,10 @@ namespace dalnoNex.RAL
 			try
 			{
 				string sql;
-				sql = SQL_Alter_Table + ToSqlName( pvsTableName ) + SQL_Drop_Constraint +ToSqlName( pvsIndexName );
+				if (ObjectExists( pvsIndexName ))
+					sql = SQL_Alter_Table + ToSqlName( pvsTableName ) + SQL_Drop_Constraint +ToSqlName( pvsIndexName );
+				else
+					sql = "DROP INDEX " + ToSqlName( pvsIndexName ) + " ON " + ToSqlName( pvsTableName );
 				Execute( sql );
 				return true;
 			}
