@@ -55,6 +55,9 @@ public class DALTests
         Assert.AreEqual(2, _cn.Provider.SqlCmdI("SELECT id FROM sample WHERE name = 'S-2'"));
         Assert.AreEqual(0, _cn.Provider.SqlCmdI("SELECT NULL"));
         Assert.AreEqual("4", _cn.Provider.SqlCmdSI("SELECT name, CAST(depth AS integer) FROM sample")["S-2"]);
+        Assert.AreEqual(5.5m, _cn.Provider.SqlCmdN("SELECT SUM(depth) FROM sample"));
+        Assert.AreEqual(2, ((CListEntry)_cn.Provider.SqlCmdLE("SELECT name, CAST(id AS integer) FROM sample ORDER BY id")[1]).ID);
+        Assert.IsNull(_cn.Provider.SqlCmdS("SELECT name FROM sample WHERE id = 9"));
     }
 
     [Test]

@@ -331,7 +331,7 @@ namespace dalnoNex.DAL
                 {
                     ocmdA = new OracleCommand( pvsCommand, ocA);
                     ocA.Open();
-                    sRet = ocmdA.ExecuteScalar().ToString();
+                    sRet = ocmdA.ExecuteScalar()?.ToString();
                 }
                 catch (Exception excA)
                 {
@@ -391,7 +391,7 @@ namespace dalnoNex.DAL
             try
             {
                 OC = new OracleCommand(pvsCommand, oc);
-                sRet = OC.ExecuteScalar().ToString();
+                sRet = OC.ExecuteScalar()?.ToString();
             }
             catch (Exception excA)
             {

@@ -263,6 +263,10 @@ namespace dalnoNex.DAL
                     {
                         iData = (decimal)vData;
                     }
+                    else if (vData is int || vData is long || vData is short || vData is byte || vData is double || vData is float)
+                    {
+                        iData = Convert.ToDecimal(vData);
+                    }
 
                 }
 
@@ -299,7 +303,7 @@ namespace dalnoNex.DAL
                 {
                     OdbcCommand MyCommand = new OdbcCommand(pvsCommand, MyConnection);
                     MyConnection.Open();
-                    sData = MyCommand.ExecuteScalar().ToString();
+                    sData = MyCommand.ExecuteScalar()?.ToString();
                 }
 
                 catch (Exception ex)
@@ -443,7 +447,7 @@ namespace dalnoNex.DAL
                                     {
                                         LE.Data = -1;
                                     }
-                                    else if (MyDataReader.GetDataTypeName(1) == "NUMBER")
+                                    else if (MyDataReader.GetDataTypeName(1) == "NUMBER" || MyDataReader.GetFieldType(1) == typeof(int))
                                     {
                                         LE.Data = MyDataReader.GetInt32(1);
                                     }
@@ -517,7 +521,7 @@ namespace dalnoNex.DAL
                                     {
                                         LE.ID = -1;
                                     }
-                                    else if (MyDataReader.GetDataTypeName(1) == "NUMBER")
+                                    else if (MyDataReader.GetDataTypeName(1) == "NUMBER" || MyDataReader.GetFieldType(1) == typeof(int))
                                     {
                                         LE.ID = MyDataReader.GetInt32(1);
                                     }

@@ -172,6 +172,10 @@ namespace dalnoNex.DAL
 					{
 						dReturnV = (decimal) oValue; 
 					}
+					else if(oValue is int || oValue is long || oValue is short || oValue is byte || oValue is double || oValue is float)
+					{
+						dReturnV = Convert.ToDecimal(oValue);
+					}
 				}
 				catch(Exception ex)
 				{
@@ -199,7 +203,7 @@ namespace dalnoNex.DAL
 				{
 					OleDbCommand cmm = new OleDbCommand(pvsCommand, conn);
 					conn.Open();
-					sReturnV = cmm.ExecuteScalar().ToString();
+					sReturnV = cmm.ExecuteScalar()?.ToString();
 				}
 				catch(Exception ex)
 				{
@@ -309,7 +313,7 @@ namespace dalnoNex.DAL
 									ole.Label = dr.GetString(0);
 									if (dr.IsDBNull(1)) 
 									{ ole.Data = -1; } 
-									else if (dr.GetDataTypeName(1) == "NUMBER")
+									else if (dr.GetDataTypeName(1) == "NUMBER" || dr.GetFieldType(1) == typeof(int))
 									{
 										ole.Data = dr.GetInt32(1);
 									} 
@@ -369,7 +373,7 @@ namespace dalnoNex.DAL
 									ip.Name = dr.GetString(0);
 									if (dr.IsDBNull(1)) 
 									{ ip.ID = -1; } 
-									else if (dr.GetDataTypeName(1) == "NUMBER")
+									else if (dr.GetDataTypeName(1) == "NUMBER" || dr.GetFieldType(1) == typeof(int))
 									{
 										ip.ID = dr.GetInt32(1);
 									} 
