@@ -1,0 +1,66 @@
+Namespace My
+
+<Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute(), _
+ Global.System.CodeDom.Compiler.GeneratedCodeAttribute("Microsoft.VisualStudio.Editors.SettingsDesigner.SettingsSingleFileGenerator", "9.0.0.0"), _
+ Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+Partial Friend NotInheritable Class MySettings
+    Inherits Global.System.Configuration.ApplicationSettingsBase
+
+    ''' <summary>
+    ''' Synchronized wraps the settings so that one shared instance can be used from several
+    ''' threads.
+    ''' </summary>
+    Private Shared defaultInstance As MySettings = CType(Global.System.Configuration.ApplicationSettingsBase.Synchronized(New MySettings), MySettings)
+
+#Region "My.Settings Auto-Save-functionaliteit"
+#If _MyType = "WindowsForms" Then
+    Private Shared addedHandler As Boolean
+
+    Private Shared addedHandlerLockObject As New Object
+
+    <Global.System.Diagnostics.DebuggerNonUserCodeAttribute(), Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Advanced)> _
+    Private Shared Sub AutoSaveSettings(ByVal sender As Global.System.Object, ByVal e As Global.System.EventArgs)
+        ' Settings are saved at shutdown only when the application's save-on-exit option is on.
+        If My.Application.SaveMySettingsOnExit Then
+            My.Settings.Save()
+        End If
+    End Sub
+#End If
+#End Region
+
+    Public Shared ReadOnly Property [Default]() As MySettings
+        Get
+
+#If _MyType = "WindowsForms" Then
+                   ' Checked again inside the lock so the shutdown handler is added only once,
+                   ' even when several threads read Default at the same time.
+                   If Not addedHandler Then
+                        SyncLock addedHandlerLockObject
+                            If Not addedHandler Then
+                                AddHandler My.Application.Shutdown, AddressOf AutoSaveSettings
+                                addedHandler = True
+                            End If
+                        End SyncLock
+                    End If
+#End If
+            Return defaultInstance
+        End Get
+    End Property
+End Class
+End Namespace
+
+Namespace My
+
+  <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
+   Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+   Global.System.Runtime.CompilerServices.CompilerGeneratedAttribute()>  _
+  Friend Module MySettingsProperty
+    
+    <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
+    Friend ReadOnly Property Settings() As Global.My.MySettings
+      Get
+        Return Global.My.MySettings.Default
+      End Get
+    End Property
+  End Module
+End Namespace
