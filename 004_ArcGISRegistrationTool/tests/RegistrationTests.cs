@@ -60,7 +60,7 @@ public class RegistrationTests
     }
 
     [Test]
-    public void Job4_RegistersAndUnregistersTheToolbarWithESRIRegAsm()
+    public void RegistersAndUnregistersTheToolbarWithESRIRegAsm()
     {
         string install = Path.GetFullPath(Path.Combine(TestContext.CurrentContext.TestDirectory, "../../../../../stubs/ESRIRegAsm")) + "/";
         Registry.SetValue(Desktop, "InstallDir", install);

@@ -14,7 +14,7 @@ Public Class LibraryTests
         Directory.CreateDirectory(msFolder)
     End Sub
 
-    ' Job 1: a host brackets names, walks tokens and reads back a file it wrote.
+    ' A host brackets names, walks tokens and reads back a file it wrote.
     <Test>
     Public Sub Helpers_BracketTokensAndFiles()
         Assert.AreEqual("[Tbl].[Depth]", CAx0.AddBracketsFnS("Tbl.Depth"))
@@ -69,7 +69,7 @@ Public Class LibraryTests
         Assert.AreEqual("", belleLia_Rules.UniqueFileName(msFolder, "prefix-longer-than-12"))
     End Sub
 
-    ' Job 2: KML through the streaming writer and through the document builder.
+    ' KML through the streaming writer and through the document builder.
     <Test>
     Public Sub Kml_WriterAndDocument()
         Dim lsFile As String = Path.Combine(msFolder, "a.kml")
@@ -105,7 +105,7 @@ Public Class LibraryTests
         StringAssert.StartsWith("Error in AddFolder :Feature Nowhere not found.", ex.Message)
     End Sub
 
-    ' Job 3: LandXML read through CLandXML.
+    ' LandXML read through CLandXML.
     <Test>
     Public Sub LandXml_AlignmentsSurfacesAndSiteMap()
         Dim lsFile As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "road.xml")
@@ -128,7 +128,7 @@ Public Class LibraryTests
         Assert.AreEqual({1, 1, 2}, {loMap.Boundaries.Items.Count, loMap.DataPoints.Items.Count, loMap.CGPoints.Items.Count})
     End Sub
 
-    ' Job 4: the lookups; Mono reads the first part of a path without a server ("DC=...") as a host name,
+    ' The lookups; Mono reads the first part of a path without a server ("DC=...") as a host name,
     ' so the directory lookups end on their own error paths.
     <Test>
     Public Sub ActiveDirectory_Lookups()

@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports Bentley.ProjectWise.Integration
 
-' Job 5 and the rules under it, on the document-management client stand-in (stubs/ProjectWise).
+' The document-management job and the rules under it, on the document-management client stand-in (stubs/ProjectWise).
 <TestFixture>
 Public Class ProjectWiseTests
 

@@ -103,7 +103,7 @@ public class ToolbarTests
     }
 
     [Test]
-    public void Job1_BuildsLayerFromExport_SavesAndLoadsSettings()
+    public void BuildsLayerFromExport_SavesAndLoadsSettings()
     {
         AddGintLayer();
         IFeatureLayer layer = (IFeatureLayer)doc.FocusMap.get_Layer(0);
@@ -129,7 +129,7 @@ public class ToolbarTests
     }
 
     [Test]
-    public void Job2_SelectsByBoxAndClick_AndBuildsTheContextMenu()
+    public void SelectsByBoxAndClick_AndBuildsTheContextMenu()
     {
         AddGintLayer();
         SelectTool();
@@ -149,7 +149,7 @@ public class ToolbarTests
     }
 
     [Test]
-    public void Job3_CommandsReachTheHostAndActOnTheMap()
+    public void CommandsReachTheHostAndActOnTheMap()
     {
         AddGintLayer();
         SelectTool();

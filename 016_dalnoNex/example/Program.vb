@@ -2,9 +2,9 @@ Imports dalnoNex.IDAO
 Imports C = dalnoNex.IDAO.IDAO_Constants
 
 ' Does a caller's part for the jobs of the IDAO layer, on a database file it makes itself:
-'   IDAOExample.exe [file]            schema change, recordsets, schema read (jobs 3, 2, 1)
-'   IDAOExample.exe net "<connect>"   open through the Net (SQL Server) back end (job 4)
-'   IDAOExample.exe ole "<connect>"   open through the Ole (OLE DB) back end (job 4)
+'   IDAOExample.exe [file]            schema change, recordsets, schema read
+'   IDAOExample.exe net "<connect>"   open through the Net (SQL Server) back end
+'   IDAOExample.exe ole "<connect>"   open through the Ole (OLE DB) back end
 Module Program
 
     Function Main(ByVal args() As String) As Integer
@@ -24,7 +24,7 @@ Module Program
             If IO.File.Exists(file) Then IO.File.Delete(file)
             dbm.CreateDatabase(file, LanguageConstants.ABX_DB_LANGUAGE_ENUM.dbLangGeneral).Close()
 
-            ' Job 3: change the schema through the object model.
+            ' Change the schema through the object model.
             Dim db As IDatabase = dbm.OpenDatabase(file, False, False, "")
             Dim holes As ITabledef = db.CreateTableDef("Holes")
             Dim id As IField = holes.CreateField("HoleID", C.DataTypeEnum.dbLong)
@@ -51,9 +51,9 @@ Module Program
             rel.Fields.Append(relField)
             db.Relations.Append(rel)
             db.TableDefs("Holes").Fields.Delete("Remark")
-            Console.WriteLine("Job 3: tables Holes and Samples, index ByName, relation HoleSamples; field Remark deleted")
+            Console.WriteLine("Schema: tables Holes and Samples, index ByName, relation HoleSamples; field Remark deleted")
 
-            ' Job 2: recordsets.
+            ' Recordsets.
             Dim rs As IRecordset = db.OpenRecordset("Holes", C.RecordsetTypeEnum.dbOpenTable)
             For Each h As String() In {New String() {"BH-3", "12.5"}, New String() {"BH-1", "8"}, New String() {"BH-2", "20.25"}}
                 rs.AddNew()
@@ -65,7 +65,7 @@ Module Program
             rs.Fields("Name").Value = "never saved"
             rs.CancelUpdate()
             rs.MoveFirst()
-            Console.Write("Job 2: first to last:")
+            Console.Write("Recordset, first to last:")
             Do Until rs.EOF
                 Console.Write(" " & rs.Fields("HoleID").Value & "=" & rs.Fields("Name").Value)
                 rs.MoveNext()
@@ -92,9 +92,9 @@ Module Program
             samplesRs.Close()
             db.Close()
 
-            ' Job 1: open the database and read what was written.
+            ' Open the database and read what was written.
             db = dbm.OpenDatabase(file, False, True, "")
-            Console.WriteLine("Job 1: " & db.Name)
+            Console.WriteLine("Opened: " & db.Name)
             For Each td As ITabledef In db.TableDefs
                 If (td.Attributes And C.TableDefAttributeEnum.dbSystemObject) <> 0 Then Continue For
                 Console.WriteLine("  table " & td.Name & " (" & td.RecordCount & " records)")

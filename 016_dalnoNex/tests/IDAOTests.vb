@@ -66,7 +66,7 @@ Public Class IDAOTests
     ' --- one per job -------------------------------------------------------------------------------
 
     <Test>
-    Public Sub Job1_OpenDatabaseReadsTheSchema()
+    Public Sub OpenDatabaseReadsTheSchema()
         Dim db As IDatabase = Open(True)
         Dim holes As ITabledef = db.TableDefs("Holes")
         Assert.AreEqual(C.DataTypeEnum.dbLong, holes.Fields("HoleID").Type)
@@ -84,7 +84,7 @@ Public Class IDAOTests
     End Sub
 
     <Test>
-    Public Sub Job2_RecordsetMovesFindsSeeksAndEdits()
+    Public Sub RecordsetMovesFindsSeeksAndEdits()
         Dim db As IDatabase = Open()
         Dim rs As IRecordset = db.OpenRecordset("Holes", C.RecordsetTypeEnum.dbOpenTable)
         Assert.AreEqual("BH-3", rs.Fields("Name").Value)
@@ -120,7 +120,7 @@ Public Class IDAOTests
     End Sub
 
     <Test>
-    Public Sub Job3_SchemaChangesAreWrittenToTheDatabase()
+    Public Sub SchemaChangesAreWrittenToTheDatabase()
         Dim db As IDatabase = Open()
         Dim td As ITabledef = db.CreateTableDef("Layers")
         td.Fields.Append(td.CreateField("Code", C.DataTypeEnum.dbText, 8))
@@ -154,7 +154,7 @@ Public Class IDAOTests
     End Sub
 
     <Test>
-    Public Sub Job4_SqlServerConnectStringReachesSqlClient()
+    Public Sub SqlServerConnectStringReachesSqlClient()
         Dim ex As Exception = Assert.Throws(Of Exception)(Sub()
             Dim db As IDatabase = _Dbm.OpenDatabase("", False, True, "SQLSERVER;Data Source=127.0.0.1,1;Initial Catalog=gint;User ID=sa;Password=x;Connect Timeout=1")
         End Sub)
