@@ -210,6 +210,14 @@ namespace dalnoNex.DAL
         }
 
 
+        /// <summary>
+        /// Date and time in the US order (month/day/year) that the database reads, whatever the thread's culture.
+        /// </summary>
+        public static string ToSqlDate(DateTime pvdValue)
+        {
+            return pvdValue.ToString("M/d/yyyy h:mm:ss tt", CultureInfo.InvariantCulture);
+        }
+
         public static string ToSqlParam(object pvoValue)
         {
             try
@@ -224,7 +232,7 @@ namespace dalnoNex.DAL
                 if (pvoValue is string)
                     return "'" + pvoValue.ToString().Replace("'", "''") + "'";
                 if (pvoValue is DateTime)
-                    return "#" + ((DateTime)pvoValue).ToString("M/d/yyyy h:mm:ss tt", CultureInfo.InvariantCulture) + "#";
+                    return "#" + ToSqlDate((DateTime)pvoValue) + "#";
                 return pvoValue.ToString();
             }
             catch(Exception e)

@@ -2042,7 +2042,7 @@ namespace dalnoNex.RAL {
 					return "'" + strTemp + "'";
 				}
 				if ( pvoValue is DateTime ) 
-					return "'" + ((DateTime)pvoValue).ToString( "M/d/yyyy h:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture ) + "'";
+					return "'" + DAL.DALLib.ToSqlDate( (DateTime)pvoValue ) + "'";
 
 				if ( pvoValue is byte ) 
 				{
@@ -2167,7 +2167,7 @@ namespace dalnoNex.RAL {
 					return "NULL";
 
 				if ( pvoValue is DateTime )
-					pvoValue = ((DateTime)pvoValue).ToString( "M/d/yyyy h:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture );
+					pvoValue = DAL.DALLib.ToSqlDate( (DateTime)pvoValue );
 
 				if ( pvoValue.ToString() == "1/1/0001 12:00:00 AM" )
 					return "NULL";

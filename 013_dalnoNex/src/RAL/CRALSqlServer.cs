@@ -2287,7 +2287,7 @@ namespace dalnoNex.RAL
 					return "NULL";
 
 				if (pvoValue is DateTime)
-					pvoValue = ((DateTime)pvoValue).ToString("M/d/yyyy h:mm:ss tt", System.Globalization.CultureInfo.InvariantCulture);
+					pvoValue = DALLib.ToSqlDate((DateTime)pvoValue);
 
 				if (pvoValue.ToString() == "1/1/0001 12:00:00 AM")
 					return "NULL";
