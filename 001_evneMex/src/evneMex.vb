@@ -216,11 +216,14 @@ Public Class evneMex
             ' The current directory is switched to the bin folder only around Initialize and the
             ' custom library load, then restored.
             ChDir(msDLLFolderPath)
-            Bentley.GeoCoordinates.GeoCoordinateManager.Initialize(msCoordinateDataPath)
-            ' CustomCoordinateFolderPath must already be set. Directory.GetFiles raises on a null
-            ' or missing folder, which aborts this setter.
-            LoadCustomCoordinateSystems(CustomCoordinateFolderPath)
-            ChDir(sOldDir)
+            Try
+                Bentley.GeoCoordinates.GeoCoordinateManager.Initialize(msCoordinateDataPath)
+                ' CustomCoordinateFolderPath must already be set. Directory.GetFiles raises on a null
+                ' or missing folder, which aborts this setter.
+                LoadCustomCoordinateSystems(CustomCoordinateFolderPath)
+            Finally
+                ChDir(sOldDir)
+            End Try
 
         End Set
     End Property
@@ -394,6 +397,7 @@ Public Class evneMex
         FormObject.evneMexObject = Me
 
         FormObject.ShowDialog(oHwnd)
+        FormObject.Dispose()
        
     End Sub
 
@@ -408,6 +412,7 @@ Public Class evneMex
         FormObject.evneMexObject = Me
 
         FormObject.ShowDialog(oHwnd)
+        FormObject.Dispose()
 
     End Sub
 
@@ -549,6 +554,7 @@ Public Class evneMex
         For Each oDTYKeyNameNode In oDTYKeyNameNodes
             ' An error on one key name does not stop the scan of the rest.
             On Error Resume Next
+            oGCS = Nothing
             oGCS = New BaseGeoCoordinateSystem(oDTYKeyNameNode.InnerText.ToString)
             If Not IsNothing(oGCS) Then
                 ' The bounds are inclusive, so a point exactly on a system's useful-range edge
@@ -679,6 +685,7 @@ Public Class evneMex
         Catch ex As Exception
             ' clean up and split
             Try
+                If Not IsNothing(tx) Then tx.Close()
                 IO.File.Delete(OutFile)
             Catch e As Exception
             End Try

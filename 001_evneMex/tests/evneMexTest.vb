@@ -199,6 +199,15 @@ Public Class evneMexTest
         Assert.IsTrue(geo.ConvertCoordinateSucceededFnB(x, y, z))
         Assert.AreEqual(1000.0, x, 0.001)
         Assert.AreEqual(2000.0, y, 0.001)
+
+        ' A missing custom folder fails the setter but leaves the current folder as it was.
+        Dim lsDir As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = msWork
+        geo.CustomCoordinateFolderPath = Path.Combine(msWork, "missing")
+        Assert.Catch(Sub() geo.CoordinateDataPath = geo.CoordinateDataPath)
+        Dim lsAfter As String = Environment.CurrentDirectory
+        Environment.CurrentDirectory = lsDir
+        Assert.AreEqual(msWork, lsAfter)
     End Sub
 
     <TestCase(3.0, 51.0, "UTM84-31N")>
