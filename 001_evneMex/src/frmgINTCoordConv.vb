@@ -45,7 +45,12 @@ Public Class frmgINTCoordConv
 
         ' x and y are read back below as the converted point, so this call must write its results
         ' into them.
-        moGgc.ConvertCoordinateSucceededFnB(x, y, z)
+        If Not moGgc.ConvertCoordinateSucceededFnB(x, y, z) Then
+            txtDestX.Text = ""
+            txtDestY.Text = ""
+            MsgBox("The coordinate could not be converted between the chosen systems.", MsgBoxStyle.Exclamation, "Conversion Failed")
+            Exit Sub
+        End If
 
         ' Decimal places are 7 for degrees, 2 for feet and 3 for meters, with 3 for any other
         ' units. For example, 1234.5 feet shows as "1,234.50".
