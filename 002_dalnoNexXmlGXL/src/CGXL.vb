@@ -23,18 +23,27 @@ Public Class CGXL
     End Property
 
     <CLSCompliant(False)> Public Sub DatabaseToGxl(ByRef proDatabase As IDatabase, ByVal pvsGxlFile As String)
+        Dim lbWriterOpen As Boolean = False
         Try
             ' This replaces the writer held by MyTextWriter. After the call, the property refers
             ' to the writer for this file.
             MyTextWriter = New CXmlTextWriter(pvsGxlFile)
+            lbWriterOpen = True
             MyTextWriter.DocumentStart()
             DbToXml(proDatabase, MyTextWriter)
 
             ' DocumentEnd must run before Close so the document's closing markup is written before
             ' the stream is released.
             MyTextWriter.DocumentEnd()
+            lbWriterOpen = False
             MyTextWriter.Close()
         Catch ex As Exception
+            If lbWriterOpen Then
+                Try
+                    MyTextWriter.Close()
+                Catch
+                End Try
+            End If
             ' Every method here rewraps failures in a new Exception carrying only its own name and
             ' the inner message, so a failure deep in the export reads as a chain, e.g. "Error in
             ' : DatabaseToGxl:Error in : DbToXml:Error in : DataToXml:...". Any handler that
@@ -93,6 +102,7 @@ NextLoTableDef:
     End Sub
 
     Private Sub DataTableToXml(ByRef proDatabase As IDatabase, ByRef proTabledef As ITabledef, ByRef proXmlTextwriter As CXmlTextWriter)
+        Dim loRecordset As IRecordset = Nothing
         Try
 
             Dim lvsSQL As String = "SELECT * FROM "
@@ -100,7 +110,7 @@ NextLoTableDef:
             ' drawing-library names, be used in the query.
             lvsSQL &= "[" & proTabledef.Name & "]"
 
-            Dim loRecordset As IRecordset = proDatabase.OpenRecordset(lvsSQL, IDAO_constants.RecordsetTypeEnum.dbOpenForwardOnly, IDAO_constants.RecordsetOptionEnum.dbReadOnly)
+            loRecordset = proDatabase.OpenRecordset(lvsSQL, IDAO_constants.RecordsetTypeEnum.dbOpenForwardOnly, IDAO_constants.RecordsetOptionEnum.dbReadOnly)
 
             ' An empty table writes nothing under Data, though its definition still appears under
             ' Schema. The check also lets the Do...Loop Until below read the first row before
@@ -150,6 +160,8 @@ NextLoTableDef:
             End If
         Catch ex As Exception
             Throw New Exception("Error in : " & System.Reflection.MethodBase.GetCurrentMethod().Name & ":" & ex.Message)
+        Finally
+            If loRecordset IsNot Nothing Then loRecordset.Close()
         End Try
     End Sub
 
@@ -392,10 +404,11 @@ NextLoTableDef:
     ''' </summary>
     <CLSCompliant(False)> Public Sub PageToGxl(ByRef proDatabase As IDatabase, ByRef proTabledef As ITabledef, ByRef proXmlTextwriter As CXmlTextWriter)
 
+        Dim loRecordset As IRecordset = Nothing
         Try
             Dim lvsSQL As String = "SELECT PageType, PageID, Name, Description, Properties FROM [" & ChrW(127) & "GIDPAGE] "
 
-            Dim loRecordset As IRecordset = proDatabase.OpenRecordset(lvsSQL, IDAO_constants.RecordsetTypeEnum.dbOpenForwardOnly, IDAO_constants.RecordsetOptionEnum.dbReadOnly)
+            loRecordset = proDatabase.OpenRecordset(lvsSQL, IDAO_constants.RecordsetTypeEnum.dbOpenForwardOnly, IDAO_constants.RecordsetOptionEnum.dbReadOnly)
 
             If Not loRecordset.EOF Then
                 With proXmlTextwriter
@@ -430,6 +443,8 @@ NextLoTableDef:
             End If
         Catch ex As Exception
             Throw New Exception("Error in : " & Reflection.MethodBase.GetCurrentMethod().Name & ":" & ex.Message)
+        Finally
+            If loRecordset IsNot Nothing Then loRecordset.Close()
         End Try
     End Sub
 
@@ -439,10 +454,11 @@ NextLoTableDef:
     ''' </summary>
     <CLSCompliant(False)> Public Sub LayerToGxl(ByRef proDatabase As IDatabase, ByRef proTabledef As ITabledef, ByRef proXmlTextwriter As CXmlTextWriter)
 
+        Dim loRecordset As IRecordset = Nothing
         Try
             Dim lvsSQL As String = "SELECT LayerID, Name, Description, Color, Hidden, Locked FROM [" & ChrW(127) & "GIDLAYER] "
 
-            Dim loRecordset As IRecordset = proDatabase.OpenRecordset(lvsSQL, IDAO_constants.RecordsetTypeEnum.dbOpenForwardOnly, IDAO_constants.RecordsetOptionEnum.dbReadOnly)
+            loRecordset = proDatabase.OpenRecordset(lvsSQL, IDAO_constants.RecordsetTypeEnum.dbOpenForwardOnly, IDAO_constants.RecordsetOptionEnum.dbReadOnly)
 
             If Not loRecordset.EOF Then
                 With proXmlTextwriter
@@ -470,6 +486,8 @@ NextLoTableDef:
             End If
         Catch ex As Exception
             Throw New Exception("Error in : " & Reflection.MethodBase.GetCurrentMethod().Name & ":" & ex.Message)
+        Finally
+            If loRecordset IsNot Nothing Then loRecordset.Close()
         End Try
     End Sub
 
@@ -478,10 +496,11 @@ NextLoTableDef:
     ''' </summary>
     <CLSCompliant(False)> Public Sub EntityToGxl(ByRef proDatabase As IDatabase, ByRef proTabledef As ITabledef, ByRef proXmlTextwriter As CXmlTextWriter)
 
+        Dim loRecordset As IRecordset = Nothing
         Try
             Dim lvsSQL As String = "SELECT EntityID, Type, Coor, Properties FROM [" & ChrW(127) & "GIDENTITY] "
 
-            Dim loRecordset As IRecordset = proDatabase.OpenRecordset(lvsSQL, IDAO_constants.RecordsetTypeEnum.dbOpenForwardOnly, IDAO_constants.RecordsetOptionEnum.dbReadOnly)
+            loRecordset = proDatabase.OpenRecordset(lvsSQL, IDAO_constants.RecordsetTypeEnum.dbOpenForwardOnly, IDAO_constants.RecordsetOptionEnum.dbReadOnly)
 
             If Not loRecordset.EOF Then
                 With proXmlTextwriter
@@ -513,6 +532,8 @@ NextLoTableDef:
             End If
         Catch ex As Exception
             Throw New Exception("Error in : " & Reflection.MethodBase.GetCurrentMethod().Name & ":" & ex.Message)
+        Finally
+            If loRecordset IsNot Nothing Then loRecordset.Close()
         End Try
     End Sub
 
@@ -521,6 +542,10 @@ NextLoTableDef:
     ''' layers, each layer with its entities. Nested recordsets are opened per page and per layer.
     ''' </summary>
     Public Function LibraryToGiGL(ByVal pvsLibraryFileName As String) As Xml.gIGL.GDocument
+        Dim loDatabase As IDatabase = Nothing
+        Dim loRS As IRecordset = Nothing
+        Dim loLayerRS As IRecordset = Nothing
+        Dim loEntityRS As IRecordset = Nothing
         Try
 
             Dim lvsSQLPage As String = "SELECT PageType, PageID, Name, Description, Properties FROM [" _
@@ -532,15 +557,12 @@ NextLoTableDef:
                                     & ChrW(127) & "GIDENTITY] WHERE LayerID = "
 
             'create the database object
-            Dim loDatabase As IDatabase = _DBM.OpenDatabase(pvsLibraryFileName, False, True, "")
+            loDatabase = _DBM.OpenDatabase(pvsLibraryFileName, False, True, "")
 
             Dim loDoc As New dalnoNex.Xml.gIGL.GDocument
             ' The document is identified by the library file name it was read from.
             loDoc.ID = pvsLibraryFileName
 
-            Dim loRS As IRecordset
-            Dim loLayerRS As IRecordset
-            Dim loEntityRS As IRecordset
             loRS = loDatabase.OpenRecordset(lvsSQLPage, IDAO_constants.RecordsetTypeEnum.dbOpenForwardOnly, IDAO_constants.RecordsetOptionEnum.dbReadOnly)
             Do While Not loRS.EOF
                 Dim lvsSQL As String
@@ -592,18 +614,26 @@ NextLoTableDef:
                     ' Each entity recordset is closed before the next layer's query opens another
                     ' one.
                     loEntityRS.Close()
+                    loEntityRS = Nothing
                     loPage.Layers.Add(loLayer)
                     loLayerRS.MoveNext()
                 Loop
                 loLayerRS.Close()
+                loLayerRS = Nothing
                 ' A page is added only after all its layers and their entities are attached.
                 loDoc.Pages.Add(loPage)
                 loRS.MoveNext()
             Loop
             loRS.Close()
+            loRS = Nothing
             LibraryToGiGL = loDoc
         Catch ex As Exception
             Throw New Exception("Error in " & Reflection.MethodBase.GetCurrentMethod().Name & ":" & ex.Message)
+        Finally
+            If loEntityRS IsNot Nothing Then loEntityRS.Close()
+            If loLayerRS IsNot Nothing Then loLayerRS.Close()
+            If loRS IsNot Nothing Then loRS.Close()
+            If loDatabase IsNot Nothing Then loDatabase.Close()
         End Try
 
     End Function

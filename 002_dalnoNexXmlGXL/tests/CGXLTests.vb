@@ -106,8 +106,13 @@ Public Class CGXLTests
 
     <Test>
     Public Sub ErrorsNameEachMethodOnTheWay()
-        Dim loEx As Exception = Assert.Throws(Of Exception)(Sub() Call New CGXL().DatabaseToGxl(Nothing, TempFile(".gxl")))
+        Dim lsGxl As String = TempFile(".gxl")
+        Dim loEx As Exception = Assert.Throws(Of Exception)(Sub() Call New CGXL().DatabaseToGxl(Nothing, lsGxl))
         StringAssert.StartsWith("Error in : DatabaseToGxl:Error in : DbToXml:", loEx.Message)
+        ' the failed export has released its file, so it can be written again
+        Dim loDb As IDatabase = MakeProject(TempFile(".db"))
+        Call New CGXL().DatabaseToGxl(loDb, lsGxl)
+        loDb.Close()
         loEx = Assert.Throws(Of Exception)(Sub() Call New CGXL().LibraryToGiGL(TempFile(".db")))
         StringAssert.StartsWith("Error in LibraryToGiGL:", loEx.Message)
     End Sub
