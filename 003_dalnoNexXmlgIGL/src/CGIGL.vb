@@ -241,10 +241,10 @@ Public Class CGIGL
             Dim intSegments As Integer
 
             ' Full chord length whose bow equals MAX_ARC_DEVIATION_METERS. Each segment's angle is
-            ' then taken as Asin(chord / radius). Radius 100 gives a chord of about 6.32 and an
+            ' then taken as 2 * Asin(chord / (2 * radius)). Radius 100 gives a chord of about 6.32 and an
             ' angle of about 0.0633, so a quarter circle gets 1 + CInt(24.8) = 26 segments.
             dblBigL = (2 * System.Math.Sqrt(2 * pvdRadius * MAX_ARC_DEVIATION_METERS - (MAX_ARC_DEVIATION_METERS ^ 2)))
-            intSegments = 1 + CInt(pvdThetaRadians / System.Math.Asin(dblBigL / pvdRadius))
+            intSegments = 1 + CInt(pvdThetaRadians / (2 * System.Math.Asin(dblBigL / (2 * pvdRadius))))
             NumberOfSegments = intSegments
         Catch ex As Exception
             Throw New Exception("Error in NumberOfSegments:" & ex.Message)
