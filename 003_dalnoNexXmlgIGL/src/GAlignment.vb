@@ -70,7 +70,7 @@ Public Class GAlignment
     ''' <summary>
     ''' Attributes are written before CoordGeom because no attribute can follow a child element. An
     ''' empty name or desc is omitted. Length and staStart are always written, formatted by
-    ''' Double.ToString under the current culture.
+    ''' Double.ToString under the invariant culture.
     ''' </summary>
     Public Sub ToLandXml(ByRef proXmlTextWriter As CXmlTextWriter)
         Try
@@ -81,8 +81,8 @@ Public Class GAlignment
             If desc <> "" Then
                 proXmlTextWriter.AttributeString("desc", desc)
             End If
-            proXmlTextWriter.AttributeString("length", length.ToString)
-            proXmlTextWriter.AttributeString("staStart", staStart.ToString)
+            proXmlTextWriter.AttributeString("length", length.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            proXmlTextWriter.AttributeString("staStart", staStart.ToString(System.Globalization.CultureInfo.InvariantCulture))
             CoordGeom.ToLandXml(proXmlTextWriter)
             ' The setter accepts Nothing, hence the check. Profiles follow the geometry inside the
             ' element.
