@@ -214,11 +214,11 @@ Public Class GParaCurve
 
   Function RadiusOfCurvature() As Double
     Try
-      ' Grades are compared by magnitude only, so grades of equal size give a change of 0 and an
+      ' Equal grades give a change of 0 and an
       ' infinite radius. Example: GradeIn 0.04, GradeOut 0.02 and Length 100 give about 1.00135
       ' / 0.0002 = 5007.
-      Dim AverageGrade As Double = Math.Abs(Math.Abs(GradeIn) + Math.Abs(GradeOut)) / 2
-      Dim ChangeInGrade As Double = Math.Abs(Math.Abs(GradeIn) - Math.Abs(GradeOut)) _
+      Dim AverageGrade As Double = Math.Abs(GradeIn + GradeOut) / 2
+      Dim ChangeInGrade As Double = Math.Abs(GradeOut - GradeIn) _
                                                             / Length
       RadiusOfCurvature = (1 + (AverageGrade * AverageGrade)) ^ 1.5 / ChangeInGrade
     Catch ex As Exception

@@ -57,6 +57,10 @@ Public Class LandXmlTests
             Assert.AreEqual(b.Station - a.Station, Math.Sqrt((b.X - a.X) ^ 2 + (b.Y - a.Y) ^ 2), 0.01, "at station " & b.Station)
             Assert.IsTrue(b.HasElevation)
         Next
+        Dim loCurve As New GParaCurve("200 104", 40)
+        loCurve.StartPVI(100, 102) : loCurve.EndPVI(300, 100)
+        ' Grades 0.02 in and -0.04 out over 40: the radius is (1 + 0.01^2)^1.5 / 0.0015.
+        Assert.AreEqual(666.8, loCurve.RadiusOfCurvature(), 0.1)
     End Sub
 
     <Test>
