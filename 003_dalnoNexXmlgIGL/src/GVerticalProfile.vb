@@ -114,6 +114,8 @@ Public Class GVerticalProfile
                             voProfile.Items.Add(voPC)
                             voCounter += 1
                         End If
+                    Else
+                        Throw New Exception("Error in ProcessProfAlign: Entry in ProfAlign is not PVI or ParaCurve.")
                     End If
                 End While
 
@@ -166,15 +168,21 @@ Public Class GVerticalProfile
                                     Me.Items.Add(voGrade)
                                 End If
                             Else
+                                If TypeOf (Profile.Items(voCounter - 1)) Is GParaCurve Then
+                                    Dim voPC As GParaCurve = DirectCast(Profile.Items(voCounter - 1), GParaCurve)
+                                    Dim voGrade As New GGrade(voPC.StationEnd, voPC.ElevationEnd, _
+                                                              voPVI.station, voPVI.elevation)
+                                    Me.Items.Add(voGrade)
+                                End If
                                 If TypeOf (Profile.Items(voCounter + 1)) Is GPVI Then
                                     Dim voPVI2 As GPVI = DirectCast(Profile.Items(voCounter + 1), GPVI)
                                     Dim voGrade As New GGrade(voPVI.station, voPVI.elevation, _
                                                          voPVI2.station, voPVI2.elevation)
                                     Me.Items.Add(voGrade)
-                                ElseIf TypeOf (Profile.Items(voCounter - 1)) Is GParaCurve Then
-                                    Dim voPC As GParaCurve = DirectCast(Profile.Items(voCounter - 1), GParaCurve)
-                                    Dim voGrade As New GGrade(voPC.StationEnd, voPC.ElevationEnd, _
-                                                              voPVI.station, voPVI.elevation)
+                                ElseIf TypeOf (Profile.Items(voCounter + 1)) Is GParaCurve Then
+                                    Dim voPC As GParaCurve = DirectCast(Profile.Items(voCounter + 1), GParaCurve)
+                                    Dim voGrade As New GGrade(voPVI.station, voPVI.elevation, _
+                                                              voPC.StationStart, voPC.ElevationStart)
                                     Me.Items.Add(voGrade)
                                 End If
                             End If

@@ -61,6 +61,10 @@ Public Class LandXmlTests
         loCurve.StartPVI(100, 102) : loCurve.EndPVI(300, 100)
         ' Grades 0.02 in and -0.04 out over 40: the radius is (1 + 0.01^2)^1.5 / 0.0015.
         Assert.AreEqual(666.8, loCurve.RadiusOfCurvature(), 0.1)
+        ' A PVI before a curve gets its grade to the curve's start.
+        Dim loProfAlign As New GProfAlign
+        loProfAlign.Items.AddRange({New GPVI(0, 100), New GPVI(100, 102), New GParaCurve("200 104", 40), New GPVI(300, 100)})
+        Assert.AreEqual({"GGrade", "GGrade", "GParaCurve", "GGrade"}, (From o As Object In New GVerticalProfile(loProfAlign).Items Select o.GetType.Name).ToArray())
     End Sub
 
     <Test>
