@@ -42,7 +42,7 @@ Imports dalnoNex.Xml.TextWriter
         Try
             '
             If Me.PointList2D.Items.Count > 0 Then
-                Dim loPoint As GPoint2D = CType(Me.PointList2D.Items(Me.PointList2D.Items.Count - 1), GPoint3D)
+                Dim loPoint As GPoint2D = CType(Me.PointList2D.Items(Me.PointList2D.Items.Count - 1), GPoint2D)
                 ' A point equal in X and Y to the last stored point is dropped, so consecutive
                 ' duplicates never reach the list. The same point added later, such as a
                 ' closing point, is kept.

@@ -198,6 +198,15 @@ Public Class LandXmlTests
     End Sub
 
     <Test>
+    Public Sub TwoDimensionalPolylineTakesPointsAndDropsARepeat()
+        Dim loLine As New GPolyLine2D
+        For Each loPoint As GPoint2D In {New GPoint2D(0, 0), New GPoint2D(1, 0), New GPoint2D(1, 0)}
+            loLine.Add(loPoint)
+        Next
+        Assert.AreEqual(2, loLine.PointList2D.Items.Count)
+    End Sub
+
+    <Test>
     Public Sub StatePlaneAndBritishGridProjectToLatitudeLongitude()
         Dim loProperties As New GDocumentProperties With {.CoordinateReferenceSystem = CGIGL.CoordinateReferenceSystemEnum.BritishNationalGrid}
         ' Ordnance Survey's worked example: 651409.903 E, 313177.270 N lies near 52.658 N, 1.717 E.
