@@ -305,7 +305,7 @@ End Class
     Public Sub New(ByVal pvsText As String)
         Me.New()
         Try
-            Dim loColl As String() = pvsText.Trim.Split(New Char() {" "c})
+            Dim loColl As String() = pvsText.Trim.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
             '
             If loColl(0).Trim <> "" Then Me.station = loColl(0)
             If loColl(1).Trim <> "" Then Me.elevation = loColl(1)
@@ -349,7 +349,7 @@ End Class
         Try
             ' Writes one PVI element holding "station elevation", for example <PVI>100.5
             ' 12.3</PVI>.
-            proXmlTextWriter.ElementString("PVI", Me.ToString)
+            proXmlTextWriter.ElementString("PVI", Me.station.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Me.elevation.ToString(System.Globalization.CultureInfo.InvariantCulture))
         Catch ex As Exception
             Throw New Exception("Error in " & System.Reflection.MethodBase.GetCurrentMethod.DeclaringType.ToString & "." & System.Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)
         End Try

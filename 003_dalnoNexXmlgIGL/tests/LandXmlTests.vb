@@ -42,6 +42,8 @@ Public Class LandXmlTests
         Assert.AreEqual({"Main centreline", "Ramp-B"}, lsOther)
         loImport.ListSurfaces2(msSite, lsNames, lsOther, liCount)
         Assert.AreEqual({"Ground"}, lsNames)
+        ' The numbers of a PVI or ParaCurve may be parted by several blanks.
+        Assert.AreEqual(102.0, New GPVI(" 100  102 ").elevation)
     End Sub
 
     <Test>
