@@ -316,7 +316,7 @@ Namespace Global.dalnoNex.Xml.LandXML
             ' fails with XmlException. Unlike the XmlFile path, this streaming path does not check
             ' that the root is LandXML.
             Dim lxsReaderSetting As New XmlReaderSettings()
-            Dim lxrXmlReader As XmlReader
+            Dim lxrXmlReader As XmlReader = Nothing
             Dim lsAlignmentName As String
             Dim lsAlignmentDesc As String
             Dim liIndexer As Integer
@@ -404,6 +404,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Throw New System.Exception("Error in " & System.Reflection.MethodBase. _
                    GetCurrentMethod.DeclaringType.ToString & "." & _
                    System.Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)
+            Finally
+                If lxrXmlReader IsNot Nothing Then lxrXmlReader.Close()
             End Try
 
         End Sub
@@ -418,13 +420,14 @@ Namespace Global.dalnoNex.Xml.LandXML
         ''' "a,b,c" line per face. Throws when the surface or its Definition is missing.
         ''' </summary>
         Public Sub GetSurface(ByVal pvsXmlFileName As String, ByVal pvsOutputFileName As String, ByVal pvsSurfaceName As String)
+            Dim OutFile As StreamWriter = Nothing
 
             Try
                 Dim lsOutputFileName As String = ""
                 lsOutputFileName = pvsOutputFileName
                 ' StreamWriter creates or truncates the output file here, before the source file
                 ' is read.
-                Dim OutFile As StreamWriter = New StreamWriter(lsOutputFileName)
+                OutFile = New StreamWriter(lsOutputFileName)
                 Dim arSurfaceNames As ArrayList
                 Dim liIndexer1 As Integer
                 Dim bSurfaceFound, bSurfaceDefFound As Boolean
@@ -532,10 +535,14 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Throw New System.Exception("Error in " & System.Reflection.MethodBase. _
                    GetCurrentMethod.DeclaringType.ToString & "." & _
                    System.Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)
+            Finally
+                If OutFile IsNot Nothing Then OutFile.Close()
             End Try
         End Sub
 
         Public Sub GetSurface2(ByVal pvsXmlFileName As String, ByVal pvsOutputFileName As String, ByVal pvsSurfaceName As String)
+            Dim OutFile As StreamWriter = Nothing
+            Dim lxrXmlReader As XmlReader = Nothing
 
             Try
                 Dim lsOutputFileName As String = ""
@@ -543,9 +550,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Dim lsPointList() As String
                 Dim lsFaceList() As String
                 Dim lxsReaderSetting As New XmlReaderSettings()
-                Dim lxrXmlReader As XmlReader
                 lsOutputFileName = pvsOutputFileName
-                Dim OutFile As StreamWriter = New StreamWriter(lsOutputFileName)
+                OutFile = New StreamWriter(lsOutputFileName)
                 Dim lbSurfaceDefFound As Boolean
                 Dim bSurfaceFound, lbMoreNodes As Boolean
 
@@ -678,6 +684,9 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Throw New System.Exception("Error in " & System.Reflection.MethodBase. _
                    GetCurrentMethod.DeclaringType.ToString & "." & _
                    System.Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)
+            Finally
+                If lxrXmlReader IsNot Nothing Then lxrXmlReader.Close()
+                If OutFile IsNot Nothing Then OutFile.Close()
             End Try
 
         End Sub
@@ -712,10 +721,11 @@ Namespace Global.dalnoNex.Xml.LandXML
 
                 Dim unNodes As XmlNodeList = _
                     rootNode.SelectNodes("//lx:Units", nsmgr)
-                ' Requires a Units element with at least one child. Without one this line throws
-                ' before any surface is read.
-                Dim lnUnit As XmlNode = unNodes(0).ChildNodes(0)
-                If lnUnit.Attributes.GetNamedItem("linearUnit").Value = "meter" Then
+                ' The unit check runs only when a Units element with at least one child is present.
+                If unNodes.Count > 0 AndAlso unNodes(0).HasChildNodes Then
+                    Dim lnUnit As XmlNode = unNodes(0).ChildNodes(0)
+                    If lnUnit.Attributes.GetNamedItem("linearUnit").Value = "meter" Then
+                    End If
                 End If
 
                 'Find the correct Surface
@@ -818,7 +828,7 @@ Namespace Global.dalnoNex.Xml.LandXML
                         If lnSurface.ChildNodes.Item(liIndexer1).Name = "Definition" Then
                             bSurfaceDefFound = True
                             lnDefinition = lnSurface.ChildNodes.Item(liIndexer1)
-                            If pvsSurfaceType = "ALL" Or lnDefinition.Attributes.GetNamedItem("surfType").Value = pvsSurfaceType Then
+                            If pvsSurfaceType = "ALL" OrElse lnDefinition.Attributes.GetNamedItem("surfType").Value = pvsSurfaceType Then
                                 arSurfaceNames.Add(lnSurface.Attributes.GetNamedItem("name").Value)
                                 Try
                                     ' An empty surfType also goes to "Unknown", because Nothing
@@ -863,7 +873,7 @@ Namespace Global.dalnoNex.Xml.LandXML
             Dim arSurfaceTypes As New ArrayList
             Dim lbMoreNodes As Boolean
             Dim lxsReaderSetting As New XmlReaderSettings()
-            Dim lxrXmlReader As XmlReader
+            Dim lxrXmlReader As XmlReader = Nothing
             Dim lsSurfacename As String
             Dim lsSurfaceType As String
             Dim liIndexer1 As Integer
@@ -947,6 +957,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Throw New System.Exception("Error in " & System.Reflection.MethodBase. _
                    GetCurrentMethod.DeclaringType.ToString & "." & _
                    System.Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)
+            Finally
+                If lxrXmlReader IsNot Nothing Then lxrXmlReader.Close()
             End Try
 
         End Sub
