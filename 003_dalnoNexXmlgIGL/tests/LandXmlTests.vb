@@ -99,7 +99,7 @@ Public Class LandXmlTests
         loTree.TreeLandXml(msSite, loRoot)
         Assert.AreEqual({"Alignments", "CgPoints", "Surfaces"}, (From n As Windows.Forms.TreeNode In loRoot.Nodes Select n.Text).ToArray())
         Assert.AreEqual("CL-Main Main centreline", loRoot.Nodes(0).Nodes(0).Text)
-        Assert.AreEqual("CP1:IRON", loRoot.Nodes(1).Nodes(0).Text)
+        Assert.AreEqual({"CP1:IRON", "CP2:NAIL", "BM1:BENCH"}, (From n As Windows.Forms.TreeNode In loRoot.Nodes(1).Nodes Select n.Text).ToArray())
         Assert.AreEqual({"Definition", "SourceData"}, (From n As Windows.Forms.TreeNode In loRoot.Nodes(2).Nodes(0).Nodes Select n.Text).ToArray())
     End Sub
 

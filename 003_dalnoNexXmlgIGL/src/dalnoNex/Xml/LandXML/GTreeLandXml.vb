@@ -466,8 +466,8 @@ Namespace Global.dalnoNex.Xml.LandXML
         End Sub
 
         ''' <summary>
-        ''' Only CgPoint elements inside a nested CgPoints element are listed, and only one level
-        ''' deep. A CgPoint placed directly under the section node is passed over. All listed points
+        ''' CgPoint elements directly under the section node are listed, as are those inside a
+        ''' nested CgPoints element, only one level deep. All listed points
         ''' go flat under proTree.
         ''' </summary>
         Private Sub TreeCgPoints(ByRef proTree As TreeNode, ByVal pvxCgPoints As XmlNode)
@@ -477,6 +477,9 @@ Namespace Global.dalnoNex.Xml.LandXML
 
             Try
                 For Each vrXmlNodeChild In pvxCgPoints.ChildNodes
+                    If vrXmlNodeChild.Name = "CgPoint" Then
+                        TreeCgPoint(proTree, vrXmlNodeChild)
+                    End If
                     If vrXmlNodeChild.Name = "CgPoints" Then
                         If vrXmlNodeChild.HasChildNodes Then
                             For Each vrXmlNodeGrandChild In vrXmlNodeChild.ChildNodes
