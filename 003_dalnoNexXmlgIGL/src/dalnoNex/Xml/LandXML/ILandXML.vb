@@ -197,9 +197,9 @@ Namespace Global.dalnoNex.Xml.LandXML
                 If pvdRadius = -1 Then
                     Return XV_INF
                 Else
-                    ' Double.ToString follows the current culture. 12.5 prints as "12,5" where the
-                    ' comma is the decimal separator.
-                    Return pvdRadius.ToString
+                    ' Formatted with the invariant culture, so 12.5 always prints as "12.5"
+                    ' whatever the current culture's decimal separator is.
+                    Return pvdRadius.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 End If
 
             Catch ex As Exception
