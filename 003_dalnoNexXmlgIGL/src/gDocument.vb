@@ -221,15 +221,23 @@ Imports System.IO
     End Function
 
     Public Sub ToLandXml(ByVal pvsXmlFilename As String)
+        Dim oWriter As TextWriter.CXmlTextWriter = Nothing
         Try
             ' Replaces any writer already set on the document.
-            Me.oXmlTextWriter = New TextWriter.CXmlTextWriter(pvsXmlFilename)
+            oWriter = New TextWriter.CXmlTextWriter(pvsXmlFilename)
+            Me.oXmlTextWriter = oWriter
 
             Me.ToLandXml()
 
         Catch ex As Exception
             ' The inner message is appended, so a failure carries both this prefix and the one
             ' from ToLandXml().
+            If Not (oWriter Is Nothing) Then
+                Try
+                    oWriter.Close()
+                Catch
+                End Try
+            End If
             Throw New Exception("Error in ToLandXml(GDocument, XmlFilename ):" & ex.Message)
         End Try
     End Sub
