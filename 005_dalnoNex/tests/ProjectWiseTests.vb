@@ -83,6 +83,10 @@ Public Class ProjectWiseTests
         Assert.AreEqual(Local("dms2/plan.txt"), lsPlan)
         Assert.AreEqual("pw:\\Demo\Documents\Projects\Bridge\plan.txt", loPw.ProjectWisePaths(0))
         Assert.IsTrue(loPw.IsFileCheckedOutInDocCollection(lsPlan))
+        loPw.Filter = ""
+        loPw.ShowOpen()
+        Assert.AreEqual({1, 0}, {loPw.Result, loPw.FilterIndex}, "without a filter no group fits")
+        loPw.Filter = "Text files|*.txt|All files|*.*"
         IO.File.AppendAllText(lsPlan, "Plan 2" & vbLf)
 
         Answer("select_project=Projects\Bridge")

@@ -611,7 +611,7 @@ Public Class PwCommonDialog
             strFileExt = dalnoNex.Library.CAx0.ExtractExtension(Me.FileName)
             strArrExts = Me.FilterToApplicationExtensions
             For Each strExtensions In strArrExts
-                For Each lsExtension In strExtensions
+                For Each lsExtension In If(strExtensions, New String() {})
                     ' A "*" entry matches any extension. A group containing it therefore wins over
                     ' any later group with an exact match. With the filter above, "x.dwg" gives 1
                     ' and "x.txt" gives 2.
