@@ -428,8 +428,8 @@ Public Class PwDocument
                         _DocumentAction = PwDocumentActionEnum.PW_ERROR
                 End Select
             Else
-                ' LastErrorID is not reset on this path, so the return is whatever the last call
-                ' left, 0 on a fresh object.
+                ' LastErrorID is reset to 0 on this path, so no earlier success is returned.
+                _LastErrorID = 0
                 _DocumentAction = PwDocumentActionEnum.NONE
             End If
 
@@ -479,13 +479,14 @@ Public Class PwDocument
     Public Sub GetLocalCopy()
         Try
             ' The field itself is passed so the call can write the local path straight into
-            ' Filename. Unlike CopyOut, DocumentAction is left as it was and LastErrorID is not
-            ' checked.
+            ' Filename. Unlike CopyOut, LastErrorID is not checked. DocumentAction becomes
+            ' COPY_OUT once the copy is marked read-only.
             _LastErrorID = PwShared.PwCopyOutDocument(Me.ProjectID, Me.DocumentID, Me._Filename, "")
             Try
                 ' The copy is marked read-only regardless of the copy-out result. A failure to set
                 ' the attribute is ignored.
                 dalnoNex.Library.File.MFile.SetFileAttributes(Me.Filename, FileAttributes.ReadOnly)
+                _DocumentAction = PwDocumentActionEnum.COPY_OUT
             Catch ex As Exception
             End Try
         Catch ex As Exception
@@ -500,9 +501,11 @@ Public Class PwDocument
 
             ' A copy checked out to the current user is never refreshed here.
             If Not Me.IsCheckedOutToMe Then
-                ' On False, LastErrorID keeps its earlier value rather than recording a failure.
+                ' On False, LastErrorID is set to 0 to record a failure.
                 If PwShared.PwRefreshDocumentCopy(Me.ProjectID, Me.DocumentID) = True Then
                     _LastErrorID = 1
+                Else
+                    _LastErrorID = 0
                 End If
             End If
         Catch ex As Exception
