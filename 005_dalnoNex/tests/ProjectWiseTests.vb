@@ -222,6 +222,14 @@ Public Class ProjectWiseTests
         Assert.IsTrue(loPw.SetDocumentLocation3D(loPw.FileName, "WGS84", 52.37, 4.9, 1.5))
         Assert.IsFalse(loPw.SetDocumentLocation3D(loPw.FileName, "Mars 2000", 52.37, 4.9, 1.5))
         StringAssert.Contains(vbTab & "52.369999999999997" & vbTab & "4.9000000000000004" & vbTab & "1.5", IO.File.ReadAllText(Path.Combine(msStandIn, "Demo/.pwindex")))
+        Dim loCulture As System.Globalization.CultureInfo = System.Threading.Thread.CurrentThread.CurrentCulture
+        System.Threading.Thread.CurrentThread.CurrentCulture = New System.Globalization.CultureInfo("de-DE")
+        Try
+            Assert.IsTrue(loPw.SetDocumentLocation3D(loPw.FileName, "WGS84", 52.5, 13.25, 34.5), "a culture with a decimal comma")
+        Finally
+            System.Threading.Thread.CurrentThread.CurrentCulture = loCulture
+        End Try
+        StringAssert.Contains(vbTab & "52.5" & vbTab & "13.25" & vbTab & "34.5", IO.File.ReadAllText(Path.Combine(msStandIn, "Demo/.pwindex")))
     End Sub
 
     <Test>

@@ -7,7 +7,7 @@ Namespace Bentley.ProjectWise.Integration
 Public Class PwShared
 
     ''' <summary>
-    ''' This is both the allocation size and the buffer size reported to the API for every
+    ''' It sets both the allocation size and the buffer size reported to the API for every
     ''' fixed-size string read in this class. Changing it changes both.
     ''' </summary>
     Friend Const AAAPI_MAX_FILENAME As Integer = 260
@@ -277,10 +277,10 @@ Public Class PwShared
         Try
             Dim sRVal As String = ""
             Dim nName As IntPtr
-            nName = PwMalloc(AAAPI_MAX_FILENAME)
+            nName = PwMalloc(AAAPI_MAX_FILENAME * 2)
 
-            ' Pattern shared by the fixed-buffer getters: AAAPI_MAX_FILENAME is both the
-            ' allocation and the size reported to the API. When the API returns False, the result
+            ' Pattern shared by the fixed-buffer getters: AAAPI_MAX_FILENAME is the size in
+            ' characters reported to the API. When the API returns False, the result
             ' stays an empty string.
             If aaApi_GetActiveDatasourceName(nName, AAAPI_MAX_FILENAME) Then
                 sRVal = Marshal.PtrToStringUni(nName)
@@ -433,7 +433,7 @@ Public Class PwShared
         Try
             Dim sRVal As String = ""
             Dim nName As IntPtr
-            nName = PwMalloc(AAAPI_MAX_FILENAME)
+            nName = PwMalloc(AAAPI_MAX_FILENAME * 2)
             If aaApi_GetDocumentCheckedOutFileName(pvlProjectID, pvlDocumentID, nName, AAAPI_MAX_FILENAME) Then
                 sRVal = Marshal.PtrToStringUni(nName)
             End If
@@ -450,7 +450,7 @@ Public Class PwShared
         Try
             Dim sRVal As String = ""
             Dim nName As IntPtr
-            nName = PwMalloc(AAAPI_MAX_FILENAME)
+            nName = PwMalloc(AAAPI_MAX_FILENAME * 2)
             If aaApi_GetDocumentCopiedOutFileName(pvlProjectID, pvlDocumentID, nName, AAAPI_MAX_FILENAME) Then
                 sRVal = Marshal.PtrToStringUni(nName)
             End If
@@ -467,7 +467,7 @@ Public Class PwShared
         Try
             Dim sRVal As String = ""
             Dim nName As IntPtr
-            nName = PwMalloc(AAAPI_MAX_FILENAME)
+            nName = PwMalloc(AAAPI_MAX_FILENAME * 2)
             If aaApi_GetDocumentFileName(pvlProjectID, pvlDocumentID, nName, AAAPI_MAX_FILENAME) Then
                 sRVal = Marshal.PtrToStringUni(nName)
             End If
@@ -484,7 +484,7 @@ Public Class PwShared
         Try
             Dim sRVal As String = ""
             Dim nPath As IntPtr
-            nPath = PwMalloc(AAAPI_MAX_FILENAME)
+            nPath = PwMalloc(AAAPI_MAX_FILENAME * 2)
             ' bUseDesc is False, so the path is built from project names.
             ' UrlFromProjectAndFilename places this path inside the moniker URL.
             If aaApi_GetProjectNamePath(pvlProjectID, False, "\"c, nPath, AAAPI_MAX_FILENAME) Then
@@ -675,10 +675,13 @@ Public Class PwShared
     Friend Shared Function PwDocumentStatus(ByVal pvlProjectID As Integer, ByVal pvlDocumentID As Integer) As String
         Try
             Dim lResult As Integer = aaApi_SelectDocument(pvlProjectID, pvlDocumentID)
-            If lResult = 0 Then
+            If lResult > 0 Then
                 'Return state name of the currently selected document. 
                 'It must be called after aaApi_SelectDocument() with valid project and document identifiers.
-                Return aaApi_GetDocumentStringProperty(DOC_PROP.DMSSTATUS, 0)
+                Dim nStatus As IntPtr = aaApi_GetDocumentStringProperty(DOC_PROP.DMSSTATUS, 0)
+                If nStatus <> IntPtr.Zero Then
+                    Return Marshal.PtrToStringUni(nStatus)
+                End If
             End If
             Return ""
         Catch ex As Exception
@@ -707,7 +710,7 @@ Public Class PwShared
         Try
             Dim sRVal As String = ""
             Dim nValue As IntPtr
-            nValue = PwMalloc(AAAPI_MAX_FILENAME)
+            nValue = PwMalloc(AAAPI_MAX_FILENAME * 2)
             If aaApi_GetUserStringSetting(pvlParameter, nValue, AAAPI_MAX_FILENAME) Then
                 sRVal = Marshal.PtrToStringUni(nValue)
             End If
@@ -829,7 +832,7 @@ Public Class PwShared
             Dim nFilename As IntPtr
             Dim sFileName As String
             Dim sWorkingDir As String = ""
-            nFilename = PwMalloc(AAAPI_MAX_FILENAME)
+            nFilename = PwMalloc(AAAPI_MAX_FILENAME * 2)
             ' An empty working directory is sent as a null pointer rather than as an empty path. A
             ' non-empty one is passed as given. Copy-out and export do the same.
             If pvsWorkingDir = "" Then
@@ -869,7 +872,7 @@ Public Class PwShared
             Dim nFilename As IntPtr
             Dim sFileName As String = ""
             Dim sWorkingDir As String = ""
-            nFilename = PwMalloc(AAAPI_MAX_FILENAME)
+            nFilename = PwMalloc(AAAPI_MAX_FILENAME * 2)
             If pvsWorkingDir = "" Then
                 sWorkingDir = Nothing
             Else
@@ -909,7 +912,7 @@ Public Class PwShared
             Dim nFilename As IntPtr
             Dim sFileName As String = ""
             Dim sWorkingDir As String = ""
-            nFilename = PwMalloc(AAAPI_MAX_FILENAME)
+            nFilename = PwMalloc(AAAPI_MAX_FILENAME * 2)
 
             If pvsWorkingDir = "" Then
                 sWorkingDir = Nothing
@@ -1078,6 +1081,7 @@ Public Class PwShared
                 ' passed in, so only index 0 is read.
                 Marshal.Copy(hData(0), pszStrings, 0, 1)
                 PwMonikerToString = Marshal.PtrToStringUni(pszStrings(0))
+                Marshal.FreeHGlobal(hData(0))
 
                 ' free the buffer allocated above before return
                 PwFree(hString)
@@ -1476,7 +1480,7 @@ Public Class PwShared
         Try
 
             Dim nDataSource As IntPtr
-            nDataSource = PwMalloc(AAAPI_MAX_FILENAME)
+            nDataSource = PwMalloc(AAAPI_MAX_FILENAME * 2)
             ' Two zero bytes form an empty UTF-16 string, so the buffer holds a terminated string
             ' rather than leftover memory when the dialog first reads it.
             Dim bytes(1) As Byte
@@ -2030,6 +2034,8 @@ Public Class PwShared
                 If aaSpatial_ConvertTextToBinary(pvsWKTextGeometry, hGeometry, iSize) Then
                     prhGeometry = hGeometry
                     bResult = True
+                Else
+                    PwFree(hGeometry)
                 End If
             End If
             Return bResult
@@ -2050,8 +2056,8 @@ Public Class PwShared
         Try
             ' The well-known-text point lists north, east and elevation in that order, so north is
             ' the first coordinate. Example: 100, 200 and 5 give "POINT Z (100 200 5)". The
-            ' numbers come from Double.ToString() with no format argument.
-            sGeometry = "POINT Z (" & pvdNorth.ToString() & " " & pvdEast.ToString() & " " & pvdElevation.ToString() & ")"
+            ' numbers are formatted with the invariant culture.
+            sGeometry = "POINT Z (" & pvdNorth.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & pvdEast.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & pvdElevation.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
             bResult = PwConvertTextToBinary(sGeometry, prhGeometry)
             Return bResult
         Catch ex As Exception
@@ -2311,7 +2317,7 @@ Public Class PwShared
     <DllImport("dmscli.dll", CharSet:=CharSet.Unicode)> _
     Private Shared Function aaApi_GetDocumentStringProperty( _
             ByVal lPropertyID As Integer, _
-            ByVal lIndex As Integer) As String
+            ByVal lIndex As Integer) As IntPtr
     End Function
 #End Region 'Document
 #Region " User "
@@ -2542,7 +2548,7 @@ Public Class PwShared
     Private Shared Function aaApi_AutoLoginSetPreference( _
             ByVal applicationClassName As String, _
             ByVal flags As UInteger, _
-            ByVal pPreference As _AUTOLOGIN_PREFERENCE) As Boolean
+            <[In]()> ByRef pPreference As _AUTOLOGIN_PREFERENCE) As Boolean
     End Function
 
     'void aaApi_SetIntegratedAppClassName(LPCTSTR integratedAppClassName);
