@@ -59,15 +59,22 @@ Namespace dalnoNex.Library.AD
                 searcher = New System.DirectoryServices.DirectorySearcher(entry)
                 searcher.Filter = "(objectClass=computer)"
 
-                For Each result In searcher.FindAll
-                    ' Name comes back in the form "CN=PC01", so dropping the first three
-                    ' characters leaves "PC01".
-                    acComputerNames.Add(result.GetDirectoryEntry.Name.Substring(3))
-                Next
+                Using results As System.DirectoryServices.SearchResultCollection = searcher.FindAll
+                    For Each result In results
+                        ' Name comes back in the form "CN=PC01", so dropping the first three
+                        ' characters leaves "PC01".
+                        Using resultEntry As System.DirectoryServices.DirectoryEntry = result.GetDirectoryEntry
+                            acComputerNames.Add(resultEntry.Name.Substring(3))
+                        End Using
+                    Next
+                End Using
 
                 ComputerNames = acComputerNames
             Catch ex As Exception
                 Throw New System.Exception("Error in " & Reflection.MethodBase.GetCurrentMethod().Name & ":" & ex.Message)
+            Finally
+                If searcher IsNot Nothing Then searcher.Dispose()
+                If entry IsNot Nothing Then entry.Dispose()
             End Try
         End Function
 
@@ -112,21 +119,23 @@ Namespace dalnoNex.Library.AD
         ) As String
 
             Try
-                Dim entry As New System.DirectoryServices.DirectoryEntry("LDAP://DC=" & MyDomainName() & ",DC=com")
-                Dim searcher As New System.DirectoryServices.DirectorySearcher(entry)
-                ' The account is found by the logon name of the user running the process.
-                searcher.Filter = "(&(objectClass=user) (sAMAccountName=" & MyUserName() & "))"
-                searcher.PropertiesToLoad.Add(pvsPropertyName)
-                Dim result As System.DirectoryServices.SearchResult = searcher.FindOne()
-                If result Is Nothing Then
-                    Return ("")
-                End If
-                If result.Properties.Count > 1 Then
-                    ' Only the first value of a multi-valued property is returned.
-                    Return CStr(result.Properties(pvsPropertyName)(0).ToString)
-                Else
-                    Return ("")
-                End If
+                Using entry As New System.DirectoryServices.DirectoryEntry("LDAP://DC=" & MyDomainName() & ",DC=com")
+                    Using searcher As New System.DirectoryServices.DirectorySearcher(entry)
+                        ' The account is found by the logon name of the user running the process.
+                        searcher.Filter = "(&(objectClass=user) (sAMAccountName=" & MyUserName() & "))"
+                        searcher.PropertiesToLoad.Add(pvsPropertyName)
+                        Dim result As System.DirectoryServices.SearchResult = searcher.FindOne()
+                        If result Is Nothing Then
+                            Return ("")
+                        End If
+                        If result.Properties.Count > 1 Then
+                            ' Only the first value of a multi-valued property is returned.
+                            Return CStr(result.Properties(pvsPropertyName)(0).ToString)
+                        Else
+                            Return ("")
+                        End If
+                    End Using
+                End Using
 
             Catch ex As Exception
                 Return ("")
