@@ -29,6 +29,12 @@ Public Class LibraryTests
         loText.Write("""BH1"",12.5")
         loText.Close()
         Assert.AreEqual({"BH1", "12.5"}, Global.dalnoNex.Library.File.MFile.CsvToArray2(Global.dalnoNex.Library.File.MFile.FileToStringV(lsFile)(0)))
+        ' System.Memory's file version has a part above 32767.
+        Dim lsDll As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "System.Memory.dll")
+        Dim loInfo As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(lsDll)
+        Dim liParts(3) As Short
+        Call New Global.dalnoNex.Library.File.CFileVersion().FileVersionCOM(lsDll, liParts(0), liParts(1), liParts(2), liParts(3))
+        Assert.AreEqual({loInfo.FileMajorPart, loInfo.FileMinorPart, loInfo.FileBuildPart, loInfo.FilePrivatePart}, liParts.Select(Function(v) v And &HFFFF).ToArray)
         StringAssert.StartsWith(Path.Combine(msFolder, "bh").ToLower, belleLia_Rules.UniqueFileName(msFolder, "bh", "csv"))
     End Sub
 

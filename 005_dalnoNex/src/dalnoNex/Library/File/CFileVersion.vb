@@ -3,6 +3,13 @@ Imports System.Runtime.InteropServices
 Namespace dalnoNex.Library.File
     <ClassInterface(ClassInterfaceType.AutoDual)> _
     Public Class CFileVersion
+        Private Shared Function PartToShort(ByVal part As Integer) As Short
+            If part > 32767 Then
+                part -= 65536
+            End If
+            Return CShort(part)
+        End Function
+
         ''' <summary>
         ''' Fills the four parts of the file version. On any failure, such as a missing file, all
         ''' four are set to zero, so zeros mean either no version or version 0.0.0.0.
@@ -13,12 +20,12 @@ Namespace dalnoNex.Library.File
                 Dim acVersionInfo As System.Diagnostics.FileVersionInfo
                 acVersionInfo = _
                 System.Diagnostics.FileVersionInfo.GetVersionInfo(pvsSourceFileName)
-                ' Each part is 16 bits, and a value above 32767 overflows Short, which sends every
-                ' part to zero through the catch.
-                Major = CShort(acVersionInfo.FileMajorPart)
-                Minor = CShort(acVersionInfo.FileMinorPart)
-                Build = CShort(acVersionInfo.FileBuildPart)
-                PrivatePart = CShort(acVersionInfo.FilePrivatePart)
+                ' Each part is 16 bits, and a value above 32767 is passed on as the same 16 bits
+                ' in a Short, so it reads as negative when taken as signed.
+                Major = PartToShort(acVersionInfo.FileMajorPart)
+                Minor = PartToShort(acVersionInfo.FileMinorPart)
+                Build = PartToShort(acVersionInfo.FileBuildPart)
+                PrivatePart = PartToShort(acVersionInfo.FilePrivatePart)
 
             Catch ex As Exception
                 Major = 0
@@ -51,10 +58,10 @@ Namespace dalnoNex.Library.File
                 Dim acVersionInfo As System.Diagnostics.FileVersionInfo
                 acVersionInfo = _
                 System.Diagnostics.FileVersionInfo.GetVersionInfo(pvsSourceFileName)
-                Major = CShort(acVersionInfo.ProductMajorPart)
-                Minor = CShort(acVersionInfo.ProductMinorPart)
-                Build = CShort(acVersionInfo.ProductBuildPart)
-                PrivatePart = CShort(acVersionInfo.ProductPrivatePart)
+                Major = PartToShort(acVersionInfo.ProductMajorPart)
+                Minor = PartToShort(acVersionInfo.ProductMinorPart)
+                Build = PartToShort(acVersionInfo.ProductBuildPart)
+                PrivatePart = PartToShort(acVersionInfo.ProductPrivatePart)
 
             Catch ex As Exception
                 Major = 0
