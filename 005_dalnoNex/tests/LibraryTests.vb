@@ -101,6 +101,15 @@ Public Class LibraryTests
         Dim lsUrls = loXml2.Descendants.Where(Function(e) e.Name.LocalName = "styleUrl").Select(Function(e) e.Value).ToList
         Assert.AreEqual(2, loXml2.Descendants.Count(Function(e) e.Name.LocalName = "Placemark"))
         Assert.IsTrue(lsUrls.All(Function(u) lsStyleIds.Contains(u)), "every styleUrl names a style of the document")
+
+        Dim lsFile3 As String = Path.Combine(msFolder, "c.kml")
+        Dim loDoc3 As New KmlDocument
+        loDoc3.Start(lsFile3)
+        loDoc3.AddPoint(52.37, 4.9, , "BH2", , vbCrLf & "Borehole 2", "bh.png", &HFF)
+        loDoc3.ToKml()
+        Dim loXml3 As XDocument = XDocument.Load(lsFile3)
+        Assert.AreEqual("<br>Borehole 2", loXml3.Descendants.Single(Function(e) e.Name.LocalName = "description").Value, "a point without a folder name")
+        Assert.AreEqual(2, loXml3.Descendants.Count(Function(e) e.Name.LocalName = "href" AndAlso e.Value = "bh.png"), "normal and highlight icon")
     End Sub
 
     <Test>

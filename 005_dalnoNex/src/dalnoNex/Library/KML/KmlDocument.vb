@@ -19,7 +19,7 @@ Public Class KmlDocument
     Private _Document As KDocument
     ''' <summary>
     ''' _Folder is the current target for AddGroundOverlay, AddLine and AddPoint. The folder made in
-    ''' the constructor is never added to _Document here; only AddFolder attaches a folder.
+    ''' the constructor is never added to _Document here; only AddFolder and Start attach a folder.
     ''' </summary>
     Private _Folder As KFolder
     Private _MCP As Utilities.MCP.CProcess
@@ -70,10 +70,15 @@ Public Class KmlDocument
             ' Only AddPoint uses _AltitudeMode; AddLine takes its own altitude mode argument.
             _AltitudeMode = pveAltitudeMode
             ' Replaces the whole document, so styles, folders and features added before Start are
-            ' dropped. When pvsFolderName is empty, _Folder is not reset and still points at the
-            ' previous folder.
+            ' dropped. When pvsFolderName is empty, a new unnamed folder is attached to the
+            ' document and becomes the current target.
             _Document = New KDocument(pvsXmlFileName)
-            If pvsFolderName <> "" Then AddFolder(pvsFolderName, "")
+            If pvsFolderName <> "" Then
+                AddFolder(pvsFolderName, "")
+            Else
+                _Folder = New KFolder
+                _Document.Features.Add(_Folder)
+            End If
         Catch theException As Exception
             Throw New Exception("Error in Start :" & theException.Message)
         End Try
@@ -178,10 +183,9 @@ Public Class KmlDocument
             loPoint.altitudeMode = CKML.AltitudeModeToString(_AltitudeMode)
 
             'Label name and description.
-            If pvsLabelDescription.IndexOf(ControlChars.CrLf, StringComparison.InvariantCulture) > 0 Then
-                ' Only CRLF pairs become <br>; a bare LF is kept. The test is > 0, so when the
-                ' first CRLF is at position 0 nothing in the description is replaced, including
-                ' later CRLFs.
+            If pvsLabelDescription.IndexOf(ControlChars.CrLf, StringComparison.InvariantCulture) >= 0 Then
+                ' Only CRLF pairs become <br>; a bare LF is kept. Every CRLF is replaced,
+                ' including one at position 0.
                 Dim ls As String = pvsLabelDescription.Replace(ControlChars.CrLf, "<br>")
                 pvsLabelDescription = ls
             End If
@@ -260,6 +264,7 @@ Public Class KmlDocument
                 Dim loIcon As New KIcon
                 loIcon.href = pvsIconUri
                 loIconStyle.Icon = loIcon
+                loIconStyleHighlight.Icon = loIcon
                 If loKStyle Is Nothing Then
                     loKStyle = New KStyle(lsStyleName, loIconStyle)
                 Else
