@@ -29,6 +29,11 @@ Public Class LibraryTests
         loText.Write("""BH1"",12.5")
         loText.Close()
         Assert.AreEqual({"BH1", "12.5"}, Global.dalnoNex.Library.File.MFile.CsvToArray2(Global.dalnoNex.Library.File.MFile.FileToStringV(lsFile)(0)))
+        loText.Create(Path.Combine(msFolder, "a.txt"))
+        loText.Write("A")
+        loText.Create(Path.Combine(msFolder, "b.txt"))
+        Assert.AreEqual("A", IO.File.ReadAllText(Path.Combine(msFolder, "a.txt")).TrimEnd, "a new file closes the one before")
+        loText.Close()
         ' System.Memory's file version has a part above 32767.
         Dim lsDll As String = Path.Combine(TestContext.CurrentContext.TestDirectory, "System.Memory.dll")
         Dim loInfo As System.Diagnostics.FileVersionInfo = System.Diagnostics.FileVersionInfo.GetVersionInfo(lsDll)

@@ -46,6 +46,7 @@ Namespace dalnoNex.Library.TextFile
             Try
                 ' An existing file of this name is deleted first, so its contents are lost even if
                 ' CreateText then fails.
+                If _tw IsNot Nothing Then _tw.Close()
                 If IO.File.Exists(FileName) Then IO.File.Delete(FileName)
                 _tw = System.IO.File.CreateText(FileName)
             Catch ex As Exception
