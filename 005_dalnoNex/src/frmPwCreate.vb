@@ -77,10 +77,14 @@ Public Class frmPwCreate
             sDoc = dalnoNex.Library.CAx0.FileNameOnlyFnS(pvsFilename, sExt)
             sApp = PwApplicationNameFromExtension(sExt)
             If sApp <> "" Then
-                ' Selects only an item whose whole text equals sApp.
-                If cboApplication.Items.Contains(sApp) Then
-                    cboApplication.SelectedItem = sApp
-                End If
+                ' Selects the first item whose text is sApp followed by its extension suffix.
+                Dim i As Integer
+                For i = 0 To cboApplication.Items.Count - 1
+                    If cboApplication.Items(i).ToString().StartsWith(sApp + " (") Then
+                        cboApplication.SelectedIndex = i
+                        Exit For
+                    End If
+                Next
             End If
 
         Catch ex As Exception
@@ -185,6 +189,7 @@ Public Class frmPwCreate
                 Case 1 'Success
                 Case Else
                     MessageBox.Show("Error (" + PwLastErrorID.ToString + ") Creating document :" + ControlChars.NewLine + PwLastErrorMessage(), "ProjectWise", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                    Exit Sub
             End Select
 
             Me.DialogResult = Windows.Forms.DialogResult.OK
