@@ -249,11 +249,15 @@ Public Class frmPwSaveAs
             sApp = PwShared.PwApplicationNameFromExtension(sExt)
             If sApp <> "" Then
                 _ApplicationID = PwShared.PwApplicationFromExtension(sExt)
-                ' _ApplicationID is set even when no combo item equals the bare name. In that case
+                ' _ApplicationID is set even when no combo item matches the name. In that case
                 ' the selection stays as it was.
-                If cboApplication.Items.Contains(sApp) Then
-                    cboApplication.SelectedItem = sApp
-                End If
+                For Each oItem As Object In cboApplication.Items
+                    Dim sItem As String = oItem.ToString
+                    If sItem = sApp OrElse sItem.StartsWith(sApp & " (") Then
+                        cboApplication.SelectedItem = oItem
+                        Exit For
+                    End If
+                Next
             End If
         Catch ex As System.Exception
             Throw New System.Exception("Error in : " & _
@@ -311,6 +315,7 @@ Public Class frmPwSaveAs
                         FileName = FileName & "." & PwShared.GetExtensionFromCombo(cboApplication.SelectedIndex, ApplicationExtensions, DefaultExt)
                     Else
                         Call MessageBox.Show("Please enter a valid File extension", "ProjectWise", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                        Exit Sub
                     End If
                 End If
                 If Not CAx0.FileNameValidFnB(sProjectDirectory & FileName) Then
@@ -359,6 +364,8 @@ Public Class frmPwSaveAs
                                     Case 1
                                     Case Else
                                         Call MessageBox.Show("Error (" & lRet.ToString & ") Checking out document", "ProjectWise", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                        _DocumentAction = PwDocumentActionEnum.NONE
+                                        Exit Sub
                                 End Select
                         End Select
                     End If
@@ -373,8 +380,9 @@ Public Class frmPwSaveAs
                     Try
                         Directory.CreateDirectory(sProjectDirectory)
                     Catch ex2 As System.Exception
-                        ' The error is only reported, and the dialog still returns OK.
+                        ' The error is reported and the dialog stays open.
                         Call MessageBox.Show("Error :" & ex2.Message & ": creating directory " & sProjectDirectory, "ProjectWise", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                        Exit Sub
                     End Try
                 End If
                 DialogResult = DialogResult.OK
