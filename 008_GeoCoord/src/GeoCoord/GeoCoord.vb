@@ -107,7 +107,7 @@ Namespace GeoCoord
 				End If
 
 				Dim GCSSelector As New BaseSelectorForm(msDialogTitle, InitialGeoCoordinateSystem, msFavoritesFilePath)
-				eDialogResult = GCSSelector.ShowDialog
+				eDialogResult = If(plParentHwnd <> 0, GCSSelector.ShowDialog(WindowHandle), GCSSelector.ShowDialog())
 				' Favorites are saved whether the dialog was accepted or cancelled.
 				GCSSelector.SaveFavorites()
 				If eDialogResult = DialogResult.OK Or eDialogResult = DialogResult.Yes Then
