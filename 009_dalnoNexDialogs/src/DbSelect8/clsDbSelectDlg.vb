@@ -877,8 +877,8 @@ Public Class clsDbSelectDlg
   Public Function DatabaseIsValidFnB(ByVal pviProviderType As Integer, _
       ByVal pvsDestDbServer As String, ByVal pvsDestDbName As String, _
       ByVal pvsUserName As String, ByVal pvsPassword As String, ByRef pbExists As Boolean, ByRef pbIsValid As Boolean) As Boolean
+    Dim lConnection As Global.dalnoNex.RAL.CRALConnection = Nothing
     Try
-      Dim lConnection As Global.dalnoNex.RAL.CRALConnection
       Dim liTable As Integer
       ' All of these tables must exist for the database to count as valid.
       Dim lasTables() As String _
@@ -939,6 +939,10 @@ Public Class clsDbSelectDlg
       lConnection = Nothing
 
     Catch ex As System.Exception
+      If lConnection IsNot Nothing Then
+        lConnection.Close()
+        lConnection = Nothing
+      End If
       Throw New System.Exception("Error in DatabaseIsValidFnB: " & ex.Message)
     End Try
   End Function
@@ -970,7 +974,7 @@ Public Class clsDbSelectDlg
   Public Sub DatabaseInit()
     Dim lsDbConnectionString As String
     Dim loConnection As New Global.dalnoNex.RAL.CRALConnection
-    Dim loDatabase As Global.dalnoNex.IDAO.IDatabase
+    Dim loDatabase As Global.dalnoNex.IDAO.IDatabase = Nothing
     Dim loDatabaseManager As Global.dalnoNex.IDAO.DatabaseManager
     Dim loUpsizeInfo As New CUpsizeInfo
     Dim lsIdentifierFieldType As String = ""
@@ -1010,12 +1014,22 @@ Public Class clsDbSelectDlg
       _DescriptionFieldName = lsDescriptionFieldName
 
       loDatabase.Close()
+      loDatabase = Nothing
 
       loConnection.Close()
       loConnection = Nothing
 
     Catch ex As System.Exception
-      Err.Raise(Err.Number)
+      Dim liErrNumber As Integer = Err.Number
+      If loDatabase IsNot Nothing Then
+        loDatabase.Close()
+        loDatabase = Nothing
+      End If
+      If loConnection IsNot Nothing Then
+        loConnection.Close()
+        loConnection = Nothing
+      End If
+      Err.Raise(liErrNumber)
     End Try
   End Sub
 
