@@ -129,6 +129,8 @@ Namespace DbSelect8
                 ' The shell allocates the returned pidl, so it is freed here after the path has
                 ' been read. CoTaskMemFree ignores a zero pointer.
                 CoTaskMemFree(iPidl)
+                CoTaskMemFree(New IntPtr(mtBrowseInfo.pidlRoot))
+                mtBrowseInfo.pidlRoot = 0
 
                 Return sPath
 
