@@ -2,7 +2,7 @@ Option Strict On
 Namespace DbSelect8
     ''' <summary>
     ''' Shows one balloon tooltip over an owner window and swaps in its own window procedure, so a
-    ''' mouse click removes the tip. Each call to DisplayTooltip overwrites the handles kept from
+    ''' mouse click removes the tip. Each call to DisplayTooltip first removes the tip left by
     ''' the previous call.
     ''' </summary>
     Friend Class clsTooltip
@@ -192,6 +192,7 @@ Namespace DbSelect8
             Dim tRect As Rect
 
             Try
+                RemoveToolTip()
                 mhWndOwner = pHwnd
                 ' TTS_NOPREFIX keeps "&" characters in the text as typed, and TTS_ALWAYSTIP shows
                 ' the tip even while the owner is inactive.
@@ -210,6 +211,7 @@ Namespace DbSelect8
                     ' tool id is the tooltip handle, which is how WinHookProcFnI recognises its
                     ' notifications.
                     .lFlags = ToolTipFlags.TTF_ABSOLUTE Or ToolTipFlags.TTF_SUBCLASS
+                    If piSeconds <= 0 Then .lFlags = .lFlags Or ToolTipFlags.TTF_TRACK
                     .lHwnd = mhWndOwner
                     .hinst = Nothing
                     .lID = mhWndToolTip
@@ -277,7 +279,7 @@ Namespace DbSelect8
                     ' The owner's procedure is restored first, so the owner stops calling into
                     ' this object before the tip is destroyed.
                     UnhookTooltip()
-                    SendMessage(mtToolInfo.lHwnd, ToolTipMessages.TTM_DELTOOLW, 0, mtToolInfo)
+                    SendMessage(mhWndToolTip, ToolTipMessages.TTM_DELTOOLA, 0, mtToolInfo)
                     DestroyWindow(mhWndToolTip)
                     mhWndToolTip = 0
                 End If
@@ -309,6 +311,7 @@ Namespace DbSelect8
         ''' </summary>
         Private Function WinHookProcFnI(ByVal hwnd As Int32, ByVal msg As Int32, ByVal wParam As Int32, ByVal lParam As Int32) As Int32
             Dim tNmhdr As NMHDR
+            Dim iPrevProc As Int32 = miWinHookOwner
 
             Try
                 Select Case msg
@@ -329,7 +332,7 @@ Namespace DbSelect8
                         RemoveToolTip()
                 End Select
 
-                WinHookProcFnI = CallWindowProc(miWinHookOwner, hwnd, msg, wParam, lParam)
+                WinHookProcFnI = CallWindowProc(iPrevProc, hwnd, msg, wParam, lParam)
 
             Catch ex As Exception
                 MessageBox.Show("UnhookTooltip Error: " & ex.Message, "DbSelect", MessageBoxButtons.OK, MessageBoxIcon.Error)
