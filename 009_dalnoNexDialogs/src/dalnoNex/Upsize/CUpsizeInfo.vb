@@ -84,6 +84,12 @@ Public Class CUpsizeInfo
             GetUpsizeInfoIDAO = True
             lrRecordset.Close()
         Catch exErr As Exception
+            If Not lrRecordset Is Nothing Then
+                Try
+                    lrRecordset.Close()
+                Catch
+                End Try
+            End If
             MsgBox(exErr.Message, MsgBoxStyle.Critical, ms_ClassName & "." & ms_FunctionName)
         Finally
             lrRecordset = Nothing
