@@ -338,6 +338,7 @@ Public Class frmAbout
         ' when none was set.
         Dim frmLegalNotice As New frmLegalNotices("Legal and Patent Notices", Me.LegalNotice)
         frmLegalNotice.ShowDialog(Me)
+        frmLegalNotice.Dispose()
         frmLegalNotice = Nothing
 
     End Sub
