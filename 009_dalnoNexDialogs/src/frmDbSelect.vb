@@ -212,17 +212,19 @@ Friend Class frmDbSelect
             'Attempt database connection if DatabaseMustExist flag is set.
             If Me.DatabaseMustExist = True Then ' check that the database exists
                 Try
-                    ' Any failure while checking existence cancels the OK silently; only a missing
-                    ' database gets a message.
+                    ' Any failure while checking existence cancels the OK and shows the error; a
+                    ' missing database gets its own message.
                     connMaster = Provider.ConnectionStringFnS(ServerName, "Master", UserName, Password, WindowsAuthentication, False)
                     oConnection = New Global.dalnoNex.RAL.CRALConnection(Provider.ProviderType, connMaster)
                     If oConnection.Provider.DatabaseExists(Me.txtDbName.Text) = False Then
                         System.Windows.Forms.MessageBox.Show("The specified database name '" & Me.txtDbName.Text & "' does not exist." & vbCrLf & "Please specify a valid database name.", Me.Text, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
                         bCancel = True
                     End If
-                    oConnection.Close()
                 Catch ex As Exception
+                    System.Windows.Forms.MessageBox.Show(ex.Message, "Error opening selected database", MessageBoxButtons.OK, MessageBoxIcon.Error)
                     bCancel = True
+                Finally
+                    If Not oConnection Is Nothing Then oConnection.Close()
                 End Try
             End If
 
@@ -376,7 +378,7 @@ Friend Class frmDbSelect
             oLvwSorter = CType(Me.lvDb.ListViewItemSorter, DbSelect8.clsListViewSorter)
             ' The arrow image is cleared from the old sort column before the column may change, so
             ' only one header ever shows an arrow.
-            Me.lvDb.Columns.Item(oLvwSorter.SortColumn).ImageIndex = -1
+            If oLvwSorter.SortColumn < Me.lvDb.Columns.Count Then Me.lvDb.Columns.Item(oLvwSorter.SortColumn).ImageIndex = -1
 
             'keep the current sortcolumn unless a new column was clicked
             If piSortColumn < 0 Then
@@ -526,8 +528,8 @@ Friend Class frmDbSelect
         Me.lvDb.View = System.Windows.Forms.View.Details
 
         ' Setting this adds the provider and sets the combo's SelectedIndex. That raises
-        ' cboDataProvider_SelectedIndexChanged, which runs ServerListGet while the form is still
-        ' being constructed.
+        ' cboDataProvider_SelectedIndexChanged, which leaves the server list to Initialize while
+        ' the form is still being constructed.
         Me.ProviderType = DAL.Constants.ProviderTypes.SQLServer
 
         mdtServerList = Nothing
@@ -732,10 +734,9 @@ Friend Class frmDbSelect
             Me.Provider = CType(Me.cboDataProvider.SelectedItem, DbSelect8.clsDbProvider)
             'if the server list has not been retrieved, mark for update
             If Me.mdtServerList Is Nothing Then Me.mbServerListRetrieved = False
-            ' This is called directly, not through ServerListGetAsync, so here the enumeration
-            ' runs on the UI thread and blocks until it returns. UpdateServerList is then called
-            ' without Invoke.
-            Me.ServerListGet()  'Retrieve the server list
+            ' During construction no handle exists yet and Initialize starts the retrieval;
+            ' afterwards the enumeration runs in the background through ServerListGetAsync.
+            If Me.IsHandleCreated Then Me.ServerListGetAsync(True)  'Retrieve the server list
 
         Catch ex As Exception
             Throw New Exception("Error in cboDataProvider_SelectedIndexChanged: " & ex.Message)
@@ -867,7 +868,7 @@ Friend Class frmDbSelect
             iSortColumn = 0
             'exit sub if data is not yet ready,the caller is no longer visible
             'or the caller is no longer active (i.e. is closed or disposed).
-            If Not Me.Visible Or Me.oServer Is Nothing Or Not mbServerListRetrieved Then Exit Sub
+            If Not Me.Visible Or Me.oServer Is Nothing Then Exit Sub
 
             'exit if there are no databases available
             If Me.oServer.Databases Is Nothing Then Exit Sub
@@ -880,6 +881,7 @@ Friend Class frmDbSelect
             End Try
             '
             Me.lvDb.BeginUpdate()
+            Try
             Me.lvDb.Clear()
             Me.lvDb.Columns.Clear()
             ' The sorter is removed while rows are added so the list is not re-sorted on each
@@ -935,7 +937,9 @@ Friend Class frmDbSelect
             oSorter.SortColumn = iSortColumn 'sort on column used before
             Me.lvDb.ListViewItemSorter = oSorter
             SortListview(-1)    'Pass -1 to indicate current sort column
-            Me.lvDb.EndUpdate()
+            Finally
+                Me.lvDb.EndUpdate()
+            End Try
         Catch ex As Exception
         End Try
     End Sub

@@ -80,7 +80,7 @@ Public Class DialogsTests
         Dim dlg As New clsDbSelectDlg
         dlg.Initialize()
         Dim result As clsDbSelectDlg.eDialogResult = clsDbSelectDlg.eDialogResult.DialogResult_OK
-        Dim box As String = Nothing
+        Dim box As String = Nothing, checkBox As String = Nothing
         WhileModal(Sub() result = dlg.ShowDialog(0),
             Sub()
                 Dim f As frmDbSelect = OpenForm(Of frmDbSelect)()
@@ -92,8 +92,19 @@ Public Class DialogsTests
                 f.btnOK.PerformClick()
             End Sub,
             Sub() box = CloseMessageBox(),
+            Sub()
+                dlg.DatabaseMustExist = True
+                OpenForm(Of frmDbSelect)().txtDbName.Text = "Borings"
+                OpenForm(Of frmDbSelect)().btnOK.PerformClick()
+            End Sub,
+            Sub()
+                checkBox = CloseMessageBox()
+                OpenForm(Of frmDbSelect)().txtDbName.Text = "Bor'ings"
+            End Sub,
             Sub() OpenForm(Of frmDbSelect)().btnCancel.PerformClick())
         Assert.AreEqual("Invalid Database Name: Database name contains an invalid character (')", box)
+        ' With no SQL Server here, the existence check fails and says why; the dialog stays open.
+        StringAssert.StartsWith("Error opening selected database: ", checkBox)
         Assert.AreEqual(clsDbSelectDlg.eDialogResult.DialogResult_Cancel, result)
         Assert.AreEqual("data source=127.0.0.1;initial catalog=Bor'ings;User Id=gintuser;Password=secret", dlg.ConnectionString)
         Assert.AreEqual("Driver={SQL Server};SERVER=127.0.0.1;DATABASE=Bor'ings;UID=gintuser;PWD=secret;", dlg.ConnectionStringODBC)
