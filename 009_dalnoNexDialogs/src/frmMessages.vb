@@ -45,7 +45,7 @@ Public Class frmMessages
 	End Sub
 
 	Private Sub ListboxToFile(ByRef prListBox As ListBox, ByVal FileName As String)
-		Dim txtobj As CTextFile
+		Dim txtobj As CTextFile = Nothing
 		Dim line As String
 		Try
 			txtobj = New CTextFile(FileName)
@@ -53,9 +53,12 @@ Public Class frmMessages
 			For Each line In prListBox.Items
 				txtobj.Write(line)
 			Next
-			txtobj.Close()
 		Catch ex As Exception
 			Throw New Exception("Error in ListboxToFile():" & ex.Message)
+		Finally
+			If txtobj IsNot Nothing Then
+				txtobj.Close()
+			End If
 		End Try
 	End Sub
 End Class
