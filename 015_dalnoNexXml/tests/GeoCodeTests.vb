@@ -52,6 +52,14 @@ Public Class GeoCodeTests
         Assert.AreEqual(GeoCode.StatusEnum.SUCCESS, GeoCode.GetCoordinates("350 Fifth Avenue, New York, NY", "USA", where))
         Assert.GreaterOrEqual(watch.ElapsedMilliseconds, 3000)
         Assert.AreEqual(40.7484405, where.Latitude)
+
+        ' A service that keeps answering 620 is given up after waits of 3 to 6 s.
+        _server.Stop()
+        _server = New GeocodeServer.Server(Port, _gazetteer, 7000)
+        _server.Start()
+        GeoCode.GetCoordinates("1 Nowhere Lane", "USA", where)
+        Assert.AreEqual(GeoCode.StatusEnum.TOO_MANY_QUERIES, GeoCode.GetCoordinates("350 Fifth Avenue, New York, NY", "USA", where))
+        Assert.AreEqual(0, where.Latitude)
     End Sub
 
 End Class

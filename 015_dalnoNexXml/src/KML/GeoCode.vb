@@ -133,9 +133,9 @@ Public Class GeoCode
                     proCoordinates.Latitude = osGeoResult(2)
                     proCoordinates.Longitude = osGeoResult(3)
                     bProcessing = False
-                ElseIf eStatus = StatusEnum.TOO_MANY_QUERIES Then
+                ElseIf eStatus = StatusEnum.TOO_MANY_QUERIES AndAlso liDelay < 6000 Then
                     ' Each 620 reply lengthens the wait by one second, so retries wait 3000 ms,
-                    ' then 4000 ms, and so on. The loop ends only on a status other than 620.
+                    ' then 4000 ms, up to 6000 ms. A further 620 after that ends the loop with that status.
                     liDelay += 1000
                 Else
                     bProcessing = False
