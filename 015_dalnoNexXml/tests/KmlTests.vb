@@ -105,6 +105,22 @@ Public Class KmlTests
         Dim ns As XmlNamespaceManager = Nothing
         ' The ring is closed by repeating its first corner.
         Assert.AreEqual(" 1,2 3,4 5,6,300 1,2", Written(doc, ns).SelectSingleNode("//k:LinearRing/k:coordinates", ns).InnerText)
+
+        ' In a culture with decimal commas the numbers still have decimal points.
+        Dim lsCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            doc = New KDocument
+            doc.Features.Add(New KPlacemark("p", New KPoint(New KCoordinates(-75.5, 45.25, 120.5)), "", ""))
+            Dim line As New KLineString
+            line.Add(New KPoint(New KCoordinates(1.5, 2.5)))
+            doc.Features.Add(New KPlacemark("l", line, "", ""))
+            Dim xml As XmlDocument = Written(doc, ns)
+            Assert.AreEqual("-75.5,45.25,120.5", xml.SelectSingleNode("//k:Point/k:coordinates", ns).InnerText)
+            Assert.AreEqual(" 1.5,2.5", xml.SelectSingleNode("//k:LineString/k:coordinates", ns).InnerText)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = lsCulture
+        End Try
     End Sub
 
 End Class

@@ -102,8 +102,8 @@ Public Class KCoordinates
         Dim lsBuffer As String
         Try
             ' Produces "longitude,latitude[,altitude]", for example "-75,45" or "-75,45,120".
-            lsBuffer = Me.Longitude.ToString & "," & Me.Latitude.ToString
-            If Me.HasAltitude Then lsBuffer = lsBuffer & "," & Me.AltitudeMeters.ToString
+            lsBuffer = Me.Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Me.Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            If Me.HasAltitude Then lsBuffer = lsBuffer & "," & Me.AltitudeMeters.ToString(System.Globalization.CultureInfo.InvariantCulture)
 
             proXmlTextWriter.ElementString(dalnoNex.Xml.KML.IKML.element_coordinates, lsBuffer)
         Catch oEx As Exception
@@ -116,8 +116,8 @@ Public Class KCoordinates
     Public Overloads Function ToString() As String
         Dim lsBuffer As String
         Try
-            lsBuffer = Me.Longitude.ToString & "," & Me.Latitude.ToString
-            If Me.HasAltitude Then lsBuffer = lsBuffer & "," & Me.AltitudeMeters.ToString
+            lsBuffer = Me.Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & Me.Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            If Me.HasAltitude Then lsBuffer = lsBuffer & "," & Me.AltitudeMeters.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Return lsBuffer
         Catch oEx As Exception
             Throw New Exception("Error in KCoordinates.ToString():" & oEx.Message)
