@@ -46,6 +46,14 @@ Public Class KmlTests
         Assert.AreEqual("40.035", d.SelectSingleNode("k:GroundOverlay/k:LatLonBox/k:north", ns).InnerText)
         Assert.AreEqual("insetPixels", d.SelectSingleNode("k:ScreenOverlay/k:screenXY/@yunits", ns).Value)
         Assert.IsNull(d.SelectSingleNode("k:ScreenOverlay/k:size", ns))
+
+        ' A document made for a file can be written to that file by name.
+        Dim file As String = IO.Path.GetTempFileName()
+        Dim named As New KDocument(file)
+        named.ToKml(file)
+        xml.Load(file)
+        IO.File.Delete(file)
+        Assert.AreEqual(file, xml.SelectSingleNode("/k:kml/k:Document/k:name", ns).InnerText)
     End Sub
 
     <Test>

@@ -50,6 +50,7 @@ Namespace KML
     ''' </summary>
     Public Overloads Sub ToKml(ByVal pvsXmlFileName As String)
         Try
+            If Not _XmlTextWriter Is Nothing Then _XmlTextWriter.Close()
             _XmlTextWriter = New dalnoNex.Xml.TextWriter.CXmlTextWriter(pvsXmlFileName)
             Call ToKml()
             _XmlTextWriter.Close()
@@ -107,6 +108,7 @@ Namespace KML
             ' as ToKml(fileName) creates.
             oXmlTextWriter.Close()
         Catch axException As Exception
+            If Not _XmlTextWriter Is Nothing Then _XmlTextWriter.Close()
             Throw New Exception("Error in KDocument.ToKml():" & axException.Message)
         End Try
     End Sub
