@@ -21,6 +21,7 @@ Public Class KmlTests
         doc.Styles.Add(New KStyle("bh", New KIconStyle(&HFF00, 1)))
         doc.Styles.Add(New KStyle("bhHL", New KIconStyle(&HFF00, 1.2)))
         doc.StyleMaps.Add(New KStyleMap("bhMap", "#bh", "#bhHL"))
+        doc.Styles.Add(New KStyle("bhIcon", New KIconStyle(&HFF00, 1) With {.Icon = New KIcon("bh.png")}))
         Dim folder As New KFolder("Boreholes")
         folder.Features.Add(New KPlacemark("BH-1", New KPoint(New KCoordinates(-75.621, 40.031)), "", "#bhMap"))
         Dim road As New KLineString
@@ -38,6 +39,7 @@ Public Class KmlTests
         Assert.AreEqual("1500", d.SelectSingleNode("k:LookAt/k:range", ns).InnerText)
         Assert.AreEqual("#bh", d.SelectSingleNode("k:StyleMap[@id='bhMap']/k:Pair[k:key='normal']/k:styleUrl", ns).InnerText)
         Assert.AreEqual("1.2", d.SelectSingleNode("k:Style[@id='bhHL']/k:IconStyle/k:scale", ns).InnerText)
+        Assert.AreEqual("bh.png", d.SelectSingleNode("k:Style[@id='bhIcon']/k:IconStyle/k:Icon/k:href", ns).InnerText)
         Assert.AreEqual("3", d.SelectSingleNode("k:Style[@id='road']/k:LineStyle/k:width", ns).InnerText)
         Dim marks As XmlNode = d.SelectSingleNode("k:Folder[k:name='Boreholes']", ns)
         Assert.AreEqual("-75.621,40.031", marks.SelectSingleNode("k:Placemark[k:styleUrl='#bhMap']/k:Point/k:coordinates", ns).InnerText)

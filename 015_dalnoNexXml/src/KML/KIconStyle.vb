@@ -40,7 +40,11 @@ Namespace KML
             If id <> "" Then proXmlTextWriter.AttributeString("id", id)
             MyBase.ToKml(proXmlTextWriter)
             ' Icon is used with StyleMap
-            If Not Icon Is Nothing Then proXmlTextWriter.ElementString("Icon", Icon.href)
+            If Not Icon Is Nothing Then
+                proXmlTextWriter.ElementStart("Icon")
+                proXmlTextWriter.ElementString("href", Icon.href)
+                proXmlTextWriter.ElementEnd()
+            End If
             ' Defaults of scale 1 and heading 0 are left out.
             If scale <> 1 Then proXmlTextWriter.ElementString("scale", scale.ToString)
             If heading <> 0 Then proXmlTextWriter.ElementString("heading", heading.ToString)
