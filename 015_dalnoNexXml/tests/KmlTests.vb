@@ -59,6 +59,22 @@ Public Class KmlTests
     End Sub
 
     <Test>
+    Public Sub WriterInitializedAgainOnTheSameFileWritesIt()
+        Dim file As String = IO.Path.GetTempFileName()
+        Dim writer As New Global.dalnoNex.Xml.TextWriter.CXmlTextWriter
+        writer.Initialize(file, 2)
+        writer.Initialize(file, 2)
+        writer.DocumentStart()
+        writer.ElementString("a", "b")
+        writer.DocumentEnd()
+        writer.Close()
+        Dim xml As New XmlDocument
+        xml.Load(file)
+        IO.File.Delete(file)
+        Assert.AreEqual("b", xml.DocumentElement.InnerText)
+    End Sub
+
+    <Test>
     Public Sub ColourStringsAreAlphaBlueGreenRed()
         Assert.AreEqual("ff0000ff", IKML.KmlColorString(255, 0, 0))
         Assert.AreEqual("80030201", IKML.KmlColorString(System.Drawing.Color.FromArgb(1, 2, 3), 128))

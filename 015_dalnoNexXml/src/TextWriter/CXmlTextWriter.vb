@@ -60,12 +60,13 @@ Public Class CXmlTextWriter
 
 #Region "Sub Routines"
     ''' <summary>
-    ''' Each call opens a new file and replaces oXTW. Call Close first so the previous file is not
-    ''' left open.
+    ''' Each call opens a new file and replaces oXTW. Any previous writer is closed first so its file
+    ''' is not left open.
     ''' </summary>
     Public Sub Initialize(ByVal pvsXmlFileName As String, ByVal pviIndent As Short)
         Try
             _XmlFileName = pvsXmlFileName
+            If oXTW IsNot Nothing Then oXTW.Close()
             oXTW = New XmlTextWriter(_XmlFileName, Encoding.UTF8)
             oXTW.Formatting = Formatting.Indented
             ' XmlTextWriter rejects a negative indentation with an ArgumentException.
