@@ -21,8 +21,8 @@ Namespace DBM.Any
   ''' </summary>
   Private _DataUpdatable As Boolean = False
   ''' <summary>
-  ''' Untyped Object starting as "" so the DefaultValue getter can call ToString. If the setter is
-  ''' given Nothing, the next get throws NullReferenceException.
+  ''' Untyped Object starting as "", converted to String by the DefaultValue getter. If the setter is
+  ''' given Nothing, the next get returns Nothing.
   ''' </summary>
   Private _DefaultValue = ""
   Private _Description As String = ""
@@ -106,7 +106,7 @@ Namespace DBM.Any
   ''' </summary>
   Property DefaultValue() As String Implements dalnoNex.IDAO.IField.DefaultValue
     Get
-      Return Me._DefaultValue.ToString
+      Return CStr(Me._DefaultValue)
     End Get
     Set(ByVal Value As String)
       Me._DefaultValue = Value
