@@ -94,9 +94,8 @@ Namespace DBM.Any
   Public Function CreateProperty(Optional pvsName As String = Nothing, Optional pveType As IDAO.IDAO_Constants.DataTypeEnum = IDAO.IDAO_Constants.DataTypeEnum.dbTypeNotSet, Optional pvoValue As Object = Nothing, Optional pvbDDL As Boolean = False) As dalnoNex.IDAO.IProperty Implements dalnoNex.IDAO.ITabledef.CreateProperty
     Try 
       ' The value is turned into text before storage. If pvoValue is left at its default of
-      ' Nothing, ToString throws, and the catch rethrows it as an "Error in CreateProperty"
-      ' exception.
-      Dim mNewProperty As New [Property](pvsName, pveType, pvbDDL, pvoValue.ToString)
+      ' Nothing, the property is created with a value of Nothing.
+      Dim mNewProperty As New [Property](pvsName, pveType, pvbDDL, If(pvoValue Is Nothing, Nothing, pvoValue.ToString))
       Return mNewProperty
     Catch mcException As System.Exception
       Throw New System.Exception("Error in " & System.Reflection.MethodInfo.GetCurrentMethod.Name & ":" & mcException.Message)
