@@ -185,7 +185,7 @@ Namespace DBM.Any
     ''' </summary>
     Public Property DefaultValue() As String Implements dalnoNex.IDAO.IField.DefaultValue
         Get
-            Return _DefaultValue.ToString
+            Return If(_DefaultValue Is Nothing, Nothing, _DefaultValue.ToString)
         End Get
         Set(ByVal Value As String)
             _DefaultValue = Value
