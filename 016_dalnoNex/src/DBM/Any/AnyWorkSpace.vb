@@ -27,7 +27,7 @@ Namespace DBM.Any
 
         Public Sub Append(ByVal pvoField As IField) Implements IFields.Append
             Try
-                _Items.Add(CType(pvoField, RelationField))
+                _Items.Add(CType(pvoField, RelationField), pvoField.Name)
             Catch ex As Exception
                 ' Callers always get a plain Exception whose message starts with the method name.
                 ' The original exception type is not kept.
@@ -55,7 +55,7 @@ Namespace DBM.Any
                     ' A linear scan by Name, so the cost grows with the number of fields. An empty
                     ' collection returns False.
                     For Each oFld As Field In _Items
-                        If oFld.Name = pvsFieldName Then
+                        If String.Equals(oFld.Name, pvsFieldName, StringComparison.OrdinalIgnoreCase) Then
                             Return True
                         End If
                     Next
@@ -198,7 +198,7 @@ Namespace DBM.Any
             Try
                 ' The cast makes anything other than a Relation fail before it is stored, and then
                 ' no event is raised.
-                _Items.Add(CType(pvoRelation, Relation))
+                _Items.Add(CType(pvoRelation, Relation), pvoRelation.Name)
 
                 ' Relation_Appendevent event is just forwarded.  
                 RaiseEvent Relation_Append(pvoRelation)
@@ -243,7 +243,7 @@ Namespace DBM.Any
                 ' A linear scan by Name, so the cost grows with the number of relations. An empty
                 ' collection returns False.
                 For Each oRelation As Relation In _Items
-                    If oRelation.Name = pvsRelationName Then
+                    If String.Equals(oRelation.Name, pvsRelationName, StringComparison.OrdinalIgnoreCase) Then
                         Return True
                     End If
                 Next
