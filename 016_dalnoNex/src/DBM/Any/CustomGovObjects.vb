@@ -760,8 +760,15 @@ Namespace DBM.Any
   '   procedure Delete(pvsName As String)
   Public Sub Delete(ByVal pvsName As String) Implements IDAO.IFields.Delete
    Try  'Sub Delete(pvsName As String)
-    ' Removal goes by collection key, just like a String index in Item. A name with no matching
-    ' key raises, and that error is rewrapped.
+    ' Removal first looks for the first item whose Name matches, just like a String index in Item,
+    ' then falls back to the collection key. A name with no match raises, and that error is
+    ' rewrapped.
+    For liIndex As Integer = 1 To Me._Items.Count
+     If CType(Me._Items(liIndex), IDAO.IField).Name = pvsName Then
+      Me._Items.Remove(liIndex)
+      Exit Sub
+     End If
+    Next
     Me._Items.Remove(pvsName)
 
    Catch loException As Exception
@@ -817,8 +824,13 @@ Namespace DBM.Any
     Try  'Property Item(pvoIndex as object) As IField
      If TypeOf (pvoIndex) Is String Then
 
-      ' A String index is used as a collection key. It is not compared against each field's Name
-      ' the way Exists does, so it only finds items that were added under a matching key.
+      ' A String index is compared against each field's Name the way Exists does, and only when no
+      ' Name matches is it used as a collection key.
+      For liIndex As Integer = 1 To Me._Items.Count
+       If CType(Me._Items(liIndex), IDAO.IField).Name = CStr(pvoIndex) Then
+        Return CType(Me._Items(liIndex), AnyQuerydefField)
+       End If
+      Next
       Return CType(Me._Items(CStr(pvoIndex)), AnyQuerydefField)
 
      ElseIf TypeOf (pvoIndex) Is Int16 Or TypeOf (pvoIndex) Is Int32 Then
