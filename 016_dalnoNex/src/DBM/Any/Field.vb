@@ -59,6 +59,7 @@ Namespace DBM.Any
         Function CreateProperty(Optional ByVal pvsName As String = Nothing, Optional ByVal pveType As IDAO_Constants.DataTypeEnum = IDAO_Constants.DataTypeEnum.dbTypeNotSet, Optional ByVal pvsValue As String = Nothing, Optional ByVal pvbDDL As Boolean = False) As IProperty Implements IField.CreateProperty
 			Try
 				CreateProperty = New [Property](pvsName, pveType, pvbDDL)
+				If pvsValue IsNot Nothing Then CreateProperty.Value = pvsValue
 			Catch ex As Exception
 				Throw New Exception("Error in " & System.Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)
 			End Try
