@@ -187,6 +187,11 @@ Public Class IDAOTests
             names &= f.Name & ";"
         Next
         Assert.AreEqual("Name;Depth;", names)
+        Dim keyed As IFields = New DBM.Any.Fields
+        keyed.Append(New DBM.Any.Field("Code", C.DataTypeEnum.dbText, 8))
+        Assert.AreEqual("Code", keyed.Item("Code").Name)
+        keyed.Delete("Code")
+        Assert.AreEqual(0, keyed.Count)
     End Sub
 
     <Test>

@@ -54,11 +54,12 @@ Namespace DBM.Any
         Friend Event Field_Rename As IFields.Field_RenameEventHandler
 
         ''' <summary>
-        ''' Adds at the end. Duplicate names are not checked.
+        ''' Adds at the end, keyed by the field's name. Duplicate names are not checked here; the
+        ''' collection raises an error for a repeated key.
         ''' </summary>
         Sub Append(ByVal pvoField As IField) Implements IFields.Append
             Try
-                _Items.Add(pvoField)
+                _Items.Add(pvoField, pvoField.Name)
             Catch ex As Exception
                 Throw New Exception("Error in " & System.Reflection.MethodBase.GetCurrentMethod.Name & " : " & ex.Message)
             End Try
@@ -92,7 +93,7 @@ Namespace DBM.Any
                 Dim lvoField As Field
                 Try
                     For Each lvoField In _Items
-                        If lvoField.Name = pvsFieldName Then
+                        If String.Equals(lvoField.Name, pvsFieldName, StringComparison.OrdinalIgnoreCase) Then
                             Return True
                         End If
                     Next
