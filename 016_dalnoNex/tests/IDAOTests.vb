@@ -187,6 +187,12 @@ Public Class IDAOTests
             names &= f.Name & ";"
         Next
         Assert.AreEqual("Name;Depth;", names)
+        Dim anyFields As New DBM.Any.IndexFields
+        anyFields.Append(New DBM.Any.IndexField("Name"))
+        anyFields.Append(New DBM.Any.IndexField("Depth"))
+        Assert.AreEqual("Depth", anyFields.Item("Depth").Name)
+        anyFields.Delete("Name")
+        Assert.AreEqual("Depth", anyFields.Item(0).Name)
         Dim keyed As IFields = New DBM.Any.Fields
         keyed.Append(New DBM.Any.Field("Code", C.DataTypeEnum.dbText, 8))
         Assert.AreEqual("Code", keyed.Item("Code").Name)

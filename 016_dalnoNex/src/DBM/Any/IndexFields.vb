@@ -90,7 +90,7 @@ Namespace DBM.Any
 
         Try
             ' If nothing matches the name, Remove throws and Field_Delete is not raised.
-            _Items.Remove(pvsName)
+            _Items.Remove(FindIndex(pvsName))
             RaiseEvent Field_Delete(pvsName)
             System.Windows.Forms.Application.DoEvents()
             Exit Sub
@@ -100,6 +100,17 @@ Namespace DBM.Any
         End Try
 
     End Sub
+
+    ' Returns the one-based position of the item with the given name, or 0 if none matches
+    Private Function FindIndex(ByVal pvsName As String) As Integer
+        Dim liIndex As Integer
+        For liIndex = 1 To _Items.Count
+            If (_Items.Item(liIndex).Name = pvsName) Then
+                Return liIndex
+            End If
+        Next liIndex
+        Return 0
+    End Function
 
     ' Checks for the existence of an item
     Public ReadOnly Property Exists(ByVal pvsFieldName As String) As Boolean
@@ -133,11 +144,11 @@ Namespace DBM.Any
             Dim loError As System.Exception
 
             Try
-                ' A String is passed to the collection as a key, while Int16 and Int32 are
+                ' A String is matched against each item's Name, while Int16 and Int32 are
                 ' zero-based positions. Any other type, such as Long or Byte, yields Nothing
                 ' rather than an error.
                 If (TypeOf pvoIndex Is String) Then
-                    Item = CType(_Items.Item(CStr(pvoIndex)), IndexField)
+                    Item = CType(_Items.Item(FindIndex(CStr(pvoIndex))), IndexField)
                 ElseIf (TypeOf pvoIndex Is Int16) Or (TypeOf pvoIndex Is Int32) Then
                     ' The collection is one-based, so Item(0) reads element 1 and Item(Count - 1)
                     ' reads the last element.
