@@ -63,11 +63,18 @@ Namespace DBM.Any
         Return _Items.Count
       End Get
     End Property
+    Private Function IndexPosition(ByVal pvsName As String) As Integer
+      Dim i As Integer
+      For i = 1 To _Items.Count
+        If CType(_Items.Item(i), Index).Name = pvsName Then Return i
+      Next i
+      Return 0
+    End Function
     Public Sub Delete(ByVal pvsName As String) Implements dalnoNex.IDAO.IIndexes.Delete
       Try
-        ' Removes by collection key. If no entry has that key, the collection raises and the error
-        ' is rethrown wrapped.
-        _Items.Remove(pvsName)
+        ' Removes the first entry with that name. If no entry has that name, the collection raises
+        ' and the error is rethrown wrapped.
+        _Items.Remove(IndexPosition(pvsName))
       Catch ex As Exception
         Throw New Exception("Error in " & System.Reflection.MethodBase.GetCurrentMethod.Name & " : " & ex.Message)
       End Try
@@ -90,11 +97,11 @@ Namespace DBM.Any
     Default Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.IIndex Implements dalnoNex.IDAO.IIndexes.Item
       Get
         Try
-          ' Strings are looked up by collection key. Short and Integer are 0-based positions
+          ' Strings are looked up by index name. Short and Integer are 0-based positions
           ' shifted by one, so Item(0) reads entry 1. Long, Byte or any other type returns Nothing
           ' instead of throwing.
           If TypeOf pvoIndex Is String Then
-            Return CType(_Items.Item(CStr(pvoIndex)), Index)
+            Return CType(_Items.Item(IndexPosition(CStr(pvoIndex))), Index)
           ElseIf TypeOf pvoIndex Is Short Or TypeOf pvoIndex Is Integer Then
             Return CType(_Items.Item(CInt(pvoIndex) + 1), Index)
           Else
