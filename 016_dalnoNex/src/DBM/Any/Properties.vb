@@ -62,7 +62,7 @@ Namespace DBM.Any
         Try
             ' Removing a name that is not present throws, and the error is rethrown as a plain
             ' exception carrying only the message.
-            _Items.Remove(pvsName)
+            _Items.Remove(FindKey(pvsName))
             Exit Sub
 
         Catch loError
@@ -112,7 +112,7 @@ Namespace DBM.Any
 
             Try
                 If (TypeOf pvoIndex Is String) Then
-                    Item = CType(_Items.Item(CStr(pvoIndex)), [Property])
+                    Item = CType(_Items.Item(FindKey(CStr(pvoIndex))), [Property])
                 ElseIf (TypeOf pvoIndex Is Int16) Or (TypeOf pvoIndex Is Int32) Then
                     ' Int16 and Int32 are zero-based and shifted by one for the one-based
                     ' collection, so Item(2) reads element 3. Types other than String, Int16 and
@@ -130,6 +130,18 @@ Namespace DBM.Any
 
         End Get
     End Property
+
+    ' Returns the one-based position of the first Property with the given name, or the name itself
+    ' when none matches
+    Private Function FindKey(ByVal pvsName As String) As Object
+        Dim i As Integer
+        For i = 1 To _Items.Count
+            If (CType(_Items.Item(i), [Property]).Name = pvsName) Then
+                Return i
+            End If
+        Next i
+        Return pvsName
+    End Function
 
     ' Refreshes the Properties Collection
     Public Sub Refresh() Implements dalnoNex.IDAO.IProperties.Refresh
