@@ -95,6 +95,7 @@ Public Class CExtendedProperties
 				_ColumnProperties.DeleteAll(pvlProjectID)
 				_TableProperties.DeleteAll(pvlProjectID)
 				_ProjectProperties.DeleteAll(pvlProjectID)
+				Return True
 			End If
 		Catch lxEx As Exception
 			Throw New Exception("Error in " & System.Reflection.MethodInfo.GetCurrentMethod().Name & " : " & lxEx.Message)
