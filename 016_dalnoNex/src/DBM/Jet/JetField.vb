@@ -41,6 +41,7 @@ Friend Class JetField
         Me.New()
         Try
             Me._Field = pField
+            Me._IsInitialized = True
         Catch Ex As Exception
             Throw New Exception("Error in New(): " & Ex.Message)
         End Try
@@ -90,6 +91,7 @@ Friend Class JetField
         Set(ByVal Value As Boolean)
             Try
                 _Field.AllowZeroLength = Value
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in AllowZeroLength() set: " & Ex.Message)
             End Try
@@ -139,6 +141,7 @@ Friend Class JetField
         Set(ByVal Value As Integer)
             Try
                 Me._Field.Attributes = CType(Value, Integer)
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in Attributes() set: " & Ex.Message)
             End Try
@@ -157,6 +160,7 @@ Friend Class JetField
         Set(ByVal Value As String)
             Try
                 _Caption = Value
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in Caption() set: " & Ex.Message)
             End Try
@@ -174,6 +178,7 @@ Friend Class JetField
         Set(ByVal Value As Boolean)
             Try
                 _CaptionIsVertical = Value
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in CaptionIsVertical() set: " & Ex.Message)
             End Try
@@ -268,6 +273,7 @@ Friend Class JetField
         Set(ByVal Value As String)
             Try
                 Me._Field.DefaultValue = Value
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in DefaultValue() set: " & Ex.Message)
             End Try
@@ -294,6 +300,7 @@ Friend Class JetField
         Set(ByVal Value As String)
             Try
                 _Description = Value
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in Description() set: " & Ex.Message)
             End Try
@@ -332,6 +339,7 @@ Friend Class JetField
         Set(ByVal Value As String)
             Try
                 Me._Field.ForeignName = CType(Value, String)
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in ForeignName() set: " & Ex.Message)
             End Try
@@ -388,6 +396,7 @@ Friend Class JetField
                 ' The engine enforces the 1 to 64 character rule for names, and a rejected name
                 ' comes back as the wrapped Exception below.
                 Me._Field.Name = Value
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in Name() set: " & Ex.Message)
             End Try
@@ -418,6 +427,7 @@ Friend Class JetField
                 ' before DAO sees them. For example, 40000 fails here and is rethrown as "Error in
                 ' OrdinalPosition() set: ...".
                 Me._Field.OrdinalPosition = CType(Value, Short)
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in OrdinalPosition() set: " & Ex.Message)
             End Try
@@ -476,6 +486,7 @@ Friend Class JetField
         Set(ByVal Value As Boolean)
             Try
                 Me._Field.Required = CType(Value, Boolean)
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in Required() set: " & Ex.Message)
             End Try
@@ -504,6 +515,7 @@ Friend Class JetField
                 ' The 255-character limit in the summary is not checked here. The value goes to
                 ' the DAO field unchanged, and any rejection comes back wrapped.
                 Me._Field.Size = CType(Value, Integer)
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in Size() set: " & Ex.Message)
             End Try
@@ -576,6 +588,7 @@ Friend Class JetField
                 ' OverflowException and is rethrown wrapped. The type must be set before the field
                 ' is appended to a table.
                 Me._Field.FieldType = CType(pveType, Short)
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in Type() set: " & Ex.Message)
             End Try
@@ -605,6 +618,7 @@ Friend Class JetField
         Set(ByVal pvbValidate As Boolean)
             Try
                 Me._Field.ValidateOnSet = pvbValidate
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in ValidateOnSet() set: " & Ex.Message)
             End Try
@@ -642,6 +656,7 @@ Friend Class JetField
         Set(ByVal pvsValidationRule As String)
             Try
                 Me._Field.ValidationRule = pvsValidationRule
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in ValidationRule() set: " & Ex.Message)
             End Try
@@ -671,6 +686,7 @@ Friend Class JetField
         Set(ByVal pvsValidationText As String)
             Try
                 Me._Field.ValidationText = pvsValidationText
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in ValidationText() set: " & Ex.Message)
             End Try
@@ -701,6 +717,7 @@ Friend Class JetField
                 ' DBNull.Value is not Nothing, so it is passed on to the field.
                 If Value Is Nothing Then Return
                 Me._Field.Value = Value
+                Me._IsModified = True
             Catch Ex As Exception
                 Throw New Exception("Error in Value() set: " & Ex.Message)
             End Try
@@ -720,6 +737,7 @@ Friend Class JetField
         ' There is no Nothing check and no Try here. Nothing reaches the field, and an exception
         ' from the field comes out unwrapped, unlike the Value setter.
         Me._Field.ValueAsObject = pvoValue
+        Me._IsModified = True
     End Sub
 
 
