@@ -142,6 +142,7 @@ Public Class IDAOTests
         db.Properties.Append(db.CreateProperty("gINTProjectName", C.DataTypeEnum.dbText, "North Site"))
         db.Properties.Append(db.CreateProperty("Scratch", C.DataTypeEnum.dbLong, 5))
         db.Properties.Delete("Scratch")
+        Assert.AreEqual("Remark", db.TableDefs("Layers").CreateProperty("Remark", C.DataTypeEnum.dbText).Name)
         db.Close()
 
         db = Open(True)

@@ -126,7 +126,7 @@ Namespace DBM.Jet
             With _Tabledef
                 ' The value reaches the property as its ToString() text, so 12.5 arrives as "12.5"
                 ' in the current culture's format, and pvoValue's own type is not kept.
-                daoProp = .CreateProperty(pvsName, pveType, pvoValue.ToString(), pvbDDL)
+                daoProp = .CreateProperty(pvsName, pveType, If(pvoValue Is Nothing, Nothing, pvoValue.ToString()), pvbDDL)
                 Return New JetProperty(DirectCast(daoProp, gInt8d.DProperty))
             End With
         Catch ex As Exception
