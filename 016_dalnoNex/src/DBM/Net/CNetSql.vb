@@ -102,7 +102,7 @@ Friend Class CNetSql
                 ' Integer, Short, UInteger and UShort are aliases of the Int and UInt types listed
                 ' here, so they are matched by these earlier cases.
                 Case pvoType Is GetType(Int16) : Return 3
-                Case pvoType Is GetType(Int32) : Return 3
+                Case pvoType Is GetType(Int32) : Return 4
                 ' Long is the same type as Int64, so a Long value is matched here and gets 16.
                 Case pvoType Is GetType(Int64) : Return 16
                 Case pvoType Is GetType(Integer) : Return 3
@@ -195,7 +195,6 @@ Friend Class CNetSql
                         ' previous row's, so a name that reappears later in the list is treated as
                         ' a new group.
                         oField.OrdinalPosition = CInt(oDataRow.ItemArray(8))
-                        oTable.Fields.Append(oField)
                     ElseIf oDataRow.ItemArray(1).ToString <> sNewName Then
                         If sNewName = "" Then
                             'do nothing
@@ -222,7 +221,6 @@ Friend Class CNetSql
                             oField.Size = CInt(oField.Size / 2)
                         End If
                         oField.OrdinalPosition = CInt(oDataRow.ItemArray(8))
-                        oTable.Fields.Append(oField) 'adds it to the table
                     End If
                 Next
                 'add the last field of the table to the collection
