@@ -105,7 +105,17 @@ Namespace DBM.Net
 
                 ' Adding a name that is already present, in any letter case, makes the collection
                 ' throw, so Index_Append is not raised for it.
-                _Append(pvoIndex)
+                Try
+                    _Append(pvoIndex)
+
+                Catch
+                    RemoveHandler CType(pvoIndex, dalnoNex.DBM.Net.NetIndex).Index_Field_Append, AddressOf ehIndexFieldAppend
+                    RemoveHandler CType(pvoIndex, dalnoNex.DBM.Net.NetIndex).Index_Field_Delete, AddressOf ehIndexFieldDelete
+                    RemoveHandler CType(pvoIndex, dalnoNex.DBM.Net.NetIndex).Index_Rename, AddressOf ehIndexRename
+                    RemoveHandler CType(pvoIndex, dalnoNex.DBM.Net.NetIndex).Index_Field_Rename, AddressOf ehIndexFieldRename
+                    Throw
+
+                End Try
 
                 RaiseEvent Index_Append(CType(pvoIndex, dalnoNex.DBM.Net.NetIndex))
 
@@ -478,7 +488,7 @@ Namespace DBM.Net
             Try
                 ' Every stored item is cast to NetProperty while looping.
                 For Each loProperty In _Items
-                    If loProperty.Name = pvsPropertyName Then
+                    If UCase(loProperty.Name) = UCase(pvsPropertyName) Then
                         Return True
 
                     End If
