@@ -74,8 +74,8 @@ Namespace DBM.Net
             End Try
         End Sub
         ''' <summary>
-        ''' Setting the connection here does not pass it to _ExtendedProperties. Only the
-        ''' two-argument constructor does that, and Close clears it there.
+        ''' Setting the connection here also passes it to _ExtendedProperties, as the
+        ''' two-argument constructor does, and Close clears it there.
         ''' </summary>
         Public Property Connection() As dalnoNex.RAL.CRALConnection Implements dalnoNex.IDAO.IDatabase.Connection
             Get
@@ -83,6 +83,7 @@ Namespace DBM.Net
             End Get
             Set(ByVal pvoConnection As dalnoNex.RAL.CRALConnection)
                 _Connection = pvoConnection
+                _ExtendedProperties.Connection = pvoConnection
             End Set
         End Property
         Public Function CreateProperty(Optional ByVal pvsName As String = Nothing, _
@@ -249,10 +250,14 @@ Namespace DBM.Net
                 Next
                 psSql = psSql & ")"
 
-                ' Cascading update and delete are always written, whatever the relation's
-                ' Attributes hold. BuildRelations reads the rules back from INFORMATION_SCHEMA.
-                psSql = psSql & " ON UPDATE CASCADE "
-                psSql = psSql & " ON DELETE CASCADE "
+                ' Cascading update and delete are written only when the relation's Attributes
+                ' request them. BuildRelations reads the rules back from INFORMATION_SCHEMA.
+                If (pvoRelation.Attributes And IDAO_Constants.RelationAttributeEnum.dbRelationUpdateCascade) <> 0 Then
+                    psSql = psSql & " ON UPDATE CASCADE "
+                End If
+                If (pvoRelation.Attributes And IDAO_Constants.RelationAttributeEnum.dbRelationDeleteCascade) <> 0 Then
+                    psSql = psSql & " ON DELETE CASCADE "
+                End If
                 pvdRALProvider.Execute(psSql)
                 pvdRALProvider = Nothing
             Catch e As Exception
@@ -467,8 +472,8 @@ Namespace DBM.Net
                     ' Does nothing when WH_ColumnProperties is absent. Quotes are doubled so names
                     ' containing an apostrophe stay inside their literals.
                     psSql = "DELETE FROM WH_ColumnProperties WHERE ProjectID = 0 " & _
-                    " AND TableName = '" & pvdRALProvider.ToSqlName(pvsTableName.Trim).Replace("'", "''") & _
-                    "' AND ColumnName = '" & pvdRALProvider.ToSqlName(pvsFieldName.Trim).Replace("'", "''") & _
+                    " AND TableName = '" & pvsTableName.Trim.Replace("'", "''") & _
+                    "' AND ColumnName = '" & pvsFieldName.Trim.Replace("'", "''") & _
                     "' AND PropertyName = '" & pvsPropertyName.Replace("'", "''") & "'"
                     pvdRALProvider.Execute(psSql)
                 End If
