@@ -161,7 +161,7 @@ Friend Class NetRecordset
 
       _EditMode = EditModeEnum.dbEditAdd
       ' The position is advanced before Update, which records it as LastModified. CancelUpdate
-      ' does not undo this.
+      ' steps it back.
       _CurrentRecord += 1
 
       For Each proNetField In Fields
@@ -206,7 +206,12 @@ Friend Class NetRecordset
 
     Try
 
-      ' Only the mode is reset. Field values set by AddNew or by edits stay in Fields.
+      ' After AddNew the position is stepped back and the row the cursor is on is fetched
+      ' again. Field values set by edits stay in Fields.
+      If _EditMode = EditModeEnum.dbEditAdd Then
+        _CurrentRecord -= 1
+        If _Fields.Count > 0 Then Move(0)
+      End If
       _EditMode = EditModeEnum.dbEditNone
 
     Catch ex As Exception
@@ -316,6 +321,9 @@ Friend Class NetRecordset
     Dim proCriteriaList As New ArrayList
 
     Try
+      'Return to the first record before searching
+      MoveFirst()
+
       If pvsCriteria = _CriteriaString Then
         proCriteriaList = _Criteria
 
@@ -324,8 +332,6 @@ Friend Class NetRecordset
 
       End If
 
-      'Return to the first record before searching
-      MoveFirst()
       FindForward(proCriteriaList)
 
     Catch ex As Exception
@@ -343,17 +349,16 @@ Friend Class NetRecordset
 
     Try
       lsSeparators = New String() {" AND "}
-      ' The string is cached before parsing, and FindFirst, FindLast, FindNext and FindPrevious
+      ' The string is cached once parsing succeeds, and FindFirst, FindLast, FindNext and FindPrevious
       ' reuse _Criteria when called again with the same text.
-      _CriteriaString = pvsCriteria
       ' Clauses are split on the exact text " AND " (upper case, with its spaces). Each clause is
-      ' then split on single spaces into column, operator and value, so "Qty >= 5 AND Name = Bob"
-      ' gives two criteria. A value with spaces keeps only its first word, and a clause with fewer
+      ' then split on its first two single spaces into column, operator and value, so "Qty >= 5 AND Name = Bob"
+      ' gives two criteria. A value with spaces is kept whole, and a clause with fewer
       ' than three words throws.
       lsCriteria = pvsCriteria.Split(lsSeparators, StringSplitOptions.RemoveEmptyEntries)
 
       For Each psCriteria As String In lsCriteria
-        lsSeparators = psCriteria.Split(" "c)
+        lsSeparators = psCriteria.Split(New Char() {" "c}, 3)
         psColumnName = lsSeparators(0)
         Try
           liType = _Fields(psColumnName).Type
@@ -371,6 +376,7 @@ Friend Class NetRecordset
       Next
 
       _Criteria = proCriteriaList
+      _CriteriaString = pvsCriteria
       Return proCriteriaList
 
     Catch ex As Exception
@@ -390,6 +396,11 @@ Friend Class NetRecordset
       liNumCriteria = proCriteria.Count
       bMatch = True
 
+      If _EOF Then
+        _NoMatch = True
+        Exit Sub
+      End If
+
       For i = 0 To liNumCriteria - 1
         proCriterion = CType(proCriteria.Item(i), Criteria)
         ' All criteria are combined with a non-short-circuit And, so every criterion is evaluated.
@@ -407,9 +418,13 @@ Friend Class NetRecordset
       ' next record until a match happens or until the EOF is reached.
 
       MoveNext()
-      ' The current row is tested before moving, so FindNext called on a row that already matches
-      ' stays on it.
+      ' The current row is tested before moving, so FindNext moves one row ahead before calling
+      ' this search.
       Do While True
+        If _EOF Then
+          _NoMatch = True
+          Exit Sub
+        End If
         bMatch = True
         For i = 0 To liNumCriteria - 1
           proCriterion = CType(proCriteria.Item(i), Criteria)
@@ -449,6 +464,11 @@ Friend Class NetRecordset
       liNumCriteria = proCriteria.Count
       bMatch = True
 
+      If _BOF Then
+        _NoMatch = True
+        Exit Sub
+      End If
+
       For i = 0 To liNumCriteria - 1
         proCriterion = CType(proCriteria.Item(i), Criteria)
         bMatch = bMatch And proCriterion.Item(Fields.Item(proCriterion.ColumnName).Value)
@@ -465,6 +485,10 @@ Friend Class NetRecordset
 
       MovePrevious()
       Do While True
+        If _BOF Then
+          _NoMatch = True
+          Exit Sub
+        End If
         bMatch = True
         For i = 0 To liNumCriteria - 1
           proCriterion = CType(proCriteria.Item(i), Criteria)
@@ -496,6 +520,7 @@ Friend Class NetRecordset
     Dim proCriteriaList As New ArrayList
 
     Try
+      MoveLast()
 
       If pvsCriteria = _CriteriaString Then
         proCriteriaList = _Criteria
@@ -505,7 +530,6 @@ Friend Class NetRecordset
 
       End If
 
-      MoveLast()
       FindReverse(proCriteriaList)
 
     Catch ex As Exception
@@ -526,6 +550,7 @@ Friend Class NetRecordset
 
       End If
 
+      MoveNext()
       FindForward(proCriteriaList)
 
     Catch ex As Exception
@@ -547,6 +572,7 @@ Friend Class NetRecordset
 
       End If
 
+      MovePrevious()
       FindReverse(proCriteriaList)
 
     Catch ex As Exception
@@ -595,11 +621,11 @@ Friend Class NetRecordset
 
         ' ReDim takes upper bounds, so 3 fields and 2 rows give result(3, 2). Indexes (0..2, 0..1)
         ' are filled and the last index in each dimension stays Nothing.
-        ReDim result(_Fields.Count, rowCount)
+        ReDim result(CType(allRows(0), Object()).Length - 1, rowCount)
         cols = 0
 
         For Each oneRow In allRows
-          For i = 0 To (Me._Fields.Count - 1)
+          For i = 0 To (oneRow.Length - 2)
             result(i, cols) = oneRow(i)
           Next i
 
@@ -621,11 +647,11 @@ Friend Class NetRecordset
     Dim curRowVals As Object()
     Try
 
-      ' Count + 1 slots are allocated. Item is called with positions 1 to Count, stored from index
-      ' 0, and the last slot stays Nothing.
+      ' Count + 1 slots are allocated. Item is called with its zero-based positions 0 to Count - 1,
+      ' stored from index 0, and the last slot stays Nothing.
       ReDim curRowVals(_Fields.Count)
       For i = 1 To _Fields.Count
-        curRowVals(i - 1) = _Fields.Item(CType(i, Object)).Value
+        curRowVals(i - 1) = _Fields.Item(CType(i - 1, Object)).Value
       Next
 
       Return curRowVals
@@ -722,12 +748,12 @@ Friend Class NetRecordset
       If dt.Rows.Count > 0 Then
         _BOF = False
         _EOF = False
-        ' A negative absolute row counts from the end, so with 10 rows, -1 gives position 9.
+        ' A negative absolute row counts from the end, so with 10 rows, -1 gives position 10.
         If pviRow > 0 Then
           _CurrentRecord = pviRow
 
         Else
-          _CurrentRecord = RecordCount + pviRow
+          _CurrentRecord = RecordCount + pviRow + 1
         End If
 
         _AbsolutePosition = _CurrentRecord
@@ -872,6 +898,9 @@ Friend Class NetRecordset
       ' row's values.
       _Fields = New NetFields
       If dt.Rows.Count > 0 Then
+        If _BOF Then
+          _CurrentRecord = 0
+        End If
         _BOF = False
         _EOF = False
         _CurrentRecord += 1
@@ -908,6 +937,9 @@ Friend Class NetRecordset
 
       _Fields = New NetFields
       If dt.Rows.Count > 0 Then
+        If _EOF Then
+          _CurrentRecord = RecordCount + 1
+        End If
         _BOF = False
         _EOF = False
         _CurrentRecord -= 1
@@ -1063,25 +1095,20 @@ Friend Class NetRecordset
         End If
       Next liCount
 
-      ' Only "<=" and ">=" search. "<", "=" and ">" return without moving and leave NoMatch
-      ' unchanged. The operator is trimmed for this test but passed untrimmed to each Criteria.
+      ' "=" searches from the first row. The operator is trimmed for this test but passed
+      ' untrimmed to each Criteria.
       Select Case pvsComparison.Trim
         'The current index is not needful to the comparison. Ignore it.
-        Case "<"
-          Exit Sub
-
-        Case "<="
+        Case "<", "<="
           FindReverse(proCriteriaList)
 
         Case "="
-          Exit Sub
+          MoveFirst()
+          FindForward(proCriteriaList)
 
-        Case ">"
-          Exit Sub
-
-        Case ">="
-          ' The search runs forward from the current row, not from the first row. "<=" runs
-          ' backward from the current row.
+        Case ">", ">="
+          ' The search runs forward from the current row, not from the first row. "<" and "<="
+          ' run backward from the current row.
           FindForward(proCriteriaList)
 
         Case Else
@@ -1182,7 +1209,9 @@ Friend Class NetRecordset
           params(i) = proParamList.Item(i).ToString
           proObjects(i) = proValueList.Item(i)
         Next
-        _Connection.Provider.ExecuteWP(updCmd, params, proObjects)
+        If proParamList.Count > 0 Then
+          _Connection.Provider.ExecuteWP(updCmd, params, proObjects)
+        End If
 
       ElseIf EditMode = EditModeEnum.dbEditAdd Then
         _LastModified = _CurrentRecord.ToString
