@@ -69,13 +69,13 @@ Namespace DBM.Net
     ''' </summary>
     Public Sub Append(ByVal pvoRelation As dalnoNex.IDAO.IRelation) Implements dalnoNex.IDAO.IRelations.Append
         Try
-            ' Handlers are attached before the add, so every relation held here forwards its field
+            _Append(pvoRelation)
+
+            ' Handlers are attached after the add, so every relation held here forwards its field
             ' events.
             AddHandler CType(pvoRelation, NetRelation).Relation_Field_Append, AddressOf ehRelationFieldAppend
             AddHandler CType(pvoRelation, NetRelation).Relation_Field_Delete, AddressOf ehRelationFieldDelete
             AddHandler CType(pvoRelation, NetRelation).Relation_Field_Rename, AddressOf ehRelationFieldRename
-
-            _Append(pvoRelation)
 
             RaiseEvent Relation_Append(pvoRelation)
             System.Windows.Forms.Application.DoEvents()
@@ -141,7 +141,7 @@ Namespace DBM.Net
     Public Function Exists(ByVal pvsName As String) As Boolean Implements dalnoNex.IDAO.IRelations.Exists
         Try
             For Each loRelation As NetRelation In _Items
-                If loRelation.Name = pvsName Then
+                If String.Equals(loRelation.Name, pvsName, StringComparison.OrdinalIgnoreCase) Then
                     Return True
                 End If
             Next
