@@ -255,6 +255,22 @@ Public Class IDAOTests
     End Sub
 
     <Test>
+    Public Sub NetCollectionsFollowRenamesAndIgnoreCase()
+        Dim tds As New DBM.Net.NetTableDefs
+        Dim td As New DBM.Net.NetTableDef("Holes")
+        tds.Append(td)
+        td.Name = "Bores"
+        tds.Delete("Bores")
+        Assert.AreEqual(0, tds.Count)
+        Dim rels As New DBM.Net.NetRelations
+        rels.Append(New DBM.Net.NetRelation("HoleSamples"))
+        Assert.IsTrue(rels.Exists("HOLESAMPLES"))
+        Dim props As New DBM.Net.NetProperties
+        props.Append(New DBM.Net.NetProperty("gINTProjectName", C.DataTypeEnum.dbText, "North"))
+        Assert.IsTrue(props.Exists("GINTPROJECTNAME"))
+    End Sub
+
+    <Test>
     Public Sub ErrorsComeBackNamingTheMember()
         Dim rs As IRecordset = Open().OpenRecordset("Holes")
         rs.MoveLast()

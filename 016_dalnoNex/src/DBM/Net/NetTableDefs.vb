@@ -23,6 +23,11 @@ Namespace DBM.Net
         ''' </summary>
         Private Sub ehTableRename(ByVal pvsOldTableName As String, ByVal pvsNewTableName As String)
             Try
+                If UCase(pvsOldTableName) <> UCase(pvsNewTableName) Then
+                    Dim oTableDef As Object = _Items.Item(pvsOldTableName)
+                    _Items.Add(oTableDef, pvsNewTableName, pvsOldTableName)
+                    _Items.Remove(pvsOldTableName)
+                End If
                 RaiseEvent Table_Rename(pvsOldTableName, pvsNewTableName)
                 ' DoEvents processes pending window messages before returning, so the user
                 ' interface repaints after each change. It can also run other queued event
@@ -157,6 +162,9 @@ Namespace DBM.Net
 
         Public Sub Append(ByVal proTableDef As dalnoNex.IDAO.ITabledef) Implements dalnoNex.IDAO.ITabledefs.Append
             Try
+                ' The table is stored before Table_Append is raised, so listeners can already look
+                ' it up or count it when they are notified.
+                Me._Append(proTableDef)
                 ' Every table must be a NetTableDef. Any other ITabledef fails this cast and the
                 ' error is rethrown from Append.
                 AddHandler CType(proTableDef, NetTableDef).Table_Field_Append, AddressOf ehTableFieldAppend
@@ -172,13 +180,10 @@ Namespace DBM.Net
                 AddHandler CType(proTableDef, NetTableDef).Table_Index_Field_Append, AddressOf ehTableIndexFieldAppend
                 AddHandler CType(proTableDef, NetTableDef).Table_Index_Field_Delete, AddressOf ehTableIndexFieldDelete
                 AddHandler CType(proTableDef, NetTableDef).Table_Index_Field_Rename, AddressOf ehTableIndexFieldRename
-                ' Table renames are also forwarded. The collection key stays the name the table
-                ' had when it was appended.
+                ' Table renames are also forwarded. The collection key follows the table's new
+                ' name.
                 AddHandler CType(proTableDef, NetTableDef).Table_Rename, AddressOf ehTableRename
 
-                ' The table is stored before Table_Append is raised, so listeners can already look
-                ' it up or count it when they are notified.
-                Me._Append(proTableDef)
                 ' The event is raised with the same object that was appended, cast to NetTableDef.
                 RaiseEvent Table_Append(CType(proTableDef, NetTableDef))
                 Application.DoEvents()    ' Added to insure RAPID re-draws
@@ -279,8 +284,7 @@ Namespace DBM.Net
         Default Public ReadOnly Property Item(ByVal pvoIndex As Object) As dalnoNex.IDAO.ITabledef Implements dalnoNex.IDAO.ITabledefs.Item
             Get
                 Try
-                    ' A string is used as the collection key, the table name given when the table
-                    ' was appended.
+                    ' A string is used as the collection key, the table's current name.
                     If TypeOf pvoIndex Is String Then
                         Return _Items(CStr(pvoIndex))
                     ElseIf TypeOf pvoIndex Is Short Or TypeOf pvoIndex Is Integer Then
