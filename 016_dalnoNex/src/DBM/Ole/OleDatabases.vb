@@ -98,8 +98,14 @@ Friend Class OleDatabases
     Public ReadOnly Property Item(ByVal pvsIndex As String) As IDatabase
         Get
             Dim vsCallerName As String
+            Dim vpEntry As OleDatabase
 
             Try
+                For Each vpEntry In _Items
+                    If vpEntry.Name = pvsIndex Then
+                        Return CType(vpEntry, IDatabase)
+                    End If
+                Next
                 Return CType(_Items.Item(pvsIndex), IDatabase)
             Catch vpException As Exception
                 vsCallerName = System.Reflection.MethodInfo.GetCurrentMethod.Name
