@@ -211,6 +211,13 @@ Public Class IDAOTests
         StringAssert.Contains("Unrecognized Operand (<>)", Assert.Throws(Of Exception)(Function() New Criteria("Qty", "<>", 1).IsTrue(1)).Message)
     End Sub
 
+    <Test>
+    Public Sub OleCollectionsFindByName()
+        Dim f As New DBM.Ole.OleField("Name", C.DataTypeEnum.dbText, 10)
+        f.Value = Nothing
+        Assert.AreEqual("", f.Value)
+    End Sub
+
     ' Answers the RAL provider's calls for NetRecordset: names in brackets, table "Holes", and the
     ' commands ExecuteWP is given are kept.
     Private Class ProviderRecorder

@@ -313,7 +313,7 @@ Friend Class OleField
 
     Public Property DefaultValue() As String Implements IDAO.IField.DefaultValue
         Get
-            Return _DefaultValue.ToString
+            Return Convert.ToString(_DefaultValue)
         End Get
         Set(ByVal Value As String)
             _DefaultValue = Value
@@ -457,9 +457,8 @@ Friend Class OleField
 
     Public Property Value() As Object Implements IDAO.IField.Value
         Get
-            ' Always returns text. The stored value must not be Nothing, since ToString is called
-            ' on it.
-            Return _Value.ToString
+            ' Always returns text. A stored value of Nothing is returned as an empty string.
+            Return Convert.ToString(_Value)
         End Get
         Set(ByVal Value As Object)
             _Value = Value
