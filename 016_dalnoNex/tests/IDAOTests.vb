@@ -213,6 +213,12 @@ Public Class IDAOTests
 
     <Test>
     Public Sub OleCollectionsFindByName()
+        Dim indexes As New DBM.Ole.OleIndexes
+        indexes.Append(New DBM.Ole.OleIndex("ByName"))
+        Assert.AreEqual("ByName", indexes.Item("ByName").Name)
+        Assert.IsTrue(indexes.Exists("byname"))
+        indexes.Delete("ByName")
+        Assert.AreEqual(0, indexes.Count)
         Dim f As New DBM.Ole.OleField("Name", C.DataTypeEnum.dbText, 10)
         f.Value = Nothing
         Assert.AreEqual("", f.Value)

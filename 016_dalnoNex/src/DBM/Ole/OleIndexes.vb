@@ -25,7 +25,7 @@ Friend Class OleIndexes
         Try
             ' Any IIndex is accepted here, but Exists and the enumerator cast items to OleIndex.
             ' An item of another type makes those fail.
-            mcolItems.Add(pvoIndex)
+            mcolItems.Add(pvoIndex, pvoIndex.Name)
         Catch oError As Exception
             Throw New Exception("Error in " & Reflection.MethodBase.GetCurrentMethod.Name & " : " & oError.Message)
         End Try
@@ -54,7 +54,7 @@ Friend Class OleIndexes
             ' A missing name returns False without raising. Every item must be an OleIndex to fit
             ' the loop variable.
             For Each loIndex In mcolItems
-                If loIndex.Name = pvsIndexName Then Return True
+                If String.Equals(loIndex.Name, pvsIndexName, StringComparison.OrdinalIgnoreCase) Then Return True
             Next loIndex
         Catch oError As Exception
             Throw New Exception("Error in " & Reflection.MethodBase.GetCurrentMethod.Name & " : " & oError.Message)
