@@ -39,9 +39,9 @@ Namespace DBM.Ole
             Try
                 Me.Name = pvsName
                 Me.Type = pveType
-                ' Value is always stored as its string form. Nothing has no ToString, so a missing
-                ' value throws "Error in OleProperty.New(): ...".
-                Me.Value = pvoValue.ToString
+                ' Value is always stored as its string form. A missing value leaves Value as an
+                ' empty string.
+                If pvoValue IsNot Nothing Then Me.Value = pvoValue.ToString
                 ' pvbDDL is what Inherited reports.
                 Me._Inherited = pvbDDL
             Catch ex As Exception
