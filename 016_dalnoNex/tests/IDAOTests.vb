@@ -267,6 +267,102 @@ Public Class IDAOTests
         Assert.AreEqual("INSERT INTO [Holes] ( [Name],[Depth]) VALUES ( @param1,@param2 ) BH-8,2.5", recorder.Commands(1))
     End Sub
 
+    ' Answers the RAL provider's calls as a server cursor over four holes would: FETCH FIRST, LAST,
+    ' NEXT, PRIOR, ABSOLUTE n and RELATIVE n move over the rows (0 is before the first, 5 after the
+    ' last) and return the row reached, or none; the commands ExecuteWP is given are kept.
+    Private Class CursorFake
+        Inherits Runtime.Remoting.Proxies.RealProxy
+        Public Commands As New List(Of String)
+        Private _Rows As New Data.DataTable
+        Private _At As Integer
+        Public Sub New()
+            MyBase.New(GetType(IDAL.IRALProvider))
+            _Rows.Columns.Add("HoleID", GetType(Integer))
+            _Rows.Columns.Add("Name", GetType(String))
+            _Rows.Columns.Add("Depth", GetType(Double))
+            _Rows.Rows.Add(1, "BH-3", 12.5)
+            _Rows.Rows.Add(2, "BH-1", 8.0)
+            _Rows.Rows.Add(3, "BH-2", 20.0)
+            _Rows.Rows.Add(4, "BH 4", 20.0)
+        End Sub
+        Public Overrides Function Invoke(ByVal msg As Runtime.Remoting.Messaging.IMessage) As Runtime.Remoting.Messaging.IMessage
+            Dim c As Runtime.Remoting.Messaging.IMethodCallMessage = CType(msg, Runtime.Remoting.Messaging.IMethodCallMessage)
+            Dim result As Object = Nothing
+            Select Case c.MethodName
+                Case "ToSqlName" : result = "[" & c.Args(0).ToString & "]"
+                Case "get_TableName" : result = "Holes"
+                Case "get_RecordCount" : result = _Rows.Rows.Count
+                Case "CursorOpen" : result = True
+                Case "ExecuteWP" : Commands.Add(c.Args(0).ToString)
+                Case "ExecuteFetch"
+                    Dim w() As String = c.Args(0).ToString.Split(" "c)
+                    Select Case w(1)
+                        Case "FIRST" : _At = 1
+                        Case "LAST" : _At = _Rows.Rows.Count
+                        Case "NEXT" : _At += 1
+                        Case "PRIOR" : _At -= 1
+                        Case "ABSOLUTE" : _At = If(CInt(w(2)) < 0, _Rows.Rows.Count + 1 + CInt(w(2)), CInt(w(2)))
+                        Case "RELATIVE" : _At += CInt(w(2))
+                    End Select
+                    _At = Math.Max(0, Math.Min(_Rows.Rows.Count + 1, _At))
+                    Dim dt As Data.DataTable = _Rows.Clone()
+                    If _At >= 1 AndAlso _At <= _Rows.Rows.Count Then dt.ImportRow(_Rows.Rows(_At - 1))
+                    result = dt
+            End Select
+            Return New Runtime.Remoting.Messaging.ReturnMessage(result, c.Args, c.ArgCount, c.LogicalCallContext, c)
+        End Function
+    End Class
+
+    ' The Net and Ole recordsets over a server cursor give what the Jet recordset gives for the same
+    ' calls.
+    <Test>
+    Public Sub NetAndOleRecordsetsFindAndMoveLikeJet()
+        For Each ole As Boolean In {False, True}
+            Dim fake As New CursorFake
+            Dim connection As New RAL.CRALConnection
+            connection.Provider = CType(fake.GetTransparentProxy(), IDAL.IRALProvider)
+            Dim rs As IRecordset
+            If ole Then
+                rs = New DBM.Ole.OleRecordset(connection, "SELECT * FROM Holes", C.RecordsetTypeEnum.dbOpenDynaset, C.RecordsetOptionEnum.dbNotSet)
+            Else
+                rs = New DBM.Net.NetRecordset(connection, "SELECT * FROM Holes", C.RecordsetTypeEnum.dbOpenDynaset, C.RecordsetOptionEnum.dbNotSet)
+            End If
+            Dim back As String = If(ole, "Ole: ", "Net: ")
+            rs.FindFirst("Depth = 20")
+            Assert.AreEqual("BH-2", rs.Fields("Name").Value, back & "FindFirst")
+            rs.FindNext("Depth = 20")
+            Assert.AreEqual("BH 4", rs.Fields("Name").Value, back & "FindNext")
+            rs.FindPrevious("Depth = 20")
+            Assert.AreEqual("BH-2", rs.Fields("Name").Value, back & "FindPrevious")
+            rs.FindNext("Name = BH-1")
+            Assert.IsTrue(rs.NoMatch, back & "FindNext past the end")
+            Assert.Throws(Of Exception)(Sub() rs.FindFirst("Nope = 1"))
+            Assert.Throws(Of Exception)(Sub() rs.FindFirst("Nope = 1"), back & "FindFirst on a bad criteria string again")
+            rs.FindLast("Name = BH 4")
+            Assert.AreEqual(4, rs.AbsolutePosition, back & "FindLast on a value with a space")
+            rs.MoveFirst()
+            rs.AbsolutePosition = -1
+            Assert.AreEqual(4, rs.AbsolutePosition, back & "AbsolutePosition -1")
+            rs.MoveNext()
+            rs.MovePrevious()
+            Assert.AreEqual(4, rs.AbsolutePosition, back & "MovePrevious from EOF")
+            rs.MoveFirst()
+            rs.MovePrevious()
+            rs.MoveNext()
+            Assert.AreEqual(1, rs.AbsolutePosition, back & "MoveNext from BOF")
+            rs.AddNew()
+            rs.CancelUpdate()
+            Assert.AreEqual("BH-3", rs.Fields("Name").Value, back & "CancelUpdate")
+            rs.MoveNext()
+            rs.Edit()
+            rs.Update()
+            Assert.AreEqual(0, fake.Commands.Count, back & "Update without a change")
+            Dim rows As Object(,) = If(ole, CType(rs, DBM.Ole.OleRecordset).GetRows(9), CType(rs, DBM.Net.NetRecordset).GetRows(9))
+            Assert.AreEqual("BH-1", rows(1, 0), back & "GetRows")
+            Assert.AreEqual("BH 4", rows(1, 2), back & "GetRows")
+        Next
+    End Sub
+
     <Test>
     Public Sub NetCollectionsFollowRenamesAndIgnoreCase()
         Dim tds As New DBM.Net.NetTableDefs

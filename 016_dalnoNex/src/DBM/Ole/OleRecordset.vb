@@ -182,8 +182,12 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
 
     Public Sub CancelUpdate() Implements IRecordset.CancelUpdate
         Try
-            ' Only the mode is reset. Values set by AddNew or by editing stay in Fields until the
-            ' next fetch replaces them.
+            ' After AddNew the position is stepped back and the row the cursor is on is fetched
+            ' again. Values set by editing stay in Fields until the next fetch replaces them.
+            If _EditMode = EditModeEnum.dbEditAdd Then
+                _CurrentRecord = _CurrentRecord - 1
+                If _Fields.Count > 0 Then Move(0)
+            End If
             _EditMode = EditModeEnum.dbEditNone
         Catch ex As Exception
             Throw New Exception("Error in " & MethodBase.GetCurrentMethod.Name & " : " & ex.Message)
@@ -270,6 +274,8 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
 
         Dim lvoCriteria As New ArrayList
         Try
+            MoveFirst()
+
             ' The same criteria string reuses the parsed list cached by BuildCriteria. Any other
             ' string is parsed again and replaces the cache.
             If pvsCriteria = _CriteriaString Then
@@ -279,7 +285,6 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
             End If
 
             ' FindForward tests the row it starts on, so the first record itself can be the match.
-            MoveFirst()
             FindForward(lvoCriteria)
 
         Catch ex As Exception
@@ -289,8 +294,8 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
 
     ''' <summary>
     ''' Parses "column op value" clauses joined by " AND " (upper case, with single spaces around
-    ''' it). Each clause is split on single spaces. The value therefore cannot contain a space, a
-    ''' clause with fewer than three tokens throws, and tokens after the third are ignored.
+    ''' it). Each clause is split on its first two single spaces. The value therefore keeps its
+    ''' spaces, and a clause with fewer than three tokens throws.
     ''' </summary>
     Private Function BuildCriteria(ByVal pvsCriteria As String) As ArrayList
         Dim lvoCriteria As New ArrayList
@@ -300,10 +305,6 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
 
             Dim lvasSeparators(0) As String
             lvasSeparators(0) = " AND "
-
-            ' cache criteria string
-
-            _CriteriaString = pvsCriteria
 
             ' break pvsCriteria into separate clauses (separated by " AND ")
             ' POT1:_Project_ID = 1
@@ -317,7 +318,7 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
             For Each lvsCriteria As String In lvaCriteriaDetail
                 ' split each AND clause.
                 ' POT1:_Project_ID = 1
-                lvas = lvsCriteria.Split(" "c)
+                lvas = lvsCriteria.Split(New Char() {" "c}, 3)
                 ' The column name must exist in the current Fields. These are only filled after a
                 ' successful fetch, so parsing before any move fails.
                 lvsCriteriaColumn = lvas(0)
@@ -336,8 +337,9 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
                 lvoCriteria.Add(lvoCriterion)
             Next
 
-            ' cache parsed criteria
+            ' cache parsed criteria and its string
             _Criteria = lvoCriteria
+            _CriteriaString = pvsCriteria
             Return lvoCriteria
 
         Catch ex As Exception
@@ -362,6 +364,11 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
             ' assume column match
             liColumnFound = True
 
+            If _EOF Then
+                _NoMatch = True
+                Exit Sub
+            End If
+
             ' test all the criteria against the current record
             For liCriteria = 0 To liStopCriteria - 1
                 loCriteria = proCriteria(liCriteria)
@@ -380,7 +387,7 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
             MoveNext()
 
             ' loop until we find match of EOF
-            Do
+            Do Until _EOF
                 liColumnFound = True
                 For liCriteria = 0 To liStopCriteria - 1
                     loCriteria = proCriteria(liCriteria)
@@ -397,7 +404,7 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
 
                 ' no
                 MoveNext()
-            Loop Until _EOF
+            Loop
 
             ' not found
             _NoMatch = True
@@ -407,8 +414,8 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
     End Sub
 
     ''' <summary>
-    ''' Mirror of FindForward going backwards. Here the loop tests BOF before each pass, whereas the
-    ''' forward loop tests EOF only after it.
+    ''' Mirror of FindForward going backwards. Here the loop tests BOF before each pass, as the
+    ''' forward loop tests EOF.
     ''' </summary>
     Private Sub FindReverse(ByRef proCriteria As ArrayList)
         Try
@@ -420,6 +427,11 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
 
             ' assume column match
             liColumnFound = True
+
+            If _BOF Then
+                _NoMatch = True
+                Exit Sub
+            End If
 
             ' test all the criteria against the current record
             For liCriteria = 0 To liStopCriteria - 1
@@ -467,6 +479,9 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
     Public Sub FindLast(ByVal pvsCriteria As String) Implements IRecordset.FindLast
         Dim lvoCriteria As New ArrayList
         Try
+            ' Search starts from the last row and moves toward the beginning.
+            MoveLast()
+
             If pvsCriteria = _CriteriaString Then
                 'use cached criteria
                 lvoCriteria = _Criteria
@@ -474,8 +489,6 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
                 lvoCriteria = BuildCriteria(pvsCriteria)
             End If
 
-            ' Search starts from the last row and moves toward the beginning.
-            MoveLast()
             FindReverse(lvoCriteria)
         Catch ex As Exception
             Throw New Exception("Error in " & MethodBase.GetCurrentMethod.Name & " : " & ex.Message)
@@ -491,8 +504,8 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
             Else
                 lvoCriteria = BuildCriteria(pvsCriteria)
             End If
-            ' No move happens before the test. A FindNext while the current row already matches
-            ' leaves the cursor where it is.
+            ' The search starts on the row after the current one.
+            MoveNext()
             FindForward(lvoCriteria)
         Catch ex As Exception
             Throw New Exception("Error in " & MethodBase.GetCurrentMethod.Name & " : " & ex.Message)
@@ -509,7 +522,8 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
                 lvoCriteria = BuildCriteria(pvsCriteria)
             End If
 
-            ' As with FindNext, the current row is tested before stepping back.
+            ' As with FindNext, the search starts on the row before the current one.
+            MovePrevious()
             FindReverse(lvoCriteria)
         Catch ex As Exception
             Throw New Exception("Error in " & MethodBase.GetCurrentMethod.Name & " : " & ex.Message)
@@ -541,6 +555,7 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
 
                 lvoArray = FieldsToArray()
                 lvcArrays.Add(lvoArray)
+                Dim lviFieldCount As Integer = _Fields.Count
 
                 lviFullTableColumn = 1
                 If pviNumRows > 1 Then
@@ -557,10 +572,10 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
 
                 ' ReDim takes upper bounds, so the bounds are the field count and the row count.
                 ' The final index in each dimension stays Nothing.
-                ReDim lvaFullTable(_Fields.Count, lviFullTableColumn)
+                ReDim lvaFullTable(lviFieldCount, lviFullTableColumn)
                 lviFullTableRow = 0
                 For Each lvoArray In lvcArrays
-                    For lviField = 0 To _Fields.Count - 1
+                    For lviField = 0 To lviFieldCount - 1
                         lvaFullTable(lviField, lviFullTableRow) = lvoArray(lviField)
                     Next
                     lviFullTableRow += 1
@@ -581,9 +596,8 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
             ' ReDim with _Fields.Count leaves the last slot of the array unused.
             ReDim lvaRecord(_Fields.Count)
 
-            ' the 0 column is used as the row number.  It is not an actual column.
             For liColumn = 1 To _Fields.Count
-                lvaRecord(liColumn - 1) = _Fields.Item(liColumn).Value
+                lvaRecord(liColumn - 1) = _Fields.Item(liColumn - 1).Value
             Next
 
             Return lvaRecord
@@ -662,7 +676,7 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
 
     ''' <summary>
     ''' FETCH ABSOLUTE to a row number. A negative number counts from the end on the server, and the
-    ''' local position becomes RecordCount + pviRow, so 10 rows and -2 give 8.
+    ''' local position becomes RecordCount + pviRow + 1, so 10 rows and -2 give 9.
     ''' </summary>
     Friend Sub MoveTo(ByVal pviRow As Integer)
         Try
@@ -681,11 +695,11 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
                 _BOF = False
                 _EOF = False
 
-                ' Zero falls into the negative branch and yields RecordCount.
+                ' Zero falls into the negative branch and yields RecordCount + 1.
                 If pviRow > 0 Then
                     _CurrentRecord = pviRow
                 Else
-                    _CurrentRecord = RecordCount + pviRow
+                    _CurrentRecord = RecordCount + pviRow + 1
                 End If
                 _AbsolutePosition = _CurrentRecord
 
@@ -800,6 +814,9 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
             _Fields = New OleFields()
 
             If lvoFetchData.Rows.Count > 0 Then
+                If _BOF Then
+                    _CurrentRecord = 0
+                End If
                 _BOF = False
                 _EOF = False
 
@@ -835,10 +852,13 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
             _Fields = New OleFields()
 
             If lvoFetchData.Rows.Count > 0 Then
+                If _EOF Then
+                    _CurrentRecord = RecordCount
+                Else
+                    _CurrentRecord = _CurrentRecord - 1
+                End If
                 _BOF = False
                 _EOF = False
-
-                _CurrentRecord = _CurrentRecord - 1
                 _AbsolutePosition = _CurrentRecord
 
                 For liColumn = 0 To lvoFetchData.Columns.Count - 1
@@ -965,17 +985,18 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
             Next
 
 
-            ' The search runs from the current row, not from the first or last one. Operators
+            ' "=" searches from the first row, the others from the current row. Operators
             ' other than the five listed throw after trimming, but the untrimmed string is what
             ' goes into each criterion.
             Select Case pvsComparison.Trim
-                Case "<"
-                Case "<="
+                Case "<", "<="
                     FindReverse(lvoCriteria)
                     Exit Select
                 Case "="
-                Case ">"
-                Case ">="
+                    MoveFirst()
+                    FindForward(lvoCriteria)
+                    Exit Select
+                Case ">", ">="
                     FindForward(lvoCriteria)
                     Exit Select
                 Case Else
@@ -1071,7 +1092,9 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
                     lvaoValues(lviColumn) = loValues(lviColumn)
                 Next
 
-                _Connection.Provider.ExecuteWP(lvsSqlStatement, lvasParameters, lvaoValues)
+                If Not lvbFirstField Then
+                    _Connection.Provider.ExecuteWP(lvsSqlStatement, lvasParameters, lvaoValues)
+                End If
 
             ElseIf EditMode = EditModeEnum.dbEditAdd Then           ' INSERT SQL CLIENT DATA WHEN ADDING A NEW RECORD
                 _LastModified = _CurrentRecord.ToString
