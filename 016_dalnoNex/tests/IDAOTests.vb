@@ -330,6 +330,7 @@ Public Class IDAOTests
             Dim back As String = If(ole, "Ole: ", "Net: ")
             rs.FindFirst("Depth = 20")
             Assert.AreEqual("BH-2", rs.Fields("Name").Value, back & "FindFirst")
+            Assert.AreEqual(C.DataTypeEnum.dbLong, rs.Fields("HoleID").Type, back & "type of an int column")
             rs.FindNext("Depth = 20")
             Assert.AreEqual("BH 4", rs.Fields("Name").Value, back & "FindNext")
             rs.FindPrevious("Depth = 20")

@@ -16,7 +16,7 @@ Friend Class OleSql
                 Case Is = OleDb.OleDbType.SmallInt
                     Return 3
                 Case Is = OleDb.OleDbType.Integer
-                    Return 16
+                    Return 4
                 Case Is = OleDb.OleDbType.Single
                     Return 6
                 Case Is = OleDb.OleDbType.Double
@@ -52,7 +52,7 @@ Friend Class OleSql
                     Return 1
 
                 Case pvoType Is GetType(System.Byte)
-                    Return 11
+                    Return 2
 
                 Case pvoType Is GetType(System.Char)
                     Return 18
@@ -70,7 +70,7 @@ Friend Class OleSql
                     Return 3
 
                 Case pvoType Is GetType(System.Int32)
-                    Return 3
+                    Return 4
 
                 Case pvoType Is GetType(System.Int64)
                     Return 16
@@ -206,8 +206,6 @@ Friend Class OleSql
 
                             hoField.OrdinalPosition = CInt(oDataRow.ItemArray(8))
 
-                            hoTable.Fields.Append(hoField)
-
                         End If
 
                     Else
@@ -243,9 +241,6 @@ Friend Class OleSql
                         End If
 
                         hoField.OrdinalPosition = CInt(oDataRow.ItemArray(8))
-
-                        'if it can fit the first column
-                        hoTable.Fields.Append(hoField)
 
                     End If
 
