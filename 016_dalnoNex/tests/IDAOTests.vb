@@ -219,6 +219,9 @@ Public Class IDAOTests
         Assert.IsTrue(indexes.Exists("byname"))
         indexes.Delete("ByName")
         Assert.AreEqual(0, indexes.Count)
+        Dim td As New DBM.Ole.OleTableDef("Holes")
+        td.Properties.Append(New DBM.Ole.OleProperty("Remark"))
+        Assert.AreEqual("", td.Properties.Item("Remark").Value)
         Dim f As New DBM.Ole.OleField("Name", C.DataTypeEnum.dbText, 10)
         f.Value = Nothing
         Assert.AreEqual("", f.Value)

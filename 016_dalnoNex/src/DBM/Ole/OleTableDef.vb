@@ -195,7 +195,7 @@ Namespace DBM.Ole
             Set(ByVal Value As dalnoNex.IDAO.IProperties)
                 _Properties = Value
             End Set
-        End Property : Private _Properties As OleProperties
+        End Property : Private _Properties As New OleProperties
 
 
         ''' <summary>
