@@ -213,6 +213,9 @@ Public Class IDAOTests
 
     <Test>
     Public Sub OleCollectionsFindByName()
+        Dim tables As New DBM.Ole.OleTableDefs
+        tables.Append(New DBM.Ole.OleTableDef("Holes"))
+        Assert.IsTrue(tables.Exists("HOLES"))
         Dim indexes As New DBM.Ole.OleIndexes
         indexes.Append(New DBM.Ole.OleIndex("ByName"))
         Assert.AreEqual("ByName", indexes.Item("ByName").Name)

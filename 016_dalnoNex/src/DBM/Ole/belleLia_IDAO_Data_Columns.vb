@@ -81,7 +81,7 @@ Namespace DBM.Ole
                 ' Scans every item rather than probing the key, so a missing name returns False
                 ' instead of raising.
                 For Each lo_TableDef As OleTableDef In Me._Items
-                    If lo_TableDef.Name = pvsName Then
+                    If String.Equals(lo_TableDef.Name, pvsName, StringComparison.OrdinalIgnoreCase) Then
                         Return True
                     End If
                 Next
