@@ -202,12 +202,16 @@ Public Class IDAOTests
     End Sub
 
     <Test>
-    Public Sub CriteriaCompareAsText()
+    Public Sub CriteriaCompareNumbersAndDatesByValue()
         Assert.IsTrue(New Criteria("Qty", "<", 10).IsTrue(9))
         Assert.IsFalse(New Criteria("Qty", ">", 10).Item(9))
+        Assert.IsFalse(New Criteria("Qty", ">", "10", C.DataTypeEnum.dbLong).CompareFieldValue("9"))
+        Assert.IsTrue(New Criteria("Depth", "=", "12.50", C.DataTypeEnum.dbDouble).Item(12.5))
+        Assert.IsFalse(New Criteria("Qty", ">=", "10").Item(9))
+        Assert.IsFalse(New Criteria("Drilled", "<", "2024-01-02", C.DataTypeEnum.dbDate).Item(#1/10/2024#))
         Assert.IsTrue(New Criteria("Name", "=", "BH-1").CompareFieldValue("BH-1"))
-        Assert.IsTrue(New Criteria("Name", ">=", "b").IsTrue("a"))
-        Assert.IsTrue(New Criteria("Name", "<=", "a").Item("b"))
+        Assert.IsTrue(New Criteria("Name", ">=", "a").IsTrue("b"))
+        Assert.IsTrue(New Criteria("Name", "<=", "b").Item("a"))
         StringAssert.Contains("Unrecognized Operand (<>)", Assert.Throws(Of Exception)(Function() New Criteria("Qty", "<>", 1).IsTrue(1)).Message)
     End Sub
 
@@ -334,6 +338,8 @@ Public Class IDAOTests
                 rs = New DBM.Net.NetRecordset(connection, "SELECT * FROM Holes", C.RecordsetTypeEnum.dbOpenDynaset, C.RecordsetOptionEnum.dbNotSet)
             End If
             Dim back As String = If(ole, "Ole: ", "Net: ")
+            rs.FindFirst("Depth > 15")
+            Assert.AreEqual("BH-2", rs.Fields("Name").Value, back & "FindFirst by a number")
             rs.FindFirst("Depth = 20")
             Assert.AreEqual("BH-2", rs.Fields("Name").Value, back & "FindFirst")
             Assert.AreEqual(C.DataTypeEnum.dbLong, rs.Fields("HoleID").Type, back & "type of an int column")

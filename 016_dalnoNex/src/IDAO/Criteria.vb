@@ -48,39 +48,39 @@ Namespace IDAO
             End Set
         End Property
         ''' <summary>
-        ''' Both sides are compared as strings from ToString, so ordering is textual. With
-        ''' ColumnValue 10 and pvoValue 9, "&lt;" is True because "10" sorts before "9". A Nothing
-        ''' on either side throws on ToString. ColumnType plays no part in the test.
+        ''' Numeric and date columns are compared by value, other values as strings from ToString.
+        ''' The column's kind is ColumnType or, where none is given, the side that is not text. A
+        ''' Nothing on either side throws on ToString.
         ''' </summary>
         ReadOnly Property IsTrue(ByVal pvoValue As Object) As Boolean
             Get
                 Select Case Me.Operand
                     Case "="
-                        If Me.ColumnValue.ToString = pvoValue.ToString Then
+                        If CompareValues(pvoValue) = 0 Then
                             IsTrue = True
                         Else
                             IsTrue = False
                         End If
                     Case "<"
-                        If Me.ColumnValue.ToString < pvoValue.ToString Then
+                        If CompareValues(pvoValue) < 0 Then
                             IsTrue = True
                         Else
                             IsTrue = False
                         End If
                     Case ">"
-                        If Me.ColumnValue.ToString > pvoValue.ToString Then
+                        If CompareValues(pvoValue) > 0 Then
                             IsTrue = True
                         Else
                             IsTrue = False
                         End If
                     Case "<="
-                        If Me.ColumnValue.ToString <= pvoValue.ToString Then
+                        If CompareValues(pvoValue) <= 0 Then
                             IsTrue = True
                         Else
                             IsTrue = False
                         End If
                     Case ">="
-                        If Me.ColumnValue.ToString >= pvoValue.ToString Then
+                        If CompareValues(pvoValue) >= 0 Then
                             IsTrue = True
                         Else
                             IsTrue = False
@@ -108,6 +108,37 @@ Namespace IDAO
         ''' </summary>
         Function CompareFieldValue(ByVal pvoValue As Object) As Boolean
             Return IsTrue(pvoValue)
+        End Function
+
+        ''' <summary>
+        ''' Orders pvoValue, the row's value, against ColumnValue: dates and numbers by value, anything else as text.
+        ''' </summary>
+        Private Function CompareValues(ByVal pvoValue As Object) As Integer
+            Dim lveType As IDAO_Constants.DataTypeEnum = Me.ColumnType
+            If lveType = IDAO_Constants.DataTypeEnum.dbTypeNotSet Then
+                Dim lvoTyped As Object = If(TypeOf Me.ColumnValue Is String, pvoValue, Me.ColumnValue)
+                If TypeOf lvoTyped Is Date Then
+                    lveType = IDAO_Constants.DataTypeEnum.dbDate
+                ElseIf Not TypeOf lvoTyped Is String AndAlso Not TypeOf lvoTyped Is Boolean AndAlso IsNumeric(lvoTyped) Then
+                    lveType = IDAO_Constants.DataTypeEnum.dbDouble
+                End If
+            End If
+            Select Case lveType
+                Case IDAO_Constants.DataTypeEnum.dbDate, IDAO_Constants.DataTypeEnum.dbTime
+                    If IsDate(Me.ColumnValue) AndAlso IsDate(pvoValue) Then
+                        Return Date.Compare(CDate(pvoValue), CDate(Me.ColumnValue))
+                    End If
+                Case IDAO_Constants.DataTypeEnum.dbByte, IDAO_Constants.DataTypeEnum.dbInteger, IDAO_Constants.DataTypeEnum.dbLong,
+                     IDAO_Constants.DataTypeEnum.dbBigInt, IDAO_Constants.DataTypeEnum.dbSingle, IDAO_Constants.DataTypeEnum.dbDouble,
+                     IDAO_Constants.DataTypeEnum.dbFloat, IDAO_Constants.DataTypeEnum.dbCurrency, IDAO_Constants.DataTypeEnum.dbDecimal,
+                     IDAO_Constants.DataTypeEnum.dbNumeric
+                    If IsNumeric(Me.ColumnValue) AndAlso IsNumeric(pvoValue) Then
+                        Return CDbl(pvoValue).CompareTo(CDbl(Me.ColumnValue))
+                    End If
+            End Select
+            If pvoValue.ToString < Me.ColumnValue.ToString Then Return -1
+            If pvoValue.ToString = Me.ColumnValue.ToString Then Return 0
+            Return 1
         End Function
 
         ''' <summary>
