@@ -780,7 +780,7 @@ Friend Class frmDbSelect
         Try
             ' Advise the user if server list retrieval is still in progress
             If Me.mbServerListRetrieving Then
-                Me.mCToolTip = New DbSelect8.clsTooltip
+                If Me.mCToolTip Is Nothing Then Me.mCToolTip = New DbSelect8.clsTooltip
                 Me.mCToolTip.DisplayTooltip(Me.cboServer.Handle.ToInt32, "A list of servers is being retrieved and should become available shortly." & vbNewLine & "Please wait a few moments and try again.", Me.Text, 5)
             End If
 
