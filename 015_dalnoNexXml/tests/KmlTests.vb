@@ -141,9 +141,11 @@ Public Class KmlTests
             Dim line As New KLineString
             line.Add(New KPoint(New KCoordinates(1.5, 2.5)))
             doc.Features.Add(New KPlacemark("l", line, "", ""))
+            doc.Features.Add(New KPlacemark(New KLinearRing(New KCoordinates(1.5, 2), New KCoordinates(3, 4), New KCoordinates(5, 6.5))))
             Dim xml As XmlDocument = Written(doc, ns)
             Assert.AreEqual("-75.5,45.25,120.5", xml.SelectSingleNode("//k:Point/k:coordinates", ns).InnerText)
             Assert.AreEqual(" 1.5,2.5", xml.SelectSingleNode("//k:LineString/k:coordinates", ns).InnerText)
+            Assert.AreEqual(" 1.5,2 3,4 5,6.5 1.5,2", xml.SelectSingleNode("//k:LinearRing/k:coordinates", ns).InnerText)
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = lsCulture
         End Try

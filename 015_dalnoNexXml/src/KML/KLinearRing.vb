@@ -42,9 +42,9 @@ Namespace KML
                 ' Longitude comes before latitude, with altitude appended only when given and non-zero. For
                 ' example, lon 10.5, lat 47.2, alt 0 gives "10.5,47.2"; with alt 300 it gives
                 ' "10.5,47.2,300".
-                lsCoordinates = loCoordinate.Longitude.ToString & "," & loCoordinate.Latitude.ToString
+                lsCoordinates = loCoordinate.Longitude.ToString(System.Globalization.CultureInfo.InvariantCulture) & "," & loCoordinate.Latitude.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 If loCoordinate.HasAltitude AndAlso loCoordinate.AltitudeMeters <> 0 Then
-                    lsCoordinates = lsCoordinates & "," & loCoordinate.AltitudeMeters.ToString
+                    lsCoordinates = lsCoordinates & "," & loCoordinate.AltitudeMeters.ToString(System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 ' Every tuple gets a space in front, so two points give " 1,2 3,4" with a leading
                 ' space.
