@@ -21,11 +21,13 @@ Namespace KML
     ''' No element is opened around the fields, so the file holds only the bare feature fields.
     ''' </summary>
     Public Sub ToKml(ByVal pvsXmlFilename As String)
+        Dim loXmlTextWriter As dalnoNex.Xml.TextWriter.CXmlTextWriter = Nothing
         Try
-            Dim loXmlTextWriter As New dalnoNex.Xml.TextWriter.CXmlTextWriter(pvsXmlFilename)
+            loXmlTextWriter = New dalnoNex.Xml.TextWriter.CXmlTextWriter(pvsXmlFilename)
             Call ToKml(loXmlTextWriter)
             loXmlTextWriter.Close()
         Catch axExcept As Exception
+            If Not loXmlTextWriter Is Nothing Then loXmlTextWriter.Close()
             Throw New Exception("Error in KFeature.ToKml():" & axExcept.Message)
         End Try
     End Sub
