@@ -270,10 +270,10 @@ Namespace Schema
                                 Optional pvbTopLevelSchemasOnly As Boolean = True
                                           )
             'Don't use for batch scripts.  Not all tables contain complete column names.
+            Dim proStreamWriter As StreamWriter = Nothing
             Try
 
                 Dim xSchema As XmlSchema
-                Dim proStreamWriter As StreamWriter
                 ' False overwrites any existing file rather than appending to it.
                 proStreamWriter = New StreamWriter(pvsFileName, False)
 
@@ -288,6 +288,7 @@ Namespace Schema
                 proStreamWriter.Close()
 
             Catch ex As Exception
+                If Not proStreamWriter Is Nothing Then proStreamWriter.Close()
                 Throw New Exception("Error in " & MethodBase.GetCurrentMethod.Name & " : " & ex.Message)
             End Try
 
