@@ -116,6 +116,7 @@ Namespace GeoCoord
 				Else
 					PromptUserForCoordSysFnS = ""
 				End If
+				GCSSelector.Dispose()
 
 			Catch eFatalError As NullReferenceException
 				PromptUserForCoordSysFnS = ""
