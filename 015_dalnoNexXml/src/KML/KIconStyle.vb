@@ -46,8 +46,8 @@ Namespace KML
                 proXmlTextWriter.ElementEnd()
             End If
             ' Defaults of scale 1 and heading 0 are left out.
-            If scale <> 1 Then proXmlTextWriter.ElementString("scale", scale.ToString)
-            If heading <> 0 Then proXmlTextWriter.ElementString("heading", heading.ToString)
+            If scale <> 1 Then proXmlTextWriter.ElementString("scale", scale.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            If heading <> 0 Then proXmlTextWriter.ElementString("heading", heading.ToString(System.Globalization.CultureInfo.InvariantCulture))
             proXmlTextWriter.ElementEnd()
         Catch axExcept As Exception
             Throw New Exception("Error in KIconStyle.ToKml():" & axExcept.Message)

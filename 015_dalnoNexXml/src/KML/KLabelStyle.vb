@@ -41,7 +41,7 @@ Namespace KML
             ' The id attribute must precede any child element, so it is written first.
             If id <> "" Then proXmlTextWriter.AttributeString("id", id)
             MyBase.ToKml(proXmlTextWriter)
-            If scale <> 1 Then proXmlTextWriter.ElementString("scale", scale.ToString)
+            If scale <> 1 Then proXmlTextWriter.ElementString("scale", scale.ToString(System.Globalization.CultureInfo.InvariantCulture))
             proXmlTextWriter.ElementEnd()
         Catch axExcept As Exception
             Throw New Exception("Error in KLabelStyle.ToKml():" & axExcept.Message)

@@ -45,12 +45,12 @@ Namespace KML
     Public Overloads Sub ToKml(ByRef proXmlTextWriter As dalnoNex.Xml.TextWriter.CXmlTextWriter)
         Try
             proXmlTextWriter.ElementStart("LatLonBox")
-            proXmlTextWriter.ElementString("north", North.ToString)
-            proXmlTextWriter.ElementString("south", South.ToString)
-            proXmlTextWriter.ElementString("east", East.ToString)
-            proXmlTextWriter.ElementString("west", West.ToString)
+            proXmlTextWriter.ElementString("north", North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            proXmlTextWriter.ElementString("south", South.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            proXmlTextWriter.ElementString("east", East.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            proXmlTextWriter.ElementString("west", West.ToString(System.Globalization.CultureInfo.InvariantCulture))
             If Rotation <> 0.0 Then
-                proXmlTextWriter.ElementString("rotation", Rotation.ToString)
+                proXmlTextWriter.ElementString("rotation", Rotation.ToString(System.Globalization.CultureInfo.InvariantCulture))
             End If
             proXmlTextWriter.ElementEnd()
         Catch axExcept As Exception

@@ -25,7 +25,7 @@ Namespace KML
             If id <> "" Then proXmlTextWriter.AttributeString("id", id)
             proXmlTextWriter.ElementStart("LineStyle")
             MyBase.ToKml(proXmlTextWriter)
-            If width <> IKML.DV_width Then proXmlTextWriter.ElementString("width", width.ToString)
+            If width <> IKML.DV_width Then proXmlTextWriter.ElementString("width", width.ToString(System.Globalization.CultureInfo.InvariantCulture))
             proXmlTextWriter.ElementEnd() 'LineStyle
             proXmlTextWriter.ElementEnd() 'Style
         Catch axExcept As Exception

@@ -29,12 +29,12 @@ Namespace KML
     Public Sub ToKml(ByRef proXmlTextWriter As dalnoNex.Xml.TextWriter.CXmlTextWriter)
         Try
             proXmlTextWriter.ElementStart("LookAt")
-            proXmlTextWriter.ElementString("longitude", longitude.ToString)
-            proXmlTextWriter.ElementString("latitude", latitude.ToString)
-            If altitude <> 0 Then proXmlTextWriter.ElementString("altitude", altitude.ToString)
-            If heading <> IKML.DV_heading Then proXmlTextWriter.ElementString("heading", heading.ToString)
-            If tilt <> 0 Then proXmlTextWriter.ElementString("tilt", tilt.ToString)
-            proXmlTextWriter.ElementString("range", range.ToString)
+            proXmlTextWriter.ElementString("longitude", longitude.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            proXmlTextWriter.ElementString("latitude", latitude.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            If altitude <> 0 Then proXmlTextWriter.ElementString("altitude", altitude.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            If heading <> IKML.DV_heading Then proXmlTextWriter.ElementString("heading", heading.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            If tilt <> 0 Then proXmlTextWriter.ElementString("tilt", tilt.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            proXmlTextWriter.ElementString("range", range.ToString(System.Globalization.CultureInfo.InvariantCulture))
             If altitudeMode <> IKML.DV_altitudeMode Then proXmlTextWriter.ElementString("altitudeMode", altitudeMode)
             proXmlTextWriter.ElementEnd() 'LookAt
         Catch axExcept As Exception

@@ -90,10 +90,8 @@ Public Class KVec2
             ' The element name is supplied by the caller, so one vector can be written as hotSpot,
             ' overlayXY or similar.
             proXmlTextWriter.ElementStart(pvsElementName)
-            ' Double.ToString follows the current culture, so 0.5 can come out as "0,5" where a
-            ' comma is the decimal separator.
-            proXmlTextWriter.AttributeString("x", x.ToString)
-            proXmlTextWriter.AttributeString("y", y.ToString)
+            proXmlTextWriter.AttributeString("x", x.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            proXmlTextWriter.AttributeString("y", y.ToString(System.Globalization.CultureInfo.InvariantCulture))
             proXmlTextWriter.AttributeString("xunits", xunits)
             proXmlTextWriter.AttributeString("yunits", yunits)
             proXmlTextWriter.ElementEnd()
