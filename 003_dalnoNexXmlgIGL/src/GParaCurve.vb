@@ -159,10 +159,10 @@ Public Class GParaCurve
   Public Sub New(ByVal pvsText As String, ByVal Length As Double)
     Me.New()
     Try
-      ' Expects "station elevation" separated by one space, the same form ToString writes. A
-      ' blank field leaves that value at 0. Text with no space fails on the missing second
-      ' field. Values convert using the current culture.
-      Dim larString() As String = pvsText.Split(" "c)
+      ' Expects "station elevation" separated by blanks or tabs, the form ToString writes.
+      ' Text with one number fails on the missing second field. Values convert using the
+      ' current culture.
+      Dim larString() As String = pvsText.Trim.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
       If larString(0).Trim <> "" Then _Station = larString(0)
       If larString(1).Trim <> "" Then _Elevation = larString(1)
       _Length = Length
@@ -240,9 +240,9 @@ Public Class GParaCurve
     Try
       proXmlTextWriter.ElementStart("ParaCurve")
 
-      proXmlTextWriter.AttributeString("length", Length.ToString) 'Required
+      proXmlTextWriter.AttributeString("length", Length.ToString(System.Globalization.CultureInfo.InvariantCulture)) 'Required
 
-      proXmlTextWriter.AttributeValue(Me.ToString) 'Required
+      proXmlTextWriter.AttributeValue(Station.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Elevation.ToString(System.Globalization.CultureInfo.InvariantCulture)) 'Required
 
       proXmlTextWriter.ElementEnd()
     Catch ex As Exception
