@@ -44,6 +44,7 @@ Public Class LandXmlTests
         Assert.AreEqual({"Ground"}, lsNames)
         ' The numbers of a PVI or ParaCurve may be parted by several blanks.
         Assert.AreEqual(102.0, New GPVI(" 100  102 ").elevation)
+        Assert.AreEqual(104.0, New GParaCurve(" 200  104 ", 40).Elevation)
     End Sub
 
     <Test>
