@@ -465,10 +465,10 @@ Public Class GCurve
             ' streaming writer cannot add attributes once child content has started.
             proXmlTextWriter.ElementStart("Curve")
             proXmlTextWriter.AttributeString("rot", dalnoNex.Xml.LandXML.ILandXML.RotationToString(rotation))
-            proXmlTextWriter.AttributeString("chord", chord.ToString)
+            proXmlTextWriter.AttributeString("chord", chord.ToString(System.Globalization.CultureInfo.InvariantCulture))
             proXmlTextWriter.AttributeString("crvType", CType(crvType, String))
-            proXmlTextWriter.AttributeString("length", Length.ToString)
-            proXmlTextWriter.AttributeString("radius", radius.ToString)
+            proXmlTextWriter.AttributeString("length", Length.ToString(System.Globalization.CultureInfo.InvariantCulture))
+            proXmlTextWriter.AttributeString("radius", radius.ToString(System.Globalization.CultureInfo.InvariantCulture))
             proXmlTextWriter.ElementString("Start", Start.ToString)
             proXmlTextWriter.ElementString("Center", Center.ToString)
             proXmlTextWriter.ElementString("End", CType([End].ToString, String))

@@ -125,7 +125,7 @@ Public Class GLine
 
       ' The length attribute must come before the child elements, because an XML writer cannot
       ' add attributes once element content has begun.
-      proXmlTextWriter.AttributeString("length", Length.ToString)  'required
+      proXmlTextWriter.AttributeString("length", Length.ToString(System.Globalization.CultureInfo.InvariantCulture))  'required
 
       proXmlTextWriter.ElementString("Start", CType(Me.Start, GPoint3D).ToString) 'Required
       proXmlTextWriter.ElementString("End", CType(Me.End, GPoint3D).ToString) 'Required

@@ -161,10 +161,10 @@ Public Class GParaCurve
     Try
       ' Expects "station elevation" separated by blanks or tabs, the form ToString writes.
       ' Text with one number fails on the missing second field. Values convert using the
-      ' current culture.
+      ' invariant culture, as ToLandXml writes them.
       Dim larString() As String = pvsText.Trim.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
-      If larString(0).Trim <> "" Then _Station = larString(0)
-      If larString(1).Trim <> "" Then _Elevation = larString(1)
+      If larString(0).Trim <> "" Then _Station = Double.Parse(larString(0), System.Globalization.CultureInfo.InvariantCulture)
+      If larString(1).Trim <> "" Then _Elevation = Double.Parse(larString(1), System.Globalization.CultureInfo.InvariantCulture)
       _Length = Length
     Catch ex As Exception
       Throw New Exception("Error in " & Reflection.MethodBase.GetCurrentMethod().DeclaringType.ToString & "." & Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)

@@ -98,7 +98,7 @@ Public Class GPoint2D
         Dim lsReturnString As String
         Try
             'Y (northing) first
-            lsReturnString = Me.Y.ToString & " " & Me.X.ToString
+            lsReturnString = Me.Y.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Me.X.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Return lsReturnString
         Catch ex As Exception
             Throw New Exception("Error in " & Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & "." & Reflection.MethodInfo.GetCurrentMethod.Name & ":" & ex.Message)

@@ -124,7 +124,7 @@ Public Class GPoint3D
             'Y first (northing)
             lsReturnString = MyBase.ToString
             ' Z is appended even when missing, as -909090.
-            lsReturnString = lsReturnString & " " & Me.Z.ToString
+            lsReturnString = lsReturnString & " " & Me.Z.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Return lsReturnString
         Catch ex As Exception
             Throw New Exception("Error in " & Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & "." & Reflection.MethodInfo.GetCurrentMethod.Name & ":" & ex.Message)

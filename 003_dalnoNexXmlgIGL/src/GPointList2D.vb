@@ -35,9 +35,9 @@ Public Class GPointList2D
             Dim lsaCoordinates As String() = pvsPointList2D.Split(" ".ToCharArray, StringSplitOptions.RemoveEmptyEntries)
             i = 0
             ' The body runs once before the test, so an empty string fails on index 0 and an odd
-            ' token count fails on the last pair. CDbl parses with the current culture.
+            ' token count fails on the last pair. Numbers are read with the invariant culture.
             Do
-                loPoint2D = New GPoint2D(CDbl(lsaCoordinates(i + 1)), CDbl(lsaCoordinates(i)))
+                loPoint2D = New GPoint2D(Double.Parse(lsaCoordinates(i + 1), System.Globalization.CultureInfo.InvariantCulture), Double.Parse(lsaCoordinates(i), System.Globalization.CultureInfo.InvariantCulture))
                 _Items.Add(loPoint2D)
                 i = i + 2
             Loop While i < lsaCoordinates.Length

@@ -37,7 +37,7 @@ Public Class GPointList3D
             ' The body runs once before the test, so an empty string fails on index 0 and a token
             ' count not divisible by three fails on the last triple.
             Do
-                loPoint3D = New GPoint3D(CDbl(lsaCoordinates(i + 1)), CDbl(lsaCoordinates(i)), CDbl(lsaCoordinates(i + 2)))
+                loPoint3D = New GPoint3D(Double.Parse(lsaCoordinates(i + 1), System.Globalization.CultureInfo.InvariantCulture), Double.Parse(lsaCoordinates(i), System.Globalization.CultureInfo.InvariantCulture), Double.Parse(lsaCoordinates(i + 2), System.Globalization.CultureInfo.InvariantCulture))
                 _Items.Add(loPoint3D)
                 i = i + 3
             Loop While i < lsaCoordinates.Length

@@ -38,7 +38,7 @@ Public Class GPointList4D
             ' The body runs before the test, so an empty string fails on index 0 and a trailing
             ' incomplete triple fails too; both come out wrapped.
             Do
-                loPoint4D = New GPoint4D(CDbl(lsaCoordinates(i + 1)), CDbl(lsaCoordinates(i)), CDbl(lsaCoordinates(i + 2)))
+                loPoint4D = New GPoint4D(Double.Parse(lsaCoordinates(i + 1), System.Globalization.CultureInfo.InvariantCulture), Double.Parse(lsaCoordinates(i), System.Globalization.CultureInfo.InvariantCulture), Double.Parse(lsaCoordinates(i + 2), System.Globalization.CultureInfo.InvariantCulture))
                 _Items.Add(loPoint4D)
                 i = i + 3
             Loop While i < lsaCoordinates.Length

@@ -144,12 +144,12 @@ Public Class GSpiral
             ' Attributes come before the Start, PI and End children. An infinite radius (-1) is
             ' written as INF.
             proXmlTextWriter.ElementStart("Spiral")
-            proXmlTextWriter.AttributeString("length", Length.ToString)
+            proXmlTextWriter.AttributeString("length", Length.ToString(System.Globalization.CultureInfo.InvariantCulture))
             proXmlTextWriter.AttributeString("radiusEnd", dalnoNex.Xml.LandXML.ILandXML.RadiusToString(radiusEnd))
             proXmlTextWriter.AttributeString("radiusStart", dalnoNex.Xml.LandXML.ILandXML.RadiusToString(radiusStart))
             proXmlTextWriter.AttributeString("rot", dalnoNex.Xml.LandXML.ILandXML.RotationToString(rotation))
             proXmlTextWriter.AttributeString("spiType", spiType)
-            proXmlTextWriter.AttributeString("chord", chord.ToString)
+            proXmlTextWriter.AttributeString("chord", chord.ToString(System.Globalization.CultureInfo.InvariantCulture))
             proXmlTextWriter.ElementString("Start", Start.ToString)
             proXmlTextWriter.ElementString("PI", PI.ToString)
             proXmlTextWriter.ElementString("End", [End].ToString)

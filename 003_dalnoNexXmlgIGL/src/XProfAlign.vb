@@ -307,8 +307,8 @@ End Class
         Try
             Dim loColl As String() = pvsText.Trim.Split(New Char() {" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
             '
-            If loColl(0).Trim <> "" Then Me.station = loColl(0)
-            If loColl(1).Trim <> "" Then Me.elevation = loColl(1)
+            If loColl(0).Trim <> "" Then Me.station = Double.Parse(loColl(0), System.Globalization.CultureInfo.InvariantCulture)
+            If loColl(1).Trim <> "" Then Me.elevation = Double.Parse(loColl(1), System.Globalization.CultureInfo.InvariantCulture)
 
         Catch ex As Exception
             Throw New Exception("Error in " & System.Reflection.MethodBase.GetCurrentMethod.DeclaringType.ToString & "." & System.Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)

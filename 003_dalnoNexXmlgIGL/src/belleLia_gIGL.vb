@@ -445,9 +445,9 @@ Public Class GCGPoint
             If name <> "" Then proXmlTextWriter.AttributeString("name", name)
             ' bearing and height are left out when exactly 0. A genuine zero bearing or height
             ' cannot be told apart from an unset one in the output.
-            If bearing <> 0 Then proXmlTextWriter.AttributeString("bearing", bearing.ToString)
+            If bearing <> 0 Then proXmlTextWriter.AttributeString("bearing", bearing.ToString(System.Globalization.CultureInfo.InvariantCulture))
             If code <> "" Then proXmlTextWriter.AttributeString("code", code)
-            If height <> 0 Then proXmlTextWriter.AttributeString("height", height.ToString)
+            If height <> 0 Then proXmlTextWriter.AttributeString("height", height.ToString(System.Globalization.CultureInfo.InvariantCulture))
             ' The element text is the coordinate string from ToString, and it is written after
             ' all attributes.
             proXmlTextWriter.AttributeValue(Me.ToString)
@@ -459,14 +459,14 @@ Public Class GCGPoint
     ''' <summary>
     ''' Builds northing first, then easting, and adds elevation only when HasElevation is true.
     ''' For example, North 1200, East 350, Elevation 15 gives "1200 350 15", and without
-    ''' elevation it gives "1200 350". Double.ToString follows the current culture, so any
-    ''' decimal separator in the text depends on the machine's settings.
+    ''' elevation it gives "1200 350". The numbers are written with the invariant culture, so
+    ''' the decimal separator is always a point.
     ''' </summary>
     Public Overrides Function ToString() As String
         Dim lsReturn As String
         Try
-            lsReturn = Me.North.ToString & " " & Me.East.ToString
-            If Me.HasElevation Then lsReturn = lsReturn & " " & Me.Elevation.ToString
+            lsReturn = Me.North.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Me.East.ToString(System.Globalization.CultureInfo.InvariantCulture)
+            If Me.HasElevation Then lsReturn = lsReturn & " " & Me.Elevation.ToString(System.Globalization.CultureInfo.InvariantCulture)
             Return lsReturn
         Catch ex As Exception
             Throw New Exception("Error in " & Reflection.MethodBase.GetCurrentMethod.DeclaringType.ToString & "." & Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)
@@ -604,7 +604,7 @@ Public Class GContour
             proXmlTextWriter.ElementStart("Contour")
             ' elev is written unconditionally, so it appears even when only the default -1 is
             ' present.
-            proXmlTextWriter.AttributeString("elev", Elevation.ToString) 'required Elevation of the Contour
+            proXmlTextWriter.AttributeString("elev", Elevation.ToString(System.Globalization.CultureInfo.InvariantCulture)) 'required Elevation of the Contour
             Me.PointList2D.ToLandXml(proXmlTextWriter)
             proXmlTextWriter.ElementEnd()
         Catch ex As Exception

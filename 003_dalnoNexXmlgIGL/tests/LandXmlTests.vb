@@ -120,6 +120,26 @@ Public Class LandXmlTests
     End Sub
 
     <Test>
+    Public Sub LandXmlWrittenOutReadsBackTheSameWhereTheDecimalSeparatorIsAComma()
+        Dim loCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim lsOut As String = TempFile(".xml")
+        Try
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Dim loImport As New GImportLandXml
+            loImport.ToGiGL(msSite).ToLandXml(lsOut)
+            Dim loDoc As GDocument = loImport.ToGiGL(lsOut)
+            Dim loMain As GAlignment = loDoc.Alignments.Items(0)
+            Dim loCurve As GCurve = loMain.CoordGeom.Items(2)
+            Dim loPoint As GCGPoint = loDoc.CGPoints.Items(0)
+            Dim loPVI As GPVI = loMain.ProfAligns.Items(0).Items(2)
+            Assert.AreEqual({79.6591, 4507182.9893, 99.5, 101.95}, {loCurve.chord, loCurve.Start.North, loPoint.Elevation, loPVI.elevation})
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = loCulture
+            File.Delete(lsOut)
+        End Try
+    End Sub
+
+    <Test>
     Public Sub KmlProjectsUtmToLatitudeLongitude()
         Dim lsOut As String = TempFile(".kml")
         Call New GImportLandXml().ToGiGL(msSite).ToKml(UtmProperties()).ToKml(lsOut)

@@ -753,9 +753,9 @@ Namespace Global.dalnoNex.Xml.LandXML
                                         lsCoordList = lsCoords.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                                         ' The first two coordinate tokens are swapped: "100 200 5"
                                         ' becomes (200, 100, 5).
-                                        lPnt = New dalnoNex.Xml.gIGL.GPoint3D(CDbl(lsCoordList(1)), _
-                                                                                    CDbl(lsCoordList(0)), _
-                                                                                    CDbl(lsCoordList(2)))
+                                        lPnt = New dalnoNex.Xml.gIGL.GPoint3D(Double.Parse(lsCoordList(1), System.Globalization.CultureInfo.InvariantCulture), _
+                                                                                    Double.Parse(lsCoordList(0), System.Globalization.CultureInfo.InvariantCulture), _
+                                                                                    Double.Parse(lsCoordList(2), System.Globalization.CultureInfo.InvariantCulture))
                                         proPoints.Add(lPnt)
                                     Next
                                     Dim lnFacess As XmlNodeList = lnDef.ChildNodes(1).ChildNodes
@@ -1041,12 +1041,12 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Dim lPoint As dalnoNex.Xml.gIGL.GPoint4D
                 Select Case lsPointList.Length
                     Case 2
-                        lPoint = New dalnoNex.Xml.gIGL.GPoint4D(CDbl(lsPointList(1)), _
-                                                      CDbl(lsPointList(0)))
+                        lPoint = New dalnoNex.Xml.gIGL.GPoint4D(Double.Parse(lsPointList(1), System.Globalization.CultureInfo.InvariantCulture), _
+                                                      Double.Parse(lsPointList(0), System.Globalization.CultureInfo.InvariantCulture))
                     Case 3
-                        lPoint = New dalnoNex.Xml.gIGL.GPoint4D(CDbl(lsPointList(1)), _
-                                                      CDbl(lsPointList(0)), _
-                                                      CDbl(lsPointList(2)))
+                        lPoint = New dalnoNex.Xml.gIGL.GPoint4D(Double.Parse(lsPointList(1), System.Globalization.CultureInfo.InvariantCulture), _
+                                                      Double.Parse(lsPointList(0), System.Globalization.CultureInfo.InvariantCulture), _
+                                                      Double.Parse(lsPointList(2), System.Globalization.CultureInfo.InvariantCulture))
                     Case Else
                         Throw New System.Exception("ToPoint4DfromAny: Unable to convert Point text to Point object")
                 End Select
@@ -1075,12 +1075,12 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Dim lPoint As dalnoNex.Xml.gIGL.GPoint3D
                 Select Case lsPointList.Length
                     Case 2
-                        lPoint = New dalnoNex.Xml.gIGL.GPoint3D(CDbl(lsPointList(1)), _
-                                                      CDbl(lsPointList(0))) 'ie we got N E
+                        lPoint = New dalnoNex.Xml.gIGL.GPoint3D(Double.Parse(lsPointList(1), System.Globalization.CultureInfo.InvariantCulture), _
+                                                      Double.Parse(lsPointList(0), System.Globalization.CultureInfo.InvariantCulture)) 'ie we got N E
                     Case 3
-                        lPoint = New dalnoNex.Xml.gIGL.GPoint3D(CDbl(lsPointList(1)), _
-                                                      CDbl(lsPointList(0)), _
-                                                      CDbl(lsPointList(2))) 'ie we got N E Z
+                        lPoint = New dalnoNex.Xml.gIGL.GPoint3D(Double.Parse(lsPointList(1), System.Globalization.CultureInfo.InvariantCulture), _
+                                                      Double.Parse(lsPointList(0), System.Globalization.CultureInfo.InvariantCulture), _
+                                                      Double.Parse(lsPointList(2), System.Globalization.CultureInfo.InvariantCulture)) 'ie we got N E Z
                     Case Else
                         Throw New System.Exception("ToPoint3DfromAny: Unable to convert Point text to Point object")
                 End Select
@@ -1109,8 +1109,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Dim lsPoint2D As String = pvsPoint2D
                 Dim lsPointList() As String = lsPoint2D.Split(New Char() {lcsDelimiter}, StringSplitOptions.RemoveEmptyEntries)
                 Dim lPoint As dalnoNex.Xml.gIGL.GPoint2D
-                lPoint = New dalnoNex.Xml.gIGL.GPoint2D(CDbl(lsPointList(1)), _
-                                              CDbl(lsPointList(0)))
+                lPoint = New dalnoNex.Xml.gIGL.GPoint2D(Double.Parse(lsPointList(1), System.Globalization.CultureInfo.InvariantCulture), _
+                                              Double.Parse(lsPointList(0), System.Globalization.CultureInfo.InvariantCulture))
                 Return lPoint
             Catch ex As Exception
                 Throw New System.Exception("Error in " & System.Reflection.MethodBase. _
@@ -1131,9 +1131,9 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Dim lsPoint3D As String = pvsPoint3D
                 Dim lsPointList() As String = lsPoint3D.Split(New Char() {lcsDelimiter}, StringSplitOptions.RemoveEmptyEntries)
                 Dim lPoint As dalnoNex.Xml.gIGL.GPoint3D
-                lPoint = New dalnoNex.Xml.gIGL.GPoint3D(CDbl(lsPointList(1)), _
-                                              CDbl(lsPointList(0)), _
-                                              CDbl(lsPointList(2)))
+                lPoint = New dalnoNex.Xml.gIGL.GPoint3D(Double.Parse(lsPointList(1), System.Globalization.CultureInfo.InvariantCulture), _
+                                              Double.Parse(lsPointList(0), System.Globalization.CultureInfo.InvariantCulture), _
+                                              Double.Parse(lsPointList(2), System.Globalization.CultureInfo.InvariantCulture))
                 Return lPoint
             Catch ex As Exception
                 Throw New System.Exception("Error in " & System.Reflection.MethodBase. _
@@ -1159,8 +1159,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Dim lPntList2D As New dalnoNex.Xml.gIGL.GPointList2D
                 lsPointList = pvsPointList2D.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                 Do
-                    lPnt2D = New dalnoNex.Xml.gIGL.GPoint2D(CDbl(lsPointList(li + 1)), _
-                                                  CDbl(lsPointList(li)))
+                    lPnt2D = New dalnoNex.Xml.gIGL.GPoint2D(Double.Parse(lsPointList(li + 1), System.Globalization.CultureInfo.InvariantCulture), _
+                                                  Double.Parse(lsPointList(li), System.Globalization.CultureInfo.InvariantCulture))
                     lPntList2D.Add(lPnt2D)
                     li += 2
                 Loop While li < lsPointList.Length
@@ -1187,8 +1187,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Dim lPntList3D As New dalnoNex.Xml.gIGL.GPointList3D
                 lsPointList = pvsPointList2D.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                 Do
-                    lPnt3D = New dalnoNex.Xml.gIGL.GPoint3D(CDbl(lsPointList(li + 1)), _
-                                                  CDbl(lsPointList(li)))
+                    lPnt3D = New dalnoNex.Xml.gIGL.GPoint3D(Double.Parse(lsPointList(li + 1), System.Globalization.CultureInfo.InvariantCulture), _
+                                                  Double.Parse(lsPointList(li), System.Globalization.CultureInfo.InvariantCulture))
                     lPntList3D.Add(lPnt3D)
                     li += 2
                 Loop While li < lsPointList.Length
@@ -1216,9 +1216,9 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Dim lPntList3D As New dalnoNex.Xml.gIGL.GPointList3D
                 lsPointList = pvsPointList3D.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
                 Do
-                    lPnt3D = New dalnoNex.Xml.gIGL.GPoint3D(CDbl(lsPointList(li + 1)), _
-                                                  CDbl(lsPointList(li)), _
-                                                  CDbl(lsPointList(li + 2)))
+                    lPnt3D = New dalnoNex.Xml.gIGL.GPoint3D(Double.Parse(lsPointList(li + 1), System.Globalization.CultureInfo.InvariantCulture), _
+                                                  Double.Parse(lsPointList(li), System.Globalization.CultureInfo.InvariantCulture), _
+                                                  Double.Parse(lsPointList(li + 2), System.Globalization.CultureInfo.InvariantCulture))
                     lPntList3D.Add(lPnt3D)
                     li += 3
                 Loop While li < lsPointList.Length
@@ -1372,14 +1372,14 @@ Namespace Global.dalnoNex.Xml.LandXML
                 If pvxAlignment.Attributes.GetNamedItem("length") IsNot Nothing Then
                     lsLength = pvxAlignment.Attributes.GetNamedItem("length").Value
                     If lsLength.Trim.Length > 0 Then
-                        lAlignment.length = CDbl(lsLength)
+                        lAlignment.length = Double.Parse(lsLength, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
                 'staStart
                 If pvxAlignment.Attributes.GetNamedItem("staStart") IsNot Nothing Then
                     lsStaStart = pvxAlignment.Attributes.GetNamedItem("staStart").Value
                     If lsStaStart.Trim.Length > 0 Then
-                        lAlignment.staStart = CDbl(lsStaStart)
+                        lAlignment.staStart = Double.Parse(lsStaStart, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 Else
                     lAlignment.staStart = 0
@@ -1509,8 +1509,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                 Dim ldLength As Double
                 If prxParaCurve.Attributes.GetNamedItem("length") _
                     IsNot Nothing Then
-                    ldLength = CDbl(prxParaCurve.Attributes. _
-                        GetNamedItem("length").Value)
+                    ldLength = Double.Parse(prxParaCurve.Attributes. _
+                        GetNamedItem("length").Value, System.Globalization.CultureInfo.InvariantCulture)
                 End If
                 If prxParaCurve.InnerText IsNot Nothing Then
                     Dim lParaCurve As New dalnoNex.Xml.gIGL.GParaCurve(prxParaCurve.InnerText, ldLength)
@@ -1586,7 +1586,7 @@ Namespace Global.dalnoNex.Xml.LandXML
                     lsLength = prxLine.Attributes. _
                                                GetNamedItem("length").Value
                     If lsLength.Trim.Length > 0 Then
-                        lLine.Length = CDbl(lsLength)
+                        lLine.Length = Double.Parse(lsLength, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -1595,7 +1595,7 @@ Namespace Global.dalnoNex.Xml.LandXML
                     lsDirection = prxLine.Attributes. _
                                                GetNamedItem("dir").Value
                     If lsDirection.Trim.Length > 0 Then
-                        lLine.dir = CDbl(lsDirection)
+                        lLine.dir = Double.Parse(lsDirection, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -1641,8 +1641,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                     lsChord = prxCurve.Attributes. _
                                                GetNamedItem("chord").Value
                     If lsChord.Trim.Length > 0 Then
-                        lCurve.chord = CDbl(prxCurve.Attributes. _
-                                               GetNamedItem("chord").Value)
+                        lCurve.chord = Double.Parse(prxCurve.Attributes. _
+                                               GetNamedItem("chord").Value, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -1657,7 +1657,7 @@ Namespace Global.dalnoNex.Xml.LandXML
                     lsLength = prxCurve.Attributes. _
                                 GetNamedItem("length").Value
                     If lsLength.Trim.Length > 0 Then
-                        lCurve.Length = CDbl(lsLength)
+                        lCurve.Length = Double.Parse(lsLength, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -1666,7 +1666,7 @@ Namespace Global.dalnoNex.Xml.LandXML
                     lsRadius = prxCurve.Attributes. _
                                 GetNamedItem("radius").Value
                     If lsRadius.Trim.Length > 0 Then
-                        lCurve.radius = CDbl(lsRadius)
+                        lCurve.radius = Double.Parse(lsRadius, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
                 ' The rot attribute is required. Without it GetNamedItem returns Nothing, this
@@ -1711,8 +1711,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                     lsChord = prxSpiral.Attributes. _
                                                GetNamedItem("chord").Value
                     If lsChord.Trim.Length > 0 Then
-                        lSpiral.chord = CDbl(prxSpiral.Attributes. _
-                                               GetNamedItem("chord").Value)
+                        lSpiral.chord = Double.Parse(prxSpiral.Attributes. _
+                                               GetNamedItem("chord").Value, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -1721,7 +1721,7 @@ Namespace Global.dalnoNex.Xml.LandXML
                     lsLength = prxSpiral.Attributes. _
                                                GetNamedItem("length").Value
                     If lsLength.Trim.Length > 0 Then
-                        lSpiral.Length = CDbl(lsLength)
+                        lSpiral.Length = Double.Parse(lsLength, System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 End If
 
@@ -1736,7 +1736,7 @@ Namespace Global.dalnoNex.Xml.LandXML
                         If lsRadiusEnd.ToUpper = "INF" Then
                             lSpiral.radiusEnd = -1
                         Else
-                            lSpiral.radiusEnd = CDbl(lsRadiusEnd)
+                            lSpiral.radiusEnd = Double.Parse(lsRadiusEnd, System.Globalization.CultureInfo.InvariantCulture)
                         End If
                     End If
                 End If
@@ -1750,7 +1750,7 @@ Namespace Global.dalnoNex.Xml.LandXML
                         If lsRadiusStart.ToUpper = "INF" Then
                             lSpiral.radiusStart = -1
                         Else
-                            lSpiral.radiusStart = CDbl(lsRadiusStart)
+                            lSpiral.radiusStart = Double.Parse(lsRadiusStart, System.Globalization.CultureInfo.InvariantCulture)
                         End If
                     End If
                 End If
@@ -1889,8 +1889,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                                     ' are ignored.
                                     Select Case lsProperty.ToLower
                                         'now do the set conditions to load the appropriate GCGPoint property value
-                                        Case "bearing" : lsPnt = lsValue.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries) : proCgPoint.bearing = CDbl(lsPnt(0))
-                                        Case "height" : proCgPoint.height = CDbl(lsValue)
+                                        Case "bearing" : lsPnt = lsValue.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries) : proCgPoint.bearing = Double.Parse(lsPnt(0), System.Globalization.CultureInfo.InvariantCulture)
+                                        Case "height" : proCgPoint.height = Double.Parse(lsValue, System.Globalization.CultureInfo.InvariantCulture)
                                     End Select
                                 End If
                             End If
@@ -1970,9 +1970,9 @@ Namespace Global.dalnoNex.Xml.LandXML
                             lsSurfaceID = lnPoint.Attributes.GetNamedItem("id").Value
                             lsPoint3D = lnPoint.InnerText.Trim
                             lsPointList = lsPoint3D.Split(New Char() {" "c}, StringSplitOptions.RemoveEmptyEntries)
-                            lPnt3D = New dalnoNex.Xml.gIGL.GPoint3D(CDbl(lsPointList(1)), _
-                                                            CDbl(lsPointList(0)), _
-                                                            CDbl(lsPointList(2)))
+                            lPnt3D = New dalnoNex.Xml.gIGL.GPoint3D(Double.Parse(lsPointList(1), System.Globalization.CultureInfo.InvariantCulture), _
+                                                            Double.Parse(lsPointList(0), System.Globalization.CultureInfo.InvariantCulture), _
+                                                            Double.Parse(lsPointList(2), System.Globalization.CultureInfo.InvariantCulture))
                             ' The point id must be integer text, or CInt throws and the whole
                             ' surface fails.
                             lPnt3D.id = CInt(lsSurfaceID)
@@ -2129,7 +2129,7 @@ Namespace Global.dalnoNex.Xml.LandXML
                         If lxChildNode.Attributes.GetNamedItem("elev") Is Nothing Then
                             lContour.Elevation = CDbl(-1)
                         Else
-                            lContour.Elevation = CDbl(lxChildNode.Attributes.GetNamedItem("elev").Value)
+                            lContour.Elevation = Double.Parse(lxChildNode.Attributes.GetNamedItem("elev").Value, System.Globalization.CultureInfo.InvariantCulture)
                             lContour.name = lxChildNode.Attributes.GetNamedItem("elev").Value
                         End If
                         For Each lxBndChildNode As XmlNode In lxChildNode.ChildNodes
