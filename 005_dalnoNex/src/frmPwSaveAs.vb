@@ -47,10 +47,11 @@ Public Class frmPwSaveAs
             ' Load from sent files
             cboApplication.Items.Clear()
             ' Row i of the combo matches row i of ApplicationExtensions. FilterIndex and
-            ' GetExtensionFromCombo rely on that index lining up. Each row must hold at least one
-            ' extension, and only the first one is shown.
+            ' GetExtensionFromCombo rely on that index lining up. Each row holds at least one
+            ' extension, of which only the first one is shown, or is Nothing where the filter
+            ' gives no pattern; such a row shows its application name.
             For i As Integer = 0 To ApplicationExtensions.Length - 1
-                pwAppName = PwShared.PwApplicationNameFromExtension(ApplicationExtensions(i)(0))
+                pwAppName = If(ApplicationExtensions(i) Is Nothing, "", PwShared.PwApplicationNameFromExtension(ApplicationExtensions(i)(0)))
                 If pwAppName <> "" Then
                     cboApplication.Items.Add(pwAppName & " (" & ApplicationExtensions(i)(0) & ")")
                 Else

@@ -98,6 +98,14 @@ Public Class ProjectWiseTests
         IO.File.WriteAllText(loPw.FileName, "Report")
         loPw.CreateOrCheckInFile(loPw.FileName, lsMessage)
         Assert.AreEqual("Report", IO.File.ReadAllText(Server("report.txt")))
+        loPw.Filter = ""
+        loPw.DefaultExt = "txt"
+        loPw.FileName = "summary"
+        UserClicks("frmPwSaveAs", "cmdOK")
+        loPw.ShowSave()
+        Assert.AreEqual({1, 0}, {loPw.Result, loPw.FilterIndex})
+        Assert.AreEqual(Local("dms2/summary.txt"), loPw.FileName, "without a filter the default extension")
+        loPw.Filter = "Text files|*.txt|All files|*.*"
 
         loPw.ShowSelectFolder()
         Assert.AreEqual(Local("dms2/"), loPw.FileName)

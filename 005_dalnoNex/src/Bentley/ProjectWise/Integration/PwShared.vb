@@ -1957,7 +1957,7 @@ Public Class PwShared
                 Return True
             End If
             For Each sExtensions In prvApplicationExtensions
-                For Each sItem In sExtensions
+                For Each sItem In If(sExtensions, New String() {})
                     If sExtension = sItem.ToUpper() Then
                         Return True
                     End If
@@ -1973,10 +1973,10 @@ Public Class PwShared
                                                  ByVal pvsDefaultExt As String) As String
         Try
             ' A combo entry listing exactly one extension returns that extension. Entries with
-            ' none or several fall back to pvsDefaultExt. An index outside the outer array throws
-            ' and is wrapped.
+            ' none (also Nothing) or several fall back to pvsDefaultExt. An index outside the
+            ' outer array throws and is wrapped.
             Dim sExtensions() As String = prvApplicationExtensions(pviSelectedIndex)
-            If sExtensions.Length = 1 Then
+            If sExtensions IsNot Nothing AndAlso sExtensions.Length = 1 Then
                 Return sExtensions(0)
             End If
             Return pvsDefaultExt
