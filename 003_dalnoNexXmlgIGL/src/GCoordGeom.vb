@@ -229,8 +229,8 @@ Public Class GCoordGeom
         Try
             ' ComputedStation counts from zero and is the sum of the lengths of the elements
             ' written before the current one. It does not depend on StationStart. For example, a
-            ' line of 50 then a curve of 30 are written with 0 and 50. All numbers go through
-            ' ToString, so the decimal separator follows the current culture.
+            ' line of 50 then a curve of 30 are written with 0 and 50. All numbers are written
+            ' with the invariant culture, so the decimal separator is always a point.
             Dim ComputedStaion As Double = 0
             Dim xmlTextWriter As New CXmlTextWriter(FileName)
             With xmlTextWriter
@@ -242,36 +242,36 @@ Public Class GCoordGeom
                         Dim Line As GLine
                         Line = obj
                         .ElementStart("Line")
-                        .ElementString("ComputedStation", ComputedStaion.ToString)
+                        .ElementString("ComputedStation", ComputedStaion.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         ComputedStaion = ComputedStaion + Line.Length
-                        .ElementString("StationStart", Line.Start.Station.ToString)
-                        .ElementString("Length", Line.Length.ToString)
-                        .ElementString("StationEnd", Line.End.Station.ToString)
-                        .ElementString("StartNorth", Line.Start.North.ToString)
-                        .ElementString("StartEast", Line.Start.East.ToString)
-                        .ElementString("EndNorth", Line.End.North.ToString)
-                        .ElementString("EndEast", Line.End.East.ToString)
+                        .ElementString("StationStart", Line.Start.Station.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("Length", Line.Length.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("StationEnd", Line.End.Station.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("StartNorth", Line.Start.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("StartEast", Line.Start.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("EndNorth", Line.End.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("EndEast", Line.End.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         .ElementEnd()
                     End If
                     If TypeOf obj Is GCurve Then
                         Dim Curve As GCurve
                         Curve = obj
                         .ElementStart("Curve")
-                        .ElementString("ComputedStation", ComputedStaion.ToString)
+                        .ElementString("ComputedStation", ComputedStaion.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         ComputedStaion = ComputedStaion + Curve.Length
-                        .ElementString("StationStart", Curve.Start.Station.ToString)
-                        .ElementString("Length", Curve.Length.ToString)
-                        .ElementString("StationEnd", Curve.End.Station.ToString)
-                        .ElementString("StartNorth", Curve.Start.North.ToString)
-                        .ElementString("StartEast", Curve.Start.East.ToString)
-                        .ElementString("CenterNorth", Curve.Center.North.ToString)
-                        .ElementString("CenterEast", Curve.Center.East.ToString)
-                        .ElementString("EndNorth", Curve.End.North.ToString)
-                        .ElementString("EndEast", Curve.End.East.ToString)
+                        .ElementString("StationStart", Curve.Start.Station.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("Length", Curve.Length.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("StationEnd", Curve.End.Station.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("StartNorth", Curve.Start.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("StartEast", Curve.Start.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("CenterNorth", Curve.Center.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("CenterEast", Curve.Center.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("EndNorth", Curve.End.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("EndEast", Curve.End.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         .ElementString("rot", Curve.rotation.ToString)
-                        .ElementString("chord", Curve.chord.ToString)
+                        .ElementString("chord", Curve.chord.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         .ElementString("crvType", Curve.crvType)
-                        .ElementString("radius", Curve.radius.ToString)
+                        .ElementString("radius", Curve.radius.ToString(System.Globalization.CultureInfo.InvariantCulture))
 
                         .ElementEnd()
                     End If
@@ -279,31 +279,31 @@ Public Class GCoordGeom
                         Dim Spiral As GSpiral
                         Spiral = obj
                         .ElementStart("Spiral")
-                        .ElementString("ComputedStation", ComputedStaion.ToString)
+                        .ElementString("ComputedStation", ComputedStaion.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         ComputedStaion = ComputedStaion + Spiral.Length
-                        .ElementString("StationStart", Spiral.Start.Station.ToString)
-                        .ElementString("Length", Spiral.Length.ToString)
-                        .ElementString("StationEnd", Spiral.End.Station.ToString)
-                        .ElementString("StartNorth", Spiral.Start.North.ToString)
-                        .ElementString("StartEast", Spiral.Start.East.ToString)
-                        .ElementString("PiNorth", Spiral.PI.North.ToString)
-                        .ElementString("PiEast", Spiral.PI.East.ToString)
-                        .ElementString("EndNorth", Spiral.End.North.ToString)
-                        .ElementString("EndEast", Spiral.End.East.ToString)
+                        .ElementString("StationStart", Spiral.Start.Station.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("Length", Spiral.Length.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("StationEnd", Spiral.End.Station.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("StartNorth", Spiral.Start.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("StartEast", Spiral.Start.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("PiNorth", Spiral.PI.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("PiEast", Spiral.PI.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("EndNorth", Spiral.End.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                        .ElementString("EndEast", Spiral.End.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         ' A radius of -1 marks an infinite radius and is written as INF.
                         If Spiral.radiusStart = -1 Then
                             .ElementString("radiusStart", "INF")
                         Else
-                            .ElementString("radiusStart", Spiral.radiusStart.ToString)
+                            .ElementString("radiusStart", Spiral.radiusStart.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         End If
                         If Spiral.radiusEnd = -1 Then
                             .ElementString("radiusEnd", "INF")
                         Else
-                            .ElementString("radiusEnd", Spiral.radiusEnd.ToString)
+                            .ElementString("radiusEnd", Spiral.radiusEnd.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         End If
                         .ElementString("rot", Spiral.rotation.ToString)
                         .ElementString("spiType", Spiral.spiType)
-                        .ElementString("chord", Spiral.chord.ToString)
+                        .ElementString("chord", Spiral.chord.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         .ElementEnd()
                     End If
                 Next

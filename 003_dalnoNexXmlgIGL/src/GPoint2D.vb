@@ -180,7 +180,7 @@ Public Class GPoint2D
         Try
             ' WKT puts X before Y, the reverse of ToString. Example: X=10, Y=20 gives "POINT (10
             ' 20)" but ToString gives "20 10".
-            Return "POINT (" & Me.X.ToString & " " & Me.Y.ToString & ")"
+            Return "POINT (" & Me.X.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Me.Y.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
         Catch ex As Exception
             Throw New Exception("Error in " & Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & "." & Reflection.MethodInfo.GetCurrentMethod.Name & ":" & ex.Message)
         End Try

@@ -215,7 +215,7 @@ Public Class GPoint3D
         Try
             ' X comes before Y, the opposite of ToString. A missing elevation is written as
             ' -909090, not omitted.
-            Return "POINT Z (" & Me.X.ToString & " " & Me.Y.ToString & " " & Me.Z.ToString & ")"
+            Return "POINT Z (" & Me.X.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Me.Y.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Me.Z.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
         Catch ex As Exception
             Throw New Exception("Error in " & Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & "." & Reflection.MethodInfo.GetCurrentMethod.Name & ":" & ex.Message)
         End Try

@@ -90,7 +90,7 @@ Public Class GPoint4D
     ''' </summary>
     Public Function ToWKT() As String
         Try
-            Return "POINT ZM (" & Me.X.ToString & " " & Me.Y.ToString & " " & Me.Z.ToString & " " & Me.Station.ToString & ")"
+            Return "POINT ZM (" & Me.X.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Me.Y.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Me.Z.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & Me.Station.ToString(System.Globalization.CultureInfo.InvariantCulture) & ")"
         Catch ex As Exception
             Throw New Exception("Error in " & Reflection.MethodInfo.GetCurrentMethod.DeclaringType.ToString & "." & Reflection.MethodInfo.GetCurrentMethod.Name & ":" & ex.Message)
         End Try

@@ -96,8 +96,8 @@ Imports dalnoNex.Xml.TextWriter
         Try
             '
             Dim lbFirst As Boolean = True
-            ' Double.ToString uses the current culture, so the decimal separator in the text
-            ' follows the thread's culture.
+            ' Numbers are written with the invariant culture, so the decimal separator is
+            ' always a point, whatever the thread's culture.
             Dim loSB As New System.Text.StringBuilder()
             '
             If Me.PointList2D.Items.Count > 0 Then
@@ -105,10 +105,10 @@ Imports dalnoNex.Xml.TextWriter
                     If lbFirst Then
                         ' The first point opens the tag, and each later point is prefixed with
                         ' a comma. Points (1, 2) and (3, 4) give "LINESTRING (1 2,3 4)".
-                        loSB.Append("LINESTRING (" & loPoint.X.ToString & " " & loPoint.Y.ToString)
+                        loSB.Append("LINESTRING (" & loPoint.X.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Y.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         lbFirst = False
                     Else
-                        loSB.Append("," & loPoint.X.ToString & " " & loPoint.Y.ToString)
+                        loSB.Append("," & loPoint.X.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Y.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     End If
                 Next
                 ' The closing parenthesis is written once, after the loop, and only when a
@@ -247,10 +247,10 @@ End Class
                     If lbFirst Then
                         ' Each point writes X, Y and Z separated by spaces, so (1, 2, 3) and
                         ' (4, 5, 6) give "LINESTRING Z (1 2 3,4 5 6)".
-                        loSB.Append("LINESTRING Z (" & loPoint.X.ToString & " " & loPoint.Y.ToString & " " & loPoint.Z.ToString)
+                        loSB.Append("LINESTRING Z (" & loPoint.X.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Y.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Z.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         lbFirst = False
                     Else
-                        loSB.Append("," & loPoint.X.ToString & " " & loPoint.Y.ToString & " " & loPoint.Z.ToString)
+                        loSB.Append("," & loPoint.X.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Y.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Z.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     End If
                 Next
                 loSB.Append(")")
@@ -384,10 +384,10 @@ End Class
                         ' Station is written as the M value, the fourth coordinate. For
                         ' example, X 1, Y 2, Z 3 and Station 100 give "LINESTRING ZM (1 2 3
                         ' 100)".
-                        loSB.Append("LINESTRING ZM (" & loPoint.X.ToString & " " & loPoint.Y.ToString & " " & loPoint.Z.ToString & " " & loPoint.Station.ToString)
+                        loSB.Append("LINESTRING ZM (" & loPoint.X.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Y.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Z.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Station.ToString(System.Globalization.CultureInfo.InvariantCulture))
                         lbFirst = False
                     Else
-                        loSB.Append("," & loPoint.X.ToString & " " & loPoint.Y.ToString & " " & loPoint.Z.ToString & " " & loPoint.Station.ToString)
+                        loSB.Append("," & loPoint.X.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Y.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Z.ToString(System.Globalization.CultureInfo.InvariantCulture) & " " & loPoint.Station.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     End If
                 Next
                 loSB.Append(")")
@@ -421,10 +421,10 @@ End Class
                     ' Each point becomes a Point4D element with North, East, Station and
                     ' Elevation children, in that order.
                     .ElementStart("Point4D")
-                    .ElementString("North", loPoint.North.ToString())
-                    .ElementString("East", loPoint.East.ToString())
-                    .ElementString("Station", loPoint.Station.ToString())
-                    .ElementString("Elevation", loPoint.Elevation.ToString())
+                    .ElementString("North", loPoint.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                    .ElementString("East", loPoint.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                    .ElementString("Station", loPoint.Station.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                    .ElementString("Elevation", loPoint.Elevation.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     .ElementEnd()
                 Next
                 .ElementEnd()
@@ -454,9 +454,9 @@ End Class
                     ' ToXml3 writes Point3D elements with North, East and Elevation only,
                     ' leaving Station out, while the root keeps the name PointList4D.
                     .ElementStart("Point3D")
-                    .ElementString("North", loPoint.North.ToString())
-                    .ElementString("East", loPoint.East.ToString())
-                    .ElementString("Elevation", loPoint.Elevation.ToString())
+                    .ElementString("North", loPoint.North.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                    .ElementString("East", loPoint.East.ToString(System.Globalization.CultureInfo.InvariantCulture))
+                    .ElementString("Elevation", loPoint.Elevation.ToString(System.Globalization.CultureInfo.InvariantCulture))
                     .ElementEnd()
                 Next
                 .ElementEnd()

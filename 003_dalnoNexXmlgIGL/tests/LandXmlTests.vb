@@ -133,6 +133,10 @@ Public Class LandXmlTests
             Dim loPoint As GCGPoint = loDoc.CGPoints.Items(0)
             Dim loPVI As GPVI = loMain.ProfAligns.Items(0).Items(2)
             Assert.AreEqual({79.6591, 4507182.9893, 99.5, 101.95}, {loCurve.chord, loCurve.Start.North, loPoint.Elevation, loPVI.elevation})
+            ' The gigl job's coordinate geometry file and WKT write numbers with a point too.
+            loMain.CoordGeom.ToXml(lsOut)
+            StringAssert.Contains("<chord>79.6591</chord>", File.ReadAllText(lsOut))
+            Assert.AreEqual("POINT (0.5 1.5)", New GPoint2D(0.5, 1.5).ToWKT)
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = loCulture
             File.Delete(lsOut)
