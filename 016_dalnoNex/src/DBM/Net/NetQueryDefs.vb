@@ -42,7 +42,7 @@ Friend Class NetQueryDefs
 			' This is a linear scan on the current Name property, unlike the key lookups in Item
 			' and Delete.
 			For Each nvoQueryDef In _Items
-				If nvoQueryDef.Name = pvsName Then
+				If String.Equals(nvoQueryDef.Name, pvsName, StringComparison.OrdinalIgnoreCase) Then
 					Return True
 				End If
 			Next

@@ -80,7 +80,7 @@ Friend Class OleFields
                 ' Existence is checked by scanning, so a missing name returns False without
                 ' raising. Every item must be an OleField to fit the loop variable.
                 For Each lField In Me.Items
-                    If lField.Name = pvsFieldName Then Return True
+                    If String.Equals(lField.Name, pvsFieldName, StringComparison.OrdinalIgnoreCase) Then Return True
                 Next lField
             Catch oError As Exception
                 Throw New Exception("Error in " & Reflection.MethodBase.GetCurrentMethod.Name & " : " & oError.Message)

@@ -113,9 +113,9 @@ Namespace DBM.Ole
         Public Function Exists(pvsPropertyName As String) As Boolean Implements IProperties.Exists
             Try
                 Dim var As OleProperty
-                ' Linear scan that compares names with =. An empty collection returns False.
+                ' Linear scan that compares names ignoring case, as the keys do. An empty collection returns False.
                 For Each var In Me._Items
-                    If var.Name = pvsPropertyName Then
+                    If String.Equals(var.Name, pvsPropertyName, StringComparison.OrdinalIgnoreCase) Then
                         Return True
                     End If
                 Next

@@ -47,7 +47,7 @@ Namespace DBM.Ole
             Try
                 Dim var As OleQuerydef
                 For Each var In Me._Items
-                    If var.Name = pvsName Then
+                    If String.Equals(var.Name, pvsName, StringComparison.OrdinalIgnoreCase) Then
                         Return True
                     End If
                 Next

@@ -40,7 +40,7 @@ Namespace DBM.Ole
                 ' Nothing string equals "", so Exists("") is True whenever an unnamed recordset is
                 ' present.
                 For Each proRecordset As OleRecordset In _Items
-                    If proRecordset.Name = pvsName Then Return True
+                    If StrComp(proRecordset.Name, pvsName, CompareMethod.Text) = 0 Then Return True
                 Next
                 Return False
             Catch ex As Exception

@@ -50,7 +50,7 @@ Namespace DBM.Ole
                 ' Compares each relation's current Name, not its key. After a rename, Exists can
                 ' disagree with Item(name) and Delete(name).
                 For Each proRelation As OleRelation In _Items
-                    If proRelation.Name = pvsName Then Return True
+                    If String.Equals(proRelation.Name, pvsName, StringComparison.OrdinalIgnoreCase) Then Return True
                 Next
                 Return False
             Catch ex As Exception
