@@ -696,15 +696,14 @@ Namespace DBM.Net
             Optional ByVal pveType As IDAO.IDAO_Constants.DataTypeEnum = IDAO_Constants.DataTypeEnum.dbTypeNotSet, _
             Optional ByVal pvoValue As Object = Nothing, _
             Optional ByVal pvbDDL As Boolean = False)
-            ' pvoValue defaults to Nothing, and calling ToString on Nothing throws, so callers
-            ' must pass a value. The value is stored as its string form, and pvbDDL becomes
+            ' The value is stored as its string form; a missing value leaves Value empty. pvbDDL becomes
             ' Inherited.
             Me.New()
 
             Try
                 Me.Name = pvsName
                 Me.Type = pveType
-                Me.Value = pvoValue.ToString
+                If pvoValue IsNot Nothing Then Me.Value = pvoValue.ToString
                 _Inherited = pvbDDL
 
             Catch loEx As System.Exception

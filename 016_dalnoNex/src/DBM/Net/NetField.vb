@@ -219,9 +219,8 @@ Friend Class NetField
 
     Public Property DefaultValue() As String Implements IDAO.IField.DefaultValue
         Get
-            ' A DBNull default from a DataColumn yields an empty string; a stored default of
-            ' Nothing makes this throw.
-            Return (_DefaultValue.ToString)
+            ' A DBNull default from a DataColumn or a stored default of Nothing yields an empty string.
+            Return Convert.ToString(_DefaultValue)
         End Get
         Set(ByVal pvsDefaultValue As String)
             _DefaultValue = pvsDefaultValue
