@@ -382,6 +382,7 @@ Public Class IDAOTests
         Dim td As New DBM.Net.NetTableDef("Holes")
         tds.Append(td)
         td.Name = "Bores"
+        Assert.AreSame(td, tds("Bores"))
         tds.Delete("Bores")
         Assert.AreEqual(0, tds.Count)
         Dim rels As New DBM.Net.NetRelations

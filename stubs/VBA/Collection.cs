@@ -28,6 +28,13 @@ namespace VBA
             return _items[Index];
         }
 
+        // The default member, so that coll(key) in Visual Basic reads Item(key).
+        [System.Runtime.CompilerServices.IndexerName("Value")]
+        public object this[object Index]
+        {
+            get { return _items[Index]; }
+        }
+
         public void Add(ref object Item, [Optional] ref object Key, [Optional] ref object Before, [Optional] ref object After)
         {
             object key = Given(Key);
