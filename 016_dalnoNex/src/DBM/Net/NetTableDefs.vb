@@ -24,7 +24,7 @@ Namespace DBM.Net
         Private Sub ehTableRename(ByVal pvsOldTableName As String, ByVal pvsNewTableName As String)
             Try
                 If UCase(pvsOldTableName) <> UCase(pvsNewTableName) Then
-                    Dim oTableDef As Object = _Items.Item(pvsOldTableName)
+                    Dim oTableDef As Object = _Items(pvsOldTableName)
                     _Items.Add(oTableDef, pvsNewTableName, pvsOldTableName)
                     _Items.Remove(pvsOldTableName)
                 End If
