@@ -85,11 +85,12 @@ Option Explicit On
 
     ''' <summary>
     ''' Written as three indices separated by single spaces. For example, Point1 4, Point2 7 and
-    ''' Point3 9 give "4 7 9". Zero values are written as "0", not left out.
+    ''' Point3 9 give "4 7 9". Zero values are written as "0", not left out; Point4 follows as a
+    ''' fourth index when it is set, as by the four-point constructor.
     ''' </summary>
     Public Overrides Function ToString() As String
         Try
-            Return Me.Point1.ToString & " " & Me.Point2.ToString & " " & Me.Point3.ToString
+            Return Me.Point1.ToString & " " & Me.Point2.ToString & " " & Me.Point3.ToString & If(Me.Point4 <> 0, " " & Me.Point4.ToString, "")
 
         Catch ex As Exception
             Throw New Exception("Error in " & System.Reflection.MethodBase.GetCurrentMethod.DeclaringType.ToString & "." & System.Reflection.MethodBase.GetCurrentMethod.Name & ":" & ex.Message)

@@ -90,6 +90,8 @@ Public Class LandXmlTests
         loImport.GetSurfaceV(msSite, "Ground", loPoints, loFaces)
         Assert.AreEqual(5, loPoints.Items.Count)
         Assert.AreEqual("2 3 5", loFaces.Items(1).ToString)
+        ' A quad face keeps its fourth index in the F element.
+        Assert.AreEqual("2 3 5 6", New GFace(2, 3, 5, 6).ToString)
     End Sub
 
     <Test>
