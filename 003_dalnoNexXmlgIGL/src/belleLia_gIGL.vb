@@ -206,9 +206,10 @@ Public Class GBoundary3D
         Try
             proXmlTextWriter.ElementStart("Boundary")
             ' Unlike the optional attributes elsewhere, bndType and edgeTrim are always
-            ' written, even when bndType is empty. Boolean.ToString yields "True" or "False".
+            ' written, even when bndType is empty. edgeTrim is written as an XML boolean, "true"
+            ' or "false".
             proXmlTextWriter.AttributeString("bndType", bndType)
-            proXmlTextWriter.AttributeString("edgeTrim", edgeTrim.ToString)
+            proXmlTextWriter.AttributeString("edgeTrim", System.Xml.XmlConvert.ToString(edgeTrim))
             ' The point list is written inside the Boundary element after its attributes, so
             ' ElementEnd must stay last.
             Me.PointList3D.ToLandXml(proXmlTextWriter)

@@ -112,6 +112,9 @@ Public Class LandXmlTests
         Dim loImport As New GImportLandXml
         loImport.ToGiGL(msSite).ToLandXml(lsOut)
         Dim loDoc As GDocument = loImport.ToGiGL(lsOut)
+        ' edgeTrim is an XML boolean, in lower case, and reads back.
+        StringAssert.Contains("edgeTrim=""true""", File.ReadAllText(lsOut))
+        Assert.IsTrue(CType(CType(loDoc.Surfaces.Items(0), GSurface).Boundaries.Items(0), GBoundary3D).edgeTrim)
         File.Delete(lsOut)
         Assert.AreEqual({"meter", "squareMeter"}, {loDoc.Units.linearUnit, loDoc.Units.areaUnit})
         Assert.AreEqual({"CP1", "CP2", "BM1"}, (From p As GCGPoint In loDoc.CGPoints.Items Select p.name).ToArray())
