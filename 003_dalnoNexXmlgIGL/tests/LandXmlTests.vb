@@ -29,6 +29,11 @@ Public Class LandXmlTests
         Dim loDoc As GDocument = loImport.ToGiGL(msSite)
         Assert.AreEqual("meter", loDoc.Units.linearUnit)
         Assert.AreEqual(3, loDoc.CGPoints.Items.Count)
+        ' A point with both a code and a desc keeps its code.
+        Dim lsDesc As String = TempFile(".xml")
+        File.WriteAllText(lsDesc, File.ReadAllText(msSite).Replace("code=""IRON""", "code=""IRON"" desc=""Iron pin"""))
+        Assert.AreEqual("IRON", CType(loImport.ToGiGL(lsDesc).CGPoints.Items(0), GCGPoint).code)
+        File.Delete(lsDesc)
         Assert.AreEqual(2, loDoc.Alignments.Items.Count)
         Dim loMain As GAlignment = loDoc.Alignments.Items(0)
         Assert.AreEqual({"GLine", "GSpiral", "GCurve", "GSpiral", "GLine"}, (From o As Object In loMain.CoordGeom.Items Select o.GetType.Name).ToArray())

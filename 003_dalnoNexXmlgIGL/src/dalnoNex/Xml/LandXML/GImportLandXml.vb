@@ -1851,7 +1851,8 @@ Namespace Global.dalnoNex.Xml.LandXML
                 If pvxCGPoint.Attributes.GetNamedItem("code") IsNot Nothing Then
                     lCGPoint.code = pvxCGPoint.Attributes.GetNamedItem("code").Value
                 End If
-                If pvxCGPoint.Attributes.GetNamedItem("desc") IsNot Nothing Then
+                ' desc stands in for the code only where the point has no code of its own.
+                If pvxCGPoint.Attributes.GetNamedItem("desc") IsNot Nothing AndAlso lCGPoint.code = "" Then
                     lCGPoint.code = pvxCGPoint.Attributes.GetNamedItem("desc").Value
                 End If
                 Dim GeomPoint As dalnoNex.Xml.gIGL.GPoint3D = ToPoint3DfromAny(pvxCGPoint.InnerText)
