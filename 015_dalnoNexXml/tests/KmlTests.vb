@@ -48,6 +48,15 @@ Public Class KmlTests
         Assert.AreEqual("40.035", d.SelectSingleNode("k:GroundOverlay/k:LatLonBox/k:north", ns).InnerText)
         Assert.AreEqual("insetPixels", d.SelectSingleNode("k:ScreenOverlay/k:screenXY/@yunits", ns).Value)
         Assert.IsNull(d.SelectSingleNode("k:ScreenOverlay/k:size", ns))
+        ' A document among the features is written as a Document with its styles and features.
+        Dim inner As New KDocument With {.name = "Inner"}
+        inner.Styles.Add(New KStyle("innerStyle", New KIconStyle(&HFF00, 1)))
+        inner.Features.Add(New KFolder("Inner folder"))
+        Dim outer As New KDocument
+        outer.Features.Add(inner)
+        Dim n As XmlNode = Written(outer, ns).SelectSingleNode("/k:kml/k:Document/k:Document[k:name='Inner']", ns)
+        Assert.IsNotNull(n.SelectSingleNode("k:Style[@id='innerStyle']", ns))
+        Assert.IsNotNull(n.SelectSingleNode("k:Folder[k:name='Inner folder']", ns))
 
         ' A document made for a file can be written to that file by name.
         Dim file As String = IO.Path.GetTempFileName()

@@ -112,5 +112,36 @@ Namespace KML
             Throw New Exception("Error in KDocument.ToKml():" & axException.Message)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Writes this document as a Document element into another document's writer, as a feature of
+    ''' that document: its fields, style maps, styles and features, without the kml wrapper. The
+    ''' writer stays open.
+    ''' </summary>
+    Public Overloads Sub ToKml(ByRef proXmlTextWriter As dalnoNex.Xml.TextWriter.CXmlTextWriter)
+        Try
+            proXmlTextWriter.ElementStart("Document")
+            MyBase.ToKml(proXmlTextWriter)
+            For Each loStyleMap As KStyleMap In StyleMaps
+                loStyleMap.ToKml(proXmlTextWriter)
+            Next
+            For Each loObj As Object In Styles
+                If TypeOf loObj Is KLineStyle Then DirectCast(loObj, KLineStyle).ToKml(proXmlTextWriter)
+                If TypeOf loObj Is KStyle Then DirectCast(loObj, KStyle).ToKml(proXmlTextWriter)
+            Next
+            If Not Me.Features Is Nothing Then
+                For Each loFeature As Object In Features
+                    If TypeOf loFeature Is KDocument Then DirectCast(loFeature, KDocument).ToKml(proXmlTextWriter)
+                    If TypeOf loFeature Is KFolder Then DirectCast(loFeature, KFolder).ToKml(proXmlTextWriter)
+                    If TypeOf loFeature Is KPlacemark Then DirectCast(loFeature, KPlacemark).ToKml(proXmlTextWriter)
+                    If TypeOf loFeature Is KGroundOverlay Then DirectCast(loFeature, KGroundOverlay).ToKml(proXmlTextWriter)
+                    If TypeOf loFeature Is KScreenOverlay Then DirectCast(loFeature, KScreenOverlay).ToKml(proXmlTextWriter)
+                Next
+            End If
+            proXmlTextWriter.ElementEnd() 'Document
+        Catch axException As Exception
+            Throw New Exception("Error in KDocument.ToKml():" & axException.Message)
+        End Try
+    End Sub
 End Class
 End Namespace
