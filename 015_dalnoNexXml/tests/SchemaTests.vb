@@ -43,6 +43,8 @@ Public Class SchemaTests
         Dim qualified As String = XmlFile("<Order xmlns=""urn:a""><Line><Qty>1</Qty></Line><Line><Qty>2</Qty></Line></Order>")
         Assert.AreEqual("Line", CXSD.ToTable(CXSD.InferSchemaFromDocument(plain)).ChildTables(0).name)
         Assert.AreEqual("urn:a:Line", CXSD.ToTable(CXSD.InferSchemaFromDocument(qualified)).ChildTables(0).name)
+        ' The file is closed once read, so it can be written again.
+        IO.File.WriteAllText(plain, "<Order/>")
         IO.File.Delete(plain)
         IO.File.Delete(qualified)
     End Sub

@@ -70,9 +70,10 @@ Namespace Schema
             ''Schema Inference--Consolidating Multiple Instance Documents into a Single Schema
             '<XmlSchemaInference (Xml SDK)" at https://msdn.microsoft.com/en-us/library/9bc5k63f(v=vs.84).aspx
             '   Uses XMLSchemaInference : 
+            Dim xWriter As System.Xml.XmlReader = Nothing
             Try
 
-                Dim xWriter As System.Xml.XmlReader = XmlReader.Create(pvsXmlFilename)
+                xWriter = XmlReader.Create(pvsXmlFilename)
 
                 Dim xSchemaSet As XmlSchemaSet = New XmlSchemaSet
                 Dim xInfer As XmlSchemaInference
@@ -83,6 +84,7 @@ Namespace Schema
                 ' The schema is inferred from this single document, so elements absent from the
                 ' sample do not appear in it.
                 xSchemaSet = xInfer.InferSchema(xWriter)
+                xWriter.Close()
 
                 ' Compiling fills ElementSchemaType, ContentTypeParticle, QualifiedName and
                 ' XmlSchema.Elements. The tree, table and CSV builders read only these, so an
@@ -92,6 +94,7 @@ Namespace Schema
                 Return xSchemaSet
 
             Catch ex As Exception
+                If Not xWriter Is Nothing Then xWriter.Close()
                 Throw New Exception("Error in " & MethodBase.GetCurrentMethod.Name & " : " & ex.Message)
             End Try
 
