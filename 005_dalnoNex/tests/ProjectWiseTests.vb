@@ -163,6 +163,11 @@ Public Class ProjectWiseTests
         Dim lsFolder As String = "pw:\\Demo\Documents\Projects\Bridge"
         Assert.AreEqual(-1, loPw.CopyOutUrl(lsFolder, lsMessage), "a URL without a document behind it")
         Assert.AreEqual("pw:\\Demo\Documents\Projects\Bridge", lsFolder)
+        Directory.CreateDirectory(Path.Combine(msStandIn, "working/dms2/notes.txt"))
+        Dim lsNotes As String = "pw:\\Demo\Documents\Projects\Bridge\notes.txt"
+        Assert.AreEqual(58057, loPw.CopyOutUrl(lsNotes, lsMessage), "a local copy that cannot be written")
+        Assert.AreEqual("pw:\\Demo\Documents\Projects\Bridge\notes.txt", lsNotes)
+        Assert.AreEqual(58057, loPw.CopyOutUrl(lsNotes, lsMessage), "nor registered as copied out")
     End Sub
 
     <Test>

@@ -593,9 +593,11 @@ Namespace Bentley.ProjectWise.Integration
                             viResult = PwUrlToDocumentID(pvsProjectWiseUrl, viProjectID, viDocumentID)
                             If viResult = 1 Then
                                 voDocument = New PwDocument(PwDocument.PwDocumentActionEnum.COPY_OUT, viProjectID, viDocumentID)
-                                voDocument.CopyOut()
-                                Documents.Append(voDocument)
-                                prsFilename = voDocument.Filename
+                                _LastErrorID = voDocument.CopyOut()
+                                If LastErrorID = 1 Then
+                                    Documents.Append(voDocument)
+                                    prsFilename = voDocument.Filename
+                                End If
                             Else
                                 _LastErrorID = viResult
                             End If
