@@ -84,22 +84,26 @@ Public Class frmPwCheckIn
     Private Sub cmdCheckIn_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdCheckIn.Click
         Dim lngStatus As Integer
         Dim oDocument As PwDocument
+        Dim blnFailed As Boolean = False
         Try
 
-            ' Each pass overwrites _Result and DialogResult, so afterwards they reflect only the
-            ' last document. With no documents the loop never runs and _Result keeps its earlier
-            ' value, 0 on a fresh form.
+            ' A document that fails sets _Result and DialogResult to 2 and Cancel, and a later
+            ' success does not set them back. With no documents the loop never runs and _Result
+            ' keeps its earlier value, 0 on a fresh form.
             For Each oDocument In Me.Documents
                 lngStatus = oDocument.CheckIn
                 Select Case lngStatus
                     Case 1
-                        _Result = 1050
-                        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+                        If Not blnFailed Then
+                            _Result = 1050
+                            Me.DialogResult = System.Windows.Forms.DialogResult.OK
+                        End If
 
                         ' The local copy is removed only after the check-in reports status 1; on
                         ' any other status the file stays on disk.
                         oDocument.DeleteLocalCopy()
                     Case Else
+                        blnFailed = True
                         _Result = 2
                         Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
                 End Select
@@ -116,6 +120,7 @@ Public Class frmPwCheckIn
     Private Sub cmdUpdateServerCopy_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUpdateServerCopy.Click
         Dim lngStatus As Integer
         Dim oDocument As PwDocument
+        Dim blnFailed As Boolean = False
         Try
 
             For Each oDocument In Me.Documents
@@ -123,11 +128,14 @@ Public Class frmPwCheckIn
                 lngStatus = oDocument.RefreshServerCopy()
                 Select Case lngStatus
                     Case 1
-                        _Result = 1050
+                        If Not blnFailed Then
+                            _Result = 1050
 
-                        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+                            Me.DialogResult = System.Windows.Forms.DialogResult.OK
+                        End If
 
                     Case Else
+                        blnFailed = True
                         _Result = 2
                         Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
                 End Select
@@ -144,6 +152,7 @@ Public Class frmPwCheckIn
     Private Sub cmdFree_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFree.Click
         Dim lngStatus As Integer
         Dim oDocument As PwDocument
+        Dim blnFailed As Boolean = False
         Try
 
             For Each oDocument In Me.Documents
@@ -152,11 +161,14 @@ Public Class frmPwCheckIn
                 lngStatus = oDocument.Free(Me.UserID)
                 Select Case lngStatus
                     Case 1
-                        _Result = 1050
-                        Me.DialogResult = System.Windows.Forms.DialogResult.OK
+                        If Not blnFailed Then
+                            _Result = 1050
+                            Me.DialogResult = System.Windows.Forms.DialogResult.OK
+                        End If
 
                         oDocument.DeleteLocalCopy()
                     Case Else
+                        blnFailed = True
                         _Result = 2
                         Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
                 End Select

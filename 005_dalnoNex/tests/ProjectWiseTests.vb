@@ -256,4 +256,17 @@ Public Class ProjectWiseTests
         Assert.AreEqual(PwDocument.PwDocumentActionEnum.COPY_OUT, loDoc.DocumentAction)
     End Sub
 
+    <Test>
+    Public Sub CheckInForm_AFailureIsNotHiddenByALaterSuccess()
+        LoggedIn(mvsIds)
+        Dim loPwi As New PwIntegration, lsMessage As String = ""
+        loPwi.LoginDialog()
+        Assert.AreEqual({1, 1}, {loPwi.CheckOutFile(Local("dms2/plan.txt"), lsMessage), loPwi.CheckOutFile(Local("dms2/notes.txt"), lsMessage)})
+        IO.File.Delete(Path.Combine(msStandIn, "working/dms2/plan.txt"))
+        Dim loForm As New frmPwCheckIn With {.Documents = loPwi.Documents}
+        UserClicks("frmCheckIn", "cmdCheckIn")
+        loForm.ShowDialog()
+        Assert.AreEqual({2, PwDocument.PwDocumentActionEnum.CHECKED_IN}, {loForm.Result, loPwi.Documents(1).DocumentAction}, "plan.txt stays out, notes.txt goes in")
+    End Sub
+
 End Class
