@@ -269,4 +269,17 @@ Public Class ProjectWiseTests
         Assert.AreEqual({2, PwDocument.PwDocumentActionEnum.CHECKED_IN}, {loForm.Result, loPwi.Documents(1).DocumentAction}, "plan.txt stays out, notes.txt goes in")
     End Sub
 
+    <Test>
+    Public Sub CheckInDocumentDialog_ShowsOnlyTheGivenDocument()
+        LoggedIn(mvsIds)
+        Dim loPwi As New PwIntegration, lsMessage As String = ""
+        loPwi.LoginDialog()
+        Assert.AreEqual({1, 1}, {loPwi.CheckOutFile(Local("dms2/plan.txt"), lsMessage), loPwi.CheckOutFile(Local("dms2/notes.txt"), lsMessage)})
+        UserClicks("frmCheckIn", "cmdCheckIn")
+        Assert.AreEqual(1050, loPwi.CheckInDocumentDialog(loPwi.Documents(0), ""))
+        UserClicks("frmCheckIn", "cmdCheckIn")
+        Assert.AreEqual(1050, loPwi.CheckInDocumentDialog(loPwi.Documents(1), ""))
+        Assert.AreEqual(PwDocument.PwDocumentActionEnum.CHECKED_IN, loPwi.Documents(0).DocumentAction, "plan.txt is not checked in a second time")
+    End Sub
+
 End Class

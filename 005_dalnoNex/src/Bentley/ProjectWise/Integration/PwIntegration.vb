@@ -1013,6 +1013,7 @@ Namespace Bentley.ProjectWise.Integration
                     End If
 
                     _CheckInDialog.UserID = UserID
+                    _CheckInDialog.Documents = New PwDocuments()
                     _CheckInDialog.DocumentAdd(proDocument)
                     _CheckInDialog.ShowDialog()
 
