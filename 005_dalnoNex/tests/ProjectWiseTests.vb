@@ -282,4 +282,15 @@ Public Class ProjectWiseTests
         Assert.AreEqual(PwDocument.PwDocumentActionEnum.CHECKED_IN, loPwi.Documents(0).DocumentAction, "plan.txt is not checked in a second time")
     End Sub
 
+    <Test>
+    Public Sub CheckIn_FreeFromTheForm()
+        LoggedIn(mvsIds)
+        Dim loPwi As New PwIntegration, lsMessage As String = ""
+        loPwi.LoginDialog()
+        Assert.AreEqual(1, loPwi.CheckOutFile(Local("dms2/plan.txt"), lsMessage))
+        UserClicks("frmCheckIn", "cmdFree")
+        loPwi.CheckInAllDocuments()
+        Assert.AreEqual(PwDocument.PwDocumentActionEnum.CHECKED_IN, loPwi.Documents(0).DocumentAction, "freed from the form")
+    End Sub
+
 End Class

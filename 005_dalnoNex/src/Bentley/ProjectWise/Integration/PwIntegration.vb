@@ -1309,6 +1309,7 @@ Namespace Bentley.ProjectWise.Integration
                         End Select
                     Next vo_document
                     If document_ok Then
+                        _CheckInDialog.UserID = UserID
                         _CheckInDialog.Documents = toCheckIn
                         _CheckInDialog.ShowDialog()
                     End If
