@@ -293,4 +293,14 @@ Public Class ProjectWiseTests
         Assert.AreEqual(PwDocument.PwDocumentActionEnum.CHECKED_IN, loPwi.Documents(0).DocumentAction, "freed from the form")
     End Sub
 
+    <Test>
+    Public Sub InstalledWithoutTheClientKey()
+        Microsoft.Win32.Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Bentley\Projectwise Explorer")
+        Try
+            Assert.AreEqual({True, ""}, {StandIn().IsProjectWiseInstalled, New PwIntegration().PwInstallPath})
+        Finally
+            Registry()
+        End Try
+    End Sub
+
 End Class

@@ -178,9 +178,9 @@ Namespace Bentley.ProjectWise.Integration
             Try
 
                 Dim oBentleyKey As Microsoft.Win32.RegistryKey
-                ' If this key is absent, OpenSubKey returns Nothing and the next line raises. The
-                ' getter rethrows that, so the constructor fails as well.
+                ' If this key is absent, OpenSubKey returns Nothing and there is no path to give.
                 oBentleyKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Bentley\Projectwise Explorer", False)
+                If oBentleyKey Is Nothing Then Return (String.Empty)
                 Dim sVersions() As String = oBentleyKey.GetSubKeyNames
                 Dim VersionKey As Microsoft.Win32.RegistryKey
                 If sVersions.Length > 0 Then
