@@ -34,7 +34,7 @@ public class DALTests
     }
 
     [Test]
-    public void OdbcRowsInsertedWithParametersAreReadAndUpdated()
+    public void OdbcRowsInsertedWithParametersAreReadUpdatedAndDeleted()
     {
         CDALDataTable dt = new CDALDataTable(_cn, "SELECT id, name, depth FROM sample WHERE id = 2");
         dt.dt.TableName = "sample";
@@ -44,6 +44,10 @@ public class DALTests
         Assert.AreEqual(2, _cn.Provider.DataTableFill("SELECT * FROM sample").Rows.Count);
         Assert.AreEqual("S-2b", _cn.Provider.SqlCmdS("SELECT name FROM sample WHERE id = 2"));
         Assert.AreEqual("S-1", _cn.Provider.SqlCmdS("SELECT name FROM sample WHERE id = 1"));
+
+        dt.DeleteRow(dt.dr);
+        Assert.AreEqual(0, dt.RecordCount);
+        Assert.AreEqual("1", _cn.Provider.SqlCmdS("SELECT COUNT(*) FROM sample"));
     }
 
     [Test]

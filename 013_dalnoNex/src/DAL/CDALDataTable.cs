@@ -253,12 +253,11 @@ namespace dalnoNex.DAL
             string sSql;
             try
             {
-                // Remove the Row from the dt
-                dt.Rows.Remove(dr);
-
                 // Build The SQL Delete
                 sSql = dalnoNex.DAL.DALLib.SQL_DELETE + dt.TableName;
                 sSql = sSql + SqlWhereClause(dt.PrimaryKey, dr);
+                // Remove the Row from the dt
+                dt.Rows.Remove(dr);
                 // Execute the Delete
                 Constants.Execute(cn.ProviderType, cn.ConnectionString, sSql);
 

@@ -277,9 +277,9 @@ namespace dalnoNex.RAL
         {
             try
             {
-                dt.Rows.Remove(dr);
                 string sSQL = SQL_DELETE + dt.TableName;
                 sSQL += SqlWhereClause(dt.PrimaryKey, dr);
+                dt.Rows.Remove(dr);
 
                 Constants.Execute(cn.ProviderType, cn.ConnectionString, sSQL);
 
