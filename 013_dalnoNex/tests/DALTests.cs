@@ -58,6 +58,7 @@ public class DALTests
         Assert.AreEqual("S-2", ((CListEntry)entries[1]).Name);
         Assert.AreEqual(2, _cn.Provider.SqlCmdI("SELECT id FROM sample WHERE name = 'S-2'"));
         Assert.AreEqual(0, _cn.Provider.SqlCmdI("SELECT NULL"));
+        Assert.AreEqual(2, _cn.Provider.SqlCmdI("SELECT COUNT(*) FROM sample"));
         Assert.AreEqual("4", _cn.Provider.SqlCmdSI("SELECT name, CAST(depth AS integer) FROM sample")["S-2"]);
         Assert.AreEqual(5.5m, _cn.Provider.SqlCmdN("SELECT SUM(depth) FROM sample"));
         Assert.AreEqual(2, ((CListEntry)_cn.Provider.SqlCmdLE("SELECT name, CAST(id AS integer) FROM sample ORDER BY id")[1]).ID);

@@ -205,6 +205,12 @@ namespace dalnoNex.DAL
                                             break;
                                         }
 
+                                    default:
+                                        {
+                                            iData = Convert.ToInt32(MyDataReader.GetValue(0));
+                                            break;
+                                        }
+
                                 }
                             }
                         }

@@ -130,6 +130,10 @@ namespace dalnoNex.DAL
 							{
 								iReturnV = dr.GetInt32(0);
 							}
+							else
+							{
+								iReturnV = Convert.ToInt32(dr.GetValue(0));
+							}
 						}
 						dr.Close();
 					}
