@@ -753,9 +753,9 @@ namespace dalnoNex.DAL
 			{
 				OleDbConnection odbL = new OleDbConnection(pvsConnectionString);
 				odbL.Open();
-				DataTable odtL = odbL.GetOleDbSchemaTable(OleDbSchemaGuid.Columns, new object[] { null, null, pvsObjectName, null});
 				try
 				{
+					DataTable odtL = odbL.GetOleDbSchemaTable(OleDbSchemaGuid.Columns, new object[] { null, null, pvsObjectName, null});
 					foreach (DataRow row in odtL.Rows)                            
 					{
 						oArrayListV.Add(row.ItemArray[3].ToString());
@@ -764,6 +764,10 @@ namespace dalnoNex.DAL
 				catch(Exception ex)
 				{
 					throw new Exception("Error in " + MethodBase.GetCurrentMethod().Name + " : " + ex.Message );
+				}
+				finally
+				{
+					odbL.Close();
 				}
 			}
 			catch(Exception ex)
