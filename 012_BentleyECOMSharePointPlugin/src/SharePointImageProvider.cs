@@ -460,6 +460,9 @@ namespace Bentley.ECOM.SharePointPlugin
             ECImage img = new ECImage(iconType, iconTypeID);
             Assembly _assembly = Assembly.GetExecutingAssembly();
             Stream _imageStream = _assembly.GetManifestResourceStream(fileName);
+            if (_imageStream == null)
+                return null;
+
             Bitmap image = new Bitmap(_imageStream);
             img.Image = image;
             img.IsDefault = true;
