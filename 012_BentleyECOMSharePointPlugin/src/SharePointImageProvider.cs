@@ -295,7 +295,7 @@ namespace Bentley.ECOM.SharePointPlugin
                     break;
             }
 
-            if (fileName == null)
+            if (fileName == null || connection == null)
             {
                 return img;
             }

@@ -95,6 +95,7 @@ public class JobTests
         Assert.AreEqual(16, icon.Image.Width);
         Assert.AreEqual(16, ExtensionManager.GetExtensions<ImageProvider>().First().GetImage(c, new ImageKey(SPConstants.IMAGE_CLASS_TYPE, "Folder"), null).Image.Width);
         Assert.AreEqual("GenericDocument.gif", ExtensionManager.GetExtensions<ImageProvider>().First().GetImage(c, new ImageKey("spicon", "NoSuchIcon"), null).SuggestedFileName);
+        Assert.IsNull(ExtensionManager.GetExtensions<ImageProvider>().First().GetImage(null, new ImageKey(SPConstants.IMAGE_CLASS_TYPE, "Folder"), null).Image);
         Assert.AreEqual(1, PersistenceServiceFactory.GetService().ExecuteQuery(c, libraries).Count, "the server still answers after the icons");
     }
 
