@@ -277,14 +277,15 @@ Public Class IDAOTests
         Assert.AreEqual("INSERT INTO [Holes] ( [Name],[Depth]) VALUES ( @param1,@param2 ) BH-8,2.5", recorder.Commands(1))
     End Sub
 
-    ' Answers the RAL provider's calls as a server cursor over four holes would: FETCH FIRST, LAST,
-    ' NEXT, PRIOR, ABSOLUTE n and RELATIVE n move over the rows (0 is before the first, 5 after the
-    ' last) and return the row reached, or none; the commands ExecuteWP is given are kept.
+    ' Answers the RAL provider's calls as server cursors over four holes would: FETCH FIRST, LAST,
+    ' NEXT, PRIOR, ABSOLUTE n and RELATIVE n move the named cursor over the rows (0 is before the
+    ' first, 5 after the last) and return the row reached, or none; the commands ExecuteWP is given
+    ' are kept.
     Private Class CursorFake
         Inherits Runtime.Remoting.Proxies.RealProxy
         Public Commands As New List(Of String)
         Private _Rows As New Data.DataTable
-        Private _At As Integer
+        Private _At As New Dictionary(Of String, Integer)
         Public Sub New()
             MyBase.New(GetType(IDAL.IRALProvider))
             _Rows.Columns.Add("HoleID", GetType(Integer))
@@ -302,21 +303,22 @@ Public Class IDAOTests
                 Case "ToSqlName" : result = "[" & c.Args(0).ToString & "]"
                 Case "get_TableName" : result = "Holes"
                 Case "get_RecordCount" : result = _Rows.Rows.Count
-                Case "CursorOpen" : result = True
+                Case "CursorOpen" : result = True : _At(c.Args(1).ToString) = 0
                 Case "ExecuteWP" : Commands.Add(c.Args(0).ToString)
                 Case "ExecuteFetch"
                     Dim w() As String = c.Args(0).ToString.Split(" "c)
+                    Dim k As String = w(w.Length - 1)
                     Select Case w(1)
-                        Case "FIRST" : _At = 1
-                        Case "LAST" : _At = _Rows.Rows.Count
-                        Case "NEXT" : _At += 1
-                        Case "PRIOR" : _At -= 1
-                        Case "ABSOLUTE" : _At = If(CInt(w(2)) < 0, _Rows.Rows.Count + 1 + CInt(w(2)), CInt(w(2)))
-                        Case "RELATIVE" : _At += CInt(w(2))
+                        Case "FIRST" : _At(k) = 1
+                        Case "LAST" : _At(k) = _Rows.Rows.Count
+                        Case "NEXT" : _At(k) += 1
+                        Case "PRIOR" : _At(k) -= 1
+                        Case "ABSOLUTE" : _At(k) = If(CInt(w(2)) < 0, _Rows.Rows.Count + 1 + CInt(w(2)), CInt(w(2)))
+                        Case "RELATIVE" : _At(k) += CInt(w(2))
                     End Select
-                    _At = Math.Max(0, Math.Min(_Rows.Rows.Count + 1, _At))
+                    _At(k) = Math.Max(0, Math.Min(_Rows.Rows.Count + 1, _At(k)))
                     Dim dt As Data.DataTable = _Rows.Clone()
-                    If _At >= 1 AndAlso _At <= _Rows.Rows.Count Then dt.ImportRow(_Rows.Rows(_At - 1))
+                    If _At(k) >= 1 AndAlso _At(k) <= _Rows.Rows.Count Then dt.ImportRow(_Rows.Rows(_At(k) - 1))
                     result = dt
             End Select
             Return New Runtime.Remoting.Messaging.ReturnMessage(result, c.Args, c.ArgCount, c.LogicalCallContext, c)
@@ -367,6 +369,10 @@ Public Class IDAOTests
             rs.CancelUpdate()
             Assert.AreEqual("BH-3", rs.Fields("Name").Value, back & "CancelUpdate")
             rs.MoveNext()
+            Dim copy As IRecordset = rs.Clone
+            copy.MoveNext()
+            Assert.AreEqual("BH-2", copy.Fields("Name").Value, back & "Clone moves on from the source's row")
+            Assert.AreEqual("BH-1", rs.Fields("Name").Value, back & "Clone leaves the source on its row")
             rs.Edit()
             rs.Update()
             Assert.AreEqual(0, fake.Commands.Count, back & "Update without a change")

@@ -84,8 +84,8 @@ Friend Class NetRecordset
 
   ''' <summary>
   ''' The copy keeps the source's position, flags and field values, and shares the same Fields and
-  ''' Properties objects. It gets a fresh cursor name from New and no connection or SQL text, and
-  ''' every fetch and update uses both of those.
+  ''' Properties objects. It gets a fresh cursor name from New, opens it over the source's
+  ''' connection and SQL text, and fetches the source's current row through it.
   ''' </summary>
   Public Sub New(ByVal pvoNetRecordset As NetRecordset)
     Me.New()
@@ -110,6 +110,12 @@ Friend Class NetRecordset
     _Updatable = pvoNetRecordset.Updatable
     _ValidationRule = pvoNetRecordset.ValidationRule
     _ValidationText = pvoNetRecordset.ValidationText
+
+    _Connection = pvoNetRecordset._Connection
+    _SqlStatement = pvoNetRecordset._SqlStatement
+    _Tabledefs = pvoNetRecordset._Tabledefs
+    _Connection.Provider.CursorOpen(_SqlStatement, _CursorName)
+    If Not _BOF And Not _EOF And _CurrentRecord > 0 Then MoveTo(_CurrentRecord)
 
   End Sub
 

@@ -72,10 +72,10 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
     End Sub
 
     ''' <summary>
-    ''' Clone constructor. MyClass.New gives the copy a new cursor name, and _Connection,
-    ''' _Tabledefs, _SqlStatement and the criteria cache are not copied. Fields and Properties are
-    ''' the same objects as the source's until either recordset fetches and replaces its own
-    ''' _Fields.
+    ''' Clone constructor. MyClass.New gives the copy a new cursor name, which is opened over the
+    ''' source's _Connection and _SqlStatement and fetches the source's current row; the criteria
+    ''' cache is not copied. Fields and Properties are the same objects as the source's until either
+    ''' recordset fetches and replaces its own _Fields.
     ''' </summary>
     Sub New(ByVal pvoNetRecordset As OleRecordset)
         MyClass.New()
@@ -98,6 +98,11 @@ Friend Class OleRecordset : Implements dalnoNex.IDAO.IRecordset
         _Updatable = pvoNetRecordset.Updatable
         _ValidationRule = pvoNetRecordset.ValidationRule
         _ValidationText = pvoNetRecordset.ValidationText
+        _Connection = pvoNetRecordset._Connection
+        _SqlStatement = pvoNetRecordset._SqlStatement
+        _Tabledefs = pvoNetRecordset._Tabledefs
+        _Connection.Provider.CursorOpen(_SqlStatement, _CursorName)
+        If Not _BOF And Not _EOF And _CurrentRecord > 0 Then MyClass.MoveTo(_CurrentRecord)
     End Sub
 
     Sub New(ByVal pvoConnection As RAL.CRALConnection, ByVal pvsSqlSelect As String, ByVal pveType As RecordsetTypeEnum, ByVal pveOptions As RecordsetOptionEnum)
