@@ -415,6 +415,7 @@ Public Class IDAOTests
                                                         rs.Fields("Name").Value = "longer than ten"
                                                     End Sub).Message)
         Assert.AreEqual("Error in Delete(): You can't delete a built-in property.", Assert.Throws(Of Exception)(Sub() Open().Properties.Delete("Version")).Message)
+        StringAssert.StartsWith("Error in Delete : ", Assert.Throws(Of Exception)(Sub() Call New DBM.Any.Relations().Delete("HoleSamples")).Message)
     End Sub
 
 End Class

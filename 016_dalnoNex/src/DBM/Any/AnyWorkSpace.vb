@@ -234,7 +234,7 @@ Namespace DBM.Any
                 System.Windows.Forms.Application.DoEvents()
 
             Catch ex As Exception
-
+                Throw New Exception("Error in " & System.Reflection.MethodBase.GetCurrentMethod().Name & " : " & ex.Message)
             End Try
         End Sub
 
