@@ -67,41 +67,8 @@ Namespace KML
         Try
             oXmlTextWriter.DocumentStart()
             oXmlTextWriter.ElementStartNS("kml", "http://earth.google.com/kml/2.2")
-            oXmlTextWriter.ElementStart("Document")
-            ' Inherited fields are written first, right after the Document element opens.
-            MyBase.ToKml(Me.oXmlTextWriter)
-            If Not Me.StyleMaps Is Nothing Then
-                For Each loStyleMap As KStyleMap In StyleMaps
-                    loStyleMap.ToKml(Me.oXmlTextWriter)
-                Next
-            End If
-            If Not Me.Styles Is Nothing Then
-                Dim loObj As Object
-                ' Items that are neither KLineStyle nor KStyle are skipped. The two checks are
-                ' independent, so an item passing both is written twice.
-                For Each loObj In Styles
-                    If TypeOf loObj Is KLineStyle Then
-                        DirectCast(loObj, KLineStyle).ToKml(Me.oXmlTextWriter)
-                    End If
-                    If TypeOf loObj Is KStyle Then
-                        DirectCast(loObj, KStyle).ToKml(Me.oXmlTextWriter)
-                    End If
-                Next
-            End If
-            'Note: Point, LineString and Polygon styles should be processed by their collections
-            If Not Me.Features Is Nothing Then
-                Dim loFeature As Object
-                ' Feature types other than the five checked are skipped.
-                For Each loFeature In Features
-                    If TypeOf loFeature Is KDocument Then DirectCast(loFeature, KDocument).ToKml(Me.oXmlTextWriter)
-                    If TypeOf loFeature Is KFolder Then DirectCast(loFeature, KFolder).ToKml(Me.oXmlTextWriter)
-                    If TypeOf loFeature Is KPlacemark Then DirectCast(loFeature, KPlacemark).ToKml(Me.oXmlTextWriter)
-                    If TypeOf loFeature Is KGroundOverlay Then DirectCast(loFeature, KGroundOverlay).ToKml(Me.oXmlTextWriter)
-                    If TypeOf loFeature Is KScreenOverlay Then DirectCast(loFeature, KScreenOverlay).ToKml(Me.oXmlTextWriter)
-                Next
-            End If
-            ' Elements are closed in reverse order of opening: Document, then kml.
-            oXmlTextWriter.ElementEnd() 'Document
+            ' The Document element, written as for a document among another's features.
+            Me.ToKml(Me.oXmlTextWriter)
             oXmlTextWriter.ElementEnd() 'kml
             oXmlTextWriter.DocumentEnd()
             ' The writer is closed after the document ends, so writing again needs a new writer,
@@ -119,29 +86,40 @@ Namespace KML
     ''' writer stays open.
     ''' </summary>
     Public Overloads Sub ToKml(ByRef proXmlTextWriter As dalnoNex.Xml.TextWriter.CXmlTextWriter)
-        Try
-            proXmlTextWriter.ElementStart("Document")
-            MyBase.ToKml(proXmlTextWriter)
+        proXmlTextWriter.ElementStart("Document")
+        ' Inherited fields are written first, right after the Document element opens.
+        MyBase.ToKml(proXmlTextWriter)
+        If Not Me.StyleMaps Is Nothing Then
             For Each loStyleMap As KStyleMap In StyleMaps
                 loStyleMap.ToKml(proXmlTextWriter)
             Next
-            For Each loObj As Object In Styles
-                If TypeOf loObj Is KLineStyle Then DirectCast(loObj, KLineStyle).ToKml(proXmlTextWriter)
-                If TypeOf loObj Is KStyle Then DirectCast(loObj, KStyle).ToKml(proXmlTextWriter)
+        End If
+        If Not Me.Styles Is Nothing Then
+            Dim loObj As Object
+            ' Items that are neither KLineStyle nor KStyle are skipped. The two checks are
+            ' independent, so an item passing both is written twice.
+            For Each loObj In Styles
+                If TypeOf loObj Is KLineStyle Then
+                    DirectCast(loObj, KLineStyle).ToKml(proXmlTextWriter)
+                End If
+                If TypeOf loObj Is KStyle Then
+                    DirectCast(loObj, KStyle).ToKml(proXmlTextWriter)
+                End If
             Next
-            If Not Me.Features Is Nothing Then
-                For Each loFeature As Object In Features
-                    If TypeOf loFeature Is KDocument Then DirectCast(loFeature, KDocument).ToKml(proXmlTextWriter)
-                    If TypeOf loFeature Is KFolder Then DirectCast(loFeature, KFolder).ToKml(proXmlTextWriter)
-                    If TypeOf loFeature Is KPlacemark Then DirectCast(loFeature, KPlacemark).ToKml(proXmlTextWriter)
-                    If TypeOf loFeature Is KGroundOverlay Then DirectCast(loFeature, KGroundOverlay).ToKml(proXmlTextWriter)
-                    If TypeOf loFeature Is KScreenOverlay Then DirectCast(loFeature, KScreenOverlay).ToKml(proXmlTextWriter)
-                Next
-            End If
-            proXmlTextWriter.ElementEnd() 'Document
-        Catch axException As Exception
-            Throw New Exception("Error in KDocument.ToKml():" & axException.Message)
-        End Try
+        End If
+        'Note: Point, LineString and Polygon styles should be processed by their collections
+        If Not Me.Features Is Nothing Then
+            Dim loFeature As Object
+            ' Feature types other than the five checked are skipped.
+            For Each loFeature In Features
+                If TypeOf loFeature Is KDocument Then DirectCast(loFeature, KDocument).ToKml(proXmlTextWriter)
+                If TypeOf loFeature Is KFolder Then DirectCast(loFeature, KFolder).ToKml(proXmlTextWriter)
+                If TypeOf loFeature Is KPlacemark Then DirectCast(loFeature, KPlacemark).ToKml(proXmlTextWriter)
+                If TypeOf loFeature Is KGroundOverlay Then DirectCast(loFeature, KGroundOverlay).ToKml(proXmlTextWriter)
+                If TypeOf loFeature Is KScreenOverlay Then DirectCast(loFeature, KScreenOverlay).ToKml(proXmlTextWriter)
+            Next
+        End If
+        proXmlTextWriter.ElementEnd() 'Document
     End Sub
 End Class
 End Namespace
