@@ -1409,7 +1409,7 @@ Public Class PwShared
         Try
             Dim iResult As Integer = 1
             Dim oPreference As New _AUTOLOGIN_PREFERENCE
-            oPreference.mask = 0
+            oPreference.mask = &H7UI ' one bit a field, in order: datasourceName 1, userName 2, password 4
             oPreference.datasourceName = pvsDatasource
             oPreference.userName = pvsUserName
             oPreference.password = pvsPassword
